@@ -1,5 +1,5 @@
 Imports System.Runtime.InteropServices
-Imports Interop.Excel
+'XX
 Imports System.Data.OleDb
 Imports System.IO
 Imports LybraVb.Cadena

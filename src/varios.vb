@@ -36,7 +36,7 @@ Module varios
     Public lineaErrorTubo As Integer
     Public lineaError As Integer
 
-    Public idioma As String
+    Public idioma As String = Globalization.CultureInfo.CurrentCulture.Name
 
     ''' <summary>
     ''' Module-level, so every call to espera shares these two values.

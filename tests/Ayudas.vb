@@ -1,0 +1,22 @@
+' Helpers shared by the tests: a temporary folder per test, settings.ini beside the program.
+Public Module Ayudas
+
+    Public ReadOnly Property Carpeta As String
+        Get
+            Return AppDomain.CurrentDomain.BaseDirectory
+        End Get
+    End Property
+
+    ' A new empty folder under the system's temporary folder.
+    Public Function NuevaCarpeta() As String
+        Dim ruta As String = Path.Combine(Path.GetTempPath(), "unitransfer_" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(ruta)
+        Return ruta
+    End Function
+
+    ' Points the program at destino, as a user does through settings.ini.
+    Public Sub FijarDestino(ByVal destino As String)
+        File.WriteAllText(Path.Combine(Carpeta, "settings.ini"), "[General]" & vbCrLf & "destino=" & destino & vbCrLf)
+    End Sub
+
+End Module
