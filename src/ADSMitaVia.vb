@@ -1,5 +1,5 @@
 Imports System.Runtime.InteropServices
-'XX
+Imports Interop.Excel
 Imports System.Data.OleDb
 Imports System.IO
 Imports LybraVb.Cadena
