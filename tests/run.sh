@@ -9,7 +9,7 @@ out=bin/Debug/net48
 cp ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/* "$out"/
 cd "$out"
 export LANG=es_ES.UTF-8 MONO_IOMAP=all
-xvfb-run -a mono xunit.console.exe tests.dll -noshadow -appdomains denied "$@" 2>&1 | grep -v "Gtk-WARNING\|Using the fallback 'C' locale" | tee /tmp/xunit-out.txt
+xvfb-run -a mono xunit.console.exe tests.dll -noshadow -appdomains denied -parallel none "$@" 2>&1 | grep -v "Gtk-WARNING\|Using the fallback 'C' locale" | tee /tmp/xunit-out.txt
 rc=$?
 summary=$(grep -E "Total: [0-9]+" /tmp/xunit-out.txt | tail -1)
 total=$(echo "$summary" | sed -E 's/.*Total: ([0-9]+).*/\1/')
