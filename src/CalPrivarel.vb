@@ -38,6 +38,7 @@ Public Class CalPrivarel
                 ficheroOrigen.Close()
                 Salida.Close()
                 IO.File.Delete(ficheroSalida)
+                varios._Explotacion = miLinea(2)
                 Return "Error en código de MARCA OFICIAL. (Línea: " & ContLineas & ")"
             Else
                 'Paso el lote

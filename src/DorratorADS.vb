@@ -359,7 +359,7 @@ Public Class DorratorADS
 
             'ARCHIVO DESTINO
             If _Tabla(0) = "" Then _Tabla(0) = Now.ToString("HHmmss")
-            Dim archivo = carpetaPerdidas & "\" & _Tabla(0) & ".txt"
+            Dim archivo As String = carpetaPerdidas & "\" & _Tabla(0) & ".txt"
             Dim numeroArchivo As Integer = 0
             While File.Exists(archivo)
                 numeroArchivo += 1

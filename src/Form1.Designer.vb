@@ -27,7 +27,7 @@ Partial Class Form1
 
     ' Names of the converters that fit the selected data file (DetectarConversiones).
     Public lista_conversores As New List(Of String)
-    Public clmConBusquedas As Boolean
+    Public clmConBusquedas As Integer
     Public So_Info As OperatingSystem
 
 End Class

@@ -9,7 +9,7 @@ Partial Public Class conversiones
     ''' icon and, for some, a tooltip. It then ensures the destination folder exists, sets origen
     ''' from the selected item in padre.LDatos, and appends the user's .une programs.
     ''' </summary>
-    Private Sub conversiones_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub conversiones_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Any exception jumps to the empty Catch and skips the remaining steps without a message.
         ' Items already added to L_conversores stay in the list.
         Try

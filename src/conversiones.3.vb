@@ -65,7 +65,7 @@ Partial Public Class conversiones
                     LaRioja(3)
 
                 Case "Excel"
-                    ExportarXLS()
+                    ExportarXLS(origen)
 
                 Case "SCRAPIE CLM"
                     ScrapieCLM()
@@ -80,7 +80,7 @@ Partial Public Class conversiones
 
                     Nodrizas()
 
-                Case "Quesos Allevel"
+                Case "Quesos Pajarete"
                     QuesosAllevel()
 
                 Case "Identificación Castilla y León"
@@ -517,11 +517,11 @@ Partial Public Class conversiones
 
                 Case "Galberex"
 
-                    Galberex()
+                    Penyarroja()
 
                 Case "Galberex2"
 
-                    Galberex2()
+                    Penyarroja2()
 
 
                 Case "Campo Ovino"

@@ -200,6 +200,7 @@ Partial Public Class conversiones
     Private Sub ISAGRIRG_Corderos()
         Dim LeerIsagrip As New IsagriMelnoZo(Me)
         Try
+            Me.escribe_mensaje(LeerIsagrip.AdaptarFichero(origen), Color.Blue)
         Catch ex As Exception
             Me.escribe_mensaje("ERROR:" & ex.Message, Color.Red)
         End Try
@@ -373,7 +374,7 @@ Partial Public Class conversiones
         Else
             Me.escribe_mensaje(erroresEncontrados, Color.Red)
             If erroresEncontrados.ToUpper.Contains("MARCA") Then
-                tipoError = "Explo_CalSerrat"
+                tipoError = "Explo_MelteNex"
                 Me.genera_controles_andalucia(False)
             End If
         End If

@@ -38,9 +38,9 @@ Partial Public Class conversiones
 
     Dim mensaje_anterior As String
     Dim cantFicheros As Int16
-    Dim FicherosSeparados As System.Collections.ArrayList
+    Dim FicherosSeparados As New System.Collections.ArrayList
     Dim primeraRuta As String
-    Dim columnas As ArrayList
+    Dim columnas As New ArrayList
     Dim cambioAuto As Boolean
 
     Private Sub Nodrizas()
