@@ -90,6 +90,7 @@ Public Class Aries
                 If Date.Parse(miLinea(2)) < Date.Parse(miLinea(9)) Then
                     'Cerrar ficheros, borrar fichero, y avisar de error y abortar
                     Salida.Close()
+                    Ficheroentrada.Close()
                     IO.File.Delete(ficheroSalida)
                     _FechaIde = miLinea(2)
                     _FechaNac = miLinea(9)
@@ -100,6 +101,7 @@ Public Class Aries
             Catch ec As Exception
                 'Cerrar ficheros, borrar fichero, y avisar de error y abortar
                 Salida.Close()
+                Ficheroentrada.Close()
                 IO.File.Delete(ficheroSalida)
                 _FechaIde = miLinea(2)
                 _FechaNac = miLinea(9)
@@ -114,6 +116,7 @@ Public Class Aries
             Catch eu As Exception
                 'Cerrar ficheros, borrar fichero, y avisar de error y abortar
                 Salida.Close()
+                Ficheroentrada.Close()
                 IO.File.Delete(ficheroSalida)
                 UsuarioErrorAries = miLinea(3)
                 Return "Error en el usuario de Aries." & vbCr & "(Línea: " & Contador & ")"
@@ -127,6 +130,7 @@ Public Class Aries
             Else
                 'Cerrar ficheros, borrar fichero, y avisar de error y abortar
                 Salida.Close()
+                Ficheroentrada.Close()
                 IO.File.Delete(ficheroSalida)
                 _Explotacion = "ES" & miLinea(4)
                 Return "Error en el número de explotación (" & _Explotacion & ")." & vbCr & "(Línea: " & Contador & ")"
@@ -145,6 +149,7 @@ Public Class Aries
             Catch er As Exception
                 'Cerrar ficheros, borrar fichero, y avisar de error y abortar
                 Salida.Close()
+                Ficheroentrada.Close()
                 IO.File.Delete(ficheroSalida)
                 Return er.Message & vbCr & "(Línea: " & Contador & ")"
             End Try

@@ -52,6 +52,7 @@ Public Class AriesAND
                         ' On any rejected row the partial output file is closed and deleted, so no
                         ' incomplete file is left.
                         miwriter.Close()
+                        mireader.Close()
                         IO.File.Delete(ficheroSalida)
                         _FechaIde = linea(2)
                         _FechaNac = linea(9)
@@ -63,6 +64,7 @@ Public Class AriesAND
                     End If
                 Catch ex As Exception
                     miwriter.Close()
+                    mireader.Close()
                     IO.File.Delete(ficheroSalida)
                     _FechaIde = linea(2)
                     _FechaNac = linea(9)
@@ -75,6 +77,7 @@ Public Class AriesAND
                     linea(4) = "ES" + linea(4)
                 Else
                     miwriter.Close()
+                    mireader.Close()
                     IO.File.Delete(ficheroSalida)
                     _Explotacion = "ES" + linea(4)
                     Return "Error en el número de explotación (" + _Explotacion + ")." + vbCr + "(Línea: " + cont.ToString + ")"
@@ -98,6 +101,7 @@ Public Class AriesAND
                     End If
                 Catch ex As Exception
                     miwriter.Close()
+                    mireader.Close()
                     IO.File.Delete(ficheroSalida)
                     Return ex.Message + vbCr + "(Línea: " + cont.ToString + ")"
                 End Try

@@ -44,7 +44,7 @@ Partial Public Class conversiones
             Etiqueta.TextAlign = ContentAlignment.TopCenter
             ' These codes are compared upper-cased, so their casing in tipoError does not matter
             ' here. The Select Case further down compares exactly.
-            If tipoError.ToUpper = "ANGRACAUSAMUERTE" Or tipoError.ToUpper = "ID_CLM2" Or tipoError.ToUpper = "ID_CLM_CEBADERO" Or tipoError.ToUpper = "RAZA_MG" Or tipoError.ToUpper = "RAZA_MRC" Or tipoError.ToUpper = "RAZA_ARGN2" Or tipoError.ToUpper = "RAZA_MRO" Or tipoError.ToUpper = "TIPOID_CYL" Or tipoError.ToUpper = "RAZA_ARIES" Or tipoError.ToUpper = "RAZA_EXTC" Or tipoError.ToUpper = "RAZA_EXTO" Or tipoError.ToUpper = "RAZA_CLMC2" Or tipoError.ToUpper = "RAZA_CLMO2" Or tipoError.ToUpper = "RAZA_CLMC" Or tipoError.ToUpper = "RAZA_CLMO" Or tipoError.ToUpper = "RAZAS_ANDAC" Or tipoError.ToUpper = "RAZAS_ANDAO" Or tipoError.ToUpper = "RAZA_ARGN" Or tipoError.ToUpper = "RAZA_ARGN3" Or tipoError.ToUpper = "RAZA_ARIES_AND" Then
+            If tipoError.ToUpper = "GARSANORCAUSAMUERTE" Or tipoError.ToUpper = "ID_CLM2" Or tipoError.ToUpper = "ID_CLM_CEBADERO" Or tipoError.ToUpper = "RAZA_MG" Or tipoError.ToUpper = "RAZA_MRC" Or tipoError.ToUpper = "RAZA_ARGN2" Or tipoError.ToUpper = "RAZA_MRO" Or tipoError.ToUpper = "TIPOID_CYL" Or tipoError.ToUpper = "RAZA_ARIES" Or tipoError.ToUpper = "RAZA_EXTC" Or tipoError.ToUpper = "RAZA_EXTO" Or tipoError.ToUpper = "RAZA_CLMC2" Or tipoError.ToUpper = "RAZA_CLMO2" Or tipoError.ToUpper = "RAZA_CLMC" Or tipoError.ToUpper = "RAZA_CLMO" Or tipoError.ToUpper = "RAZAS_ANDAC" Or tipoError.ToUpper = "RAZAS_ANDAO" Or tipoError.ToUpper = "RAZA_ARGN" Or tipoError.ToUpper = "RAZA_ARGN3" Or tipoError.ToUpper = "RAZA_ARIES_AND" Then
                 ' The combo is created once and reused. The KeyPress handler is attached only at
                 ' creation, because attaching it on every call would make KeyCombo run once per
                 ' earlier call.
@@ -113,7 +113,7 @@ Partial Public Class conversiones
                     i.Items.Add("Subcutáneo")
                     i.Items.Add("Crotal Electrónico")
                     c = "Seleccione un tipo de identificación"
-                ElseIf tipoError.ToLower = "angracausamuerte" Then
+                ElseIf tipoError.ToLower = "garsanorcausamuerte" Then
                     i.Items.Add("Desvieje")
                     i.Items.Add("Muerte")
                     i.Items.Add("Enfermedad")
@@ -123,7 +123,7 @@ Partial Public Class conversiones
                 End If
                 ' This must exclude exactly the codes that filled the list by hand above. Any
                 ' other code reads Fichero, and its prompt replaces whatever c was set to.
-                If Not tipoError.ToLower.EndsWith("cyl") And tipoError.ToLower <> "angracausamuerte" And tipoError.ToUpper <> "ID_CLM2" Then
+                If Not tipoError.ToLower.EndsWith("cyl") And tipoError.ToLower <> "garsanorcausamuerte" And tipoError.ToUpper <> "ID_CLM2" Then
                     ' Each line of the file contributes only the text before its first ';', for
                     ' example "A;B" adds "A". A line with no ';' is added whole, so an empty line
                     ' adds an empty entry.
@@ -1006,10 +1006,11 @@ Partial Public Class conversiones
             ' Repaints the newly added controls before the form is resized.
             Me.Update()
             Me.Width = 400
-            ' When CHK is True, chkTodos must already exist. It goes 3 pixels under the button,
+            ' When CHK is True, chkTodos is made the first time. It goes 3 pixels under the button,
             ' e.g. 145 + 30 + 3 = 178, or 215 + 30 + 3 = 248 after a Fechas_ case moved the
             ' button.
             If CHK = True Then
+                If chkTodos Is Nothing Then chkTodos = New CheckBox
                 chkTodos.Text = "Aplicar a todos"
                 chkTodos.Top = aceptar.Top + aceptar.Height + 3
                 chkTodos.Left = aceptar.Left

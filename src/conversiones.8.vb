@@ -571,7 +571,7 @@ Partial Public Class conversiones
         Width = 226
         Update()
         Dim origenAux As String
-        If tipoError = "Explo_CLMR" Then
+        If tipoError = "Especie_CLMR" Then
             origenAux = origen
         End If
         Dim ArchivoCorregido() As String = IO.File.ReadAllLines(origenAux)
