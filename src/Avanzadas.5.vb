@@ -36,7 +36,7 @@ Partial Public Class Avanzadas
                 Dim hayCabeceras As Boolean
                 Dim archivoalee As StreamReader
                 Dim archivoescribe As StreamWriter
-                If esClmLOG Then
+                If esClm Then
                     Dim convert As New CLM(Nothing)
                     StringFichero = convert.InversoCLM(txtRutaPrincipal.Text)
                 Else

@@ -6,7 +6,7 @@ Partial Public Class Avanzadas
 
 #Region "FUNCIONES"
 
-    Private Function ConvierteColorMeldedor(ByVal valor As String) As String
+    Friend Shared Function ConvierteColorMeldedor(ByVal valor As String) As String
         ' Each line must contain a ":". A line without one makes valores(1) throw.
         Dim textos() As String = System.IO.File.ReadAllLines(My.Application.Info.DirectoryPath & "\programas\global in.txt")
         For i As Integer = 0 To textos.Length - 1
@@ -588,6 +588,51 @@ Partial Public Class Avanzadas
         ' This also runs when the dialog is cancelled.
         optCompleto.Checked = True
     End Sub
+    Private Sub cmdExaminarLog_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdExaminarLog.Click
+        With dlgAbrir
+            .FileName = ""
+            .InitialDirectory = iniaccess.INIRead(AppDomain.CurrentDomain.BaseDirectory & "\settings.ini", "GENERAL", "destino", My.Computer.FileSystem.SpecialDirectories.MyDocuments _
+                                        & "\Miveto\Unitransfer")
+            .Filter = m.GetString("Filtro Archivos")
+            .Title = m.GetString("DialogAbrirPrincipal")
+            .RestoreDirectory = True
+        End With
+
+        If dlgAbrir.ShowDialog() = DialogResult.OK Then
+            Windows.Forms.Application.DoEvents()
+            Me.Cursor = Cursors.WaitCursor
+            cmdNoLog.Visible = True
+            optCompletoLog.Enabled = True
+            optColumnasLog.Enabled = True
+            txtRutaLog.Text = dlgAbrir.FileName
+
+            If txtRutaLog.Text.EndsWith(".txt") Then
+                With PanelTXTLOG
+                    .Visible = True
+                    .Left = 14
+                    .Width = 305
+                End With
+                PanelXlsLOG.Visible = False
+            ElseIf txtRutaLog.Text.EndsWith(".xls") Or txtRutaLog.Text.EndsWith(".xlsx") Then
+                limpiaPanelXLSLog()
+                With PanelXlsLOG
+                    .Visible = True
+                    .Left = 14
+                    .Width = 305
+                End With
+                PanelTXTLOG.Visible = False
+            End If
+
+            AnalizarFicheroLOG()
+
+            If txtRutaLog.Text.ToUpper.EndsWith(".TXT") Then
+                PrevisualizacionLOG()
+            Else : PrevisualizacionExcelLOG()
+            End If
+            Me.Cursor = Cursors.Default
+        End If
+        optCompletoLog.Checked = True
+    End Sub
     Private Sub DevolverTamañoOriginal()
         panelTablaPrincipal.Height = 247
         panelTablaLog.Height = 247
@@ -644,6 +689,15 @@ Partial Public Class Avanzadas
 
     End Sub
 
+    Private Sub cmdNoLog_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdNoLog.Click
+        txtRutaLog.Text = ""
+        limpiaPanelXLSLog()
+        PanelTXTLOG.Visible = False
+        PanelXlsLOG.Visible = False
+        optCompletoLog.Enabled = False
+        optColumnasLog.Enabled = False
+    End Sub
+
     Private Sub RadioMantenerXLS_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadioMantener.CheckedChanged
         If txtRutaPrincipal.Text.ToUpper.EndsWith("TXT") Then
             Previsualizacion()
@@ -651,6 +705,51 @@ Partial Public Class Avanzadas
 
         End If
     End Sub
+
+    Private Sub RadioMantenerLOG_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RadioMantenerLOG.CheckedChanged, RadioNoLog.CheckedChanged
+        ' Both buttons change together; the preview is redrawn once, for the one that gets checked.
+        If Not sender.Checked Then Exit Sub
+        If txtRutaLog.Text.ToUpper.EndsWith("TXT") Then
+            PrevisualizacionLOG()
+        Else : PrevisualizacionExcelLOG()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The column pickers and the format options are used only when columns are chosen; the
+    ''' preview shows the whole line or the chosen columns.
+    ''' </summary>
+    Private Sub optCompleto_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles optCompleto.CheckedChanged
+        PanelTXT.Enabled = Not optCompleto.Checked
+        panelXLS.Enabled = Not optCompleto.Checked
+        CajaOpciones.Enabled = Not optCompleto.Checked
+        If txtRutaPrincipal.Text.ToUpper.EndsWith("TXT") Then
+            Previsualizacion()
+        Else : PrevisualizacionExcel()
+        End If
+    End Sub
+
+    Private Sub optCompletoLog_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles optCompletoLog.CheckedChanged
+        PanelTXTLOG.Enabled = Not optCompletoLog.Checked
+        PanelXlsLOG.Enabled = Not optCompletoLog.Checked
+        cajaOpcionesLog.Enabled = Not optCompletoLog.Checked
+        If txtRutaLog.Text.ToUpper.EndsWith("TXT") Then
+            PrevisualizacionLOG()
+        Else : PrevisualizacionExcelLOG()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Turns a Meldedor sheet into a reader table (IntermedioEnvio.InversoMeldedor2), written to
+    ''' the Temp folder as the file's name with ".tmp", e.g. lote.xls gives Temp\lote.tmp.
+    ''' </summary>
+    Private Function InversoMeldedor(ByVal ruta As String) As String
+        Using intermedio As New IntermedioEnvio
+            intermedio.ficheroCreadoTabla = AppDomain.CurrentDomain.BaseDirectory & "Temp\" & IO.Path.ChangeExtension(ruta.Substring(ruta.LastIndexOf("\") + 1), ".tmp")
+            intermedio.InversoMeldedor2(ruta)
+            Return intermedio.RutaFinal
+        End Using
+    End Function
 
 
     Private Function PrepararMeldedor(ByVal ruta As String) As String

@@ -167,8 +167,8 @@ Partial Public Class Avanzadas
         If posiciones.Length = 0 Or posiciones.Length = 1 And posiciones(0) = "" Then
             Throw New Exception("No ha seleccionado ninguna columna en la tabla secundaria.")
         End If
-        If FilaInicioTabla > 1 Then
-            xlHoja.Rows("1:" & CStr(FilaInicioTabla - 1)).Delete()
+        If filaInicioLog > 1 Then
+            xlHoja.Rows("1:" & CStr(filaInicioLog - 1)).Delete()
         End If
 
         Dim c As String
@@ -289,6 +289,38 @@ Partial Public Class Avanzadas
         End If
 
         Return fila
+    End Function
+
+    ''' <summary>
+    ''' The first data row of the sheet, looked for in its first ten rows: the first row with a
+    ''' figure in any of its columns is data. Above it, the row with the most cells of letters is
+    ''' the header, and the data must start right after it (with no header, on the first row with
+    ''' figures). Otherwise, or with no figures at all, the user gives the row (PedirFila).
+    ''' </summary>
+    Private Function DetectarCabeceras(ByVal Hoja As Object, ByVal totalColumnas As Integer) As Integer
+        Dim filaCabecera As Integer = 0
+        Dim maxLetras As Integer = 0
+        For fila As Integer = 1 To 10
+            Dim letras As Integer = 0
+            Dim cifras As Boolean = False
+            For columna As Integer = 1 To totalColumnas
+                Dim v As String = Hoja.Cells(fila, columna).Value
+                If v Like "*#*" Then
+                    cifras = True
+                ElseIf v Like "*[A-Za-z]*" Then
+                    letras += 1
+                End If
+            Next
+            If cifras Then
+                If filaCabecera = 0 Or filaCabecera = fila - 1 Then Return fila
+                Exit For
+            End If
+            If letras > maxLetras Then maxLetras = letras : filaCabecera = fila
+        Next
+        Using pedir As New PedirFila
+            pedir.ShowDialog()
+            Return pedir.getValorFila()
+        End Using
     End Function
 
 End Class

@@ -605,6 +605,7 @@ Public Class FormEnvioExcel
     Public Sub New(ByVal _rutaOrigen As String)
 
         RutaOrigen = _rutaOrigen
+        varios.RutaXls = _rutaOrigen
 
         ' Necesario para el Diseñador de Windows Forms
         InitializeComponent()

@@ -8,7 +8,13 @@ Imports System.Management
 Partial Public Class IntermedioEnvio
     Inherits System.Windows.Forms.Form
 
-    Private Sub InversoMeldedor2(ByVal ruta As String)
+    Dim oExcel, oBook, Hoja As Object
+    ''' <summary>
+    ''' Where InversoMeldedor2 writes the text table (its caller sets it), and the table it leaves there.
+    ''' </summary>
+    Friend ficheroCreadoTabla, RutaFinal As String
+
+    Friend Sub InversoMeldedor2(ByVal ruta As String)
         oExcel = CreateObject("Excel.Application")
         oBook = oExcel.Workbooks.Open(ruta)
         Hoja = oBook.Worksheets(1)
@@ -42,7 +48,7 @@ Partial Public Class IntermedioEnvio
             arch = arch & MeldedorColorCrotal(Hoja.Cells(I, 6).value) & ";"
             arch = arch & Hoja.Cells(I, 8).value & ";"
             arch = arch & Hoja.Cells(I, 9).value & ";"
-            arch = arch & ConvierteColorMeldedor(Hoja.Cells(I, 11).value) & ";"
+            arch = arch & Avanzadas.ConvierteColorMeldedor(Hoja.Cells(I, 11).value) & ";"
             arch = arch & Hoja.Cells(I, 12).value & ";"
             arch = arch & Hoja.Cells(I, 13).value & ";"
             arch = arch & Hoja.Cells(I, 7).value & ";"
@@ -169,5 +175,24 @@ Partial Public Class IntermedioEnvio
         RutaFinal = ficheroCreadoTabla
 
     End Sub
+
+    ''' <summary>
+    ''' The reverse of the Meldedor converters' colorCrotal: a tag colour as the sheet writes it
+    ''' goes back to the reader's short name, e.g. "Azul/Amarillo" gives "Azul/Am". Others are
+    ''' returned unchanged.
+    ''' </summary>
+    Private Function MeldedorColorCrotal(ByVal miColor As String) As String
+        Select Case UCase(miColor)
+            Case "Azul/Amarillo".ToUpper : Return "Azul/Am"
+            Case "Amarillo/Azul".ToUpper : Return "Amarill/Az"
+            Case "Blanco x 2".ToUpper : Return "Blancox2"
+            Case "Verde x 2".ToUpper : Return "Verdex2"
+            Case "Rojo/Amarillo".ToUpper : Return "Rojo/Ama"
+            Case "Butano/Amarillo".ToUpper : Return "Butano/Am"
+            Case "Blanco/Butano".ToUpper : Return "Blanc/But"
+            Case "Verde/Rojo".ToUpper : Return "Verd/Roj"
+            Case Else : Return miColor
+        End Select
+    End Function
 
 End Class

@@ -10,7 +10,7 @@ Namespace LybraVb
         Public Function INIRead(ByVal fichero As String, ByVal seccion As String, ByVal clave As String, ByVal porDefecto As String) As String
             If Not File.Exists(fichero) Then Return porDefecto
             Dim actual As String = Nothing
-            For Each linea As String In File.ReadAllLines(fichero, System.Text.Encoding.Default)
+            For Each linea As String In File.ReadAllLines(fichero, System.Text.Encoding.UTF8)
                 Dim l As String = linea.Trim()
                 If l.StartsWith("[") AndAlso l.EndsWith("]") Then
                     actual = l.Substring(1, l.Length - 2).Trim()
@@ -27,7 +27,7 @@ Namespace LybraVb
         ' Sets key in section of an INI file, creating the file, section or key as needed.
         Public Sub INIWrite(ByVal fichero As String, ByVal seccion As String, ByVal clave As String, ByVal valor As String)
             Dim lineas As New List(Of String)
-            If File.Exists(fichero) Then lineas.AddRange(File.ReadAllLines(fichero, System.Text.Encoding.Default))
+            If File.Exists(fichero) Then lineas.AddRange(File.ReadAllLines(fichero, System.Text.Encoding.UTF8))
             Dim actual As String = Nothing
             Dim finSeccion As Integer = -1
             For i As Integer = 0 To lineas.Count - 1
@@ -39,7 +39,7 @@ Namespace LybraVb
                     Dim igual As Integer = l.IndexOf("="c)
                     If igual > 0 AndAlso String.Equals(l.Substring(0, igual).Trim(), clave, StringComparison.OrdinalIgnoreCase) Then
                         lineas(i) = clave & "=" & valor
-                        File.WriteAllLines(fichero, lineas, System.Text.Encoding.Default)
+                        File.WriteAllLines(fichero, lineas)
                         Return
                     End If
                     If l <> "" Then finSeccion = i + 1
@@ -50,7 +50,7 @@ Namespace LybraVb
                 finSeccion = lineas.Count
             End If
             lineas.Insert(finSeccion, clave & "=" & valor)
-            File.WriteAllLines(fichero, lineas, System.Text.Encoding.Default)
+            File.WriteAllLines(fichero, lineas)
         End Sub
 
     End Module
