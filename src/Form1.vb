@@ -19,7 +19,7 @@ Partial Public Class Form1
         Dim primeralinea As String
         Dim ebuscar As New reg_ex
         Dim ficheroconversor As String
-        ficheroconversor = iniaccess.INIRead(System.AppDomain.CurrentDomain.BaseDirectory() & "settings.ini", "General", "destino", "Unknown")
+        ficheroconversor = iniaccess.INIRead(System.AppDomain.CurrentDomain.BaseDirectory() & "settings.ini", "General", "destino", My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\Unitransfer")
         ' Precondition: at least one item is selected in LDatos, since SelectedItems(0) on an
         ' empty selection throws. The file path is the destino folder plus "\" plus the item text.
         ' The same path is rebuilt wherever a companion log is needed.

@@ -106,7 +106,9 @@ Public Class CorreccionesTests
         Assert.StartsWith("Error en la causa de la baja", c.label1.Text)
         Corregir(c, "Baja parto")
         Assert.Equal("Bajaparto", Campos(destino, "garsanor.txt")(18))
-        Exito(c)
+        ' The second run gets past the check and writes its files (opening them needs a desktop).
+        Assert.DoesNotContain("causa", c.label1.Text)
+        Assert.NotEmpty(Directory.GetFiles(destino, "*.txt", SearchOption.AllDirectories).Where(Function(x) Not x.EndsWith("garsanor.txt")))
     End Sub
 
     <Fact>
