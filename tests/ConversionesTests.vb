@@ -5,8 +5,6 @@ Imports System.Drawing
 Public Class ConversionesTests
 
     ' Writes the data file into a new destino and runs the label from the window that opens for it.
-    ' A converter that opens its output (Process.Start) finds no desktop here and throws
-    ' (Win32Exception) once the output is written.
     Private Shared Function Correr(ByVal fichero As String, ByVal lineas As String(), ByVal etiqueta As String, Optional ByRef destino As String = Nothing) As universal.conversiones
         destino = NuevaCarpeta()
         File.WriteAllLines(Path.Combine(destino, fichero), lineas, System.Text.Encoding.Default)
@@ -17,10 +15,7 @@ Public Class ConversionesTests
     End Function
 
     Private Shared Sub Correr(ByVal c As universal.conversiones, ByVal etiqueta As String)
-        Try
-            Ejecutar(c, etiqueta)
-        Catch ex As Reflection.TargetInvocationException When TypeOf ex.InnerException Is ComponentModel.Win32Exception
-        End Try
+        Ejecutar(c, etiqueta)
     End Sub
 
     ' First line of a data table beside the program: its fields.
@@ -258,10 +253,7 @@ Public Class ConversionesTests
         Assert.Equal("Error en código de MARCA OFICIAL. (Línea: 1)", c.label1.Text)
         Assert.Contains(c.GradientPanelXP1.Controls.Cast(Of Control)(), Function(x) x.Text = "Introduzca una marca oficial válida.")
         c.GradientPanelXP1.Controls.OfType(Of TextBox)().First(Function(x) x IsNot c.txtNombre).Text = "ABCDEF"
-        Try
-            Pulsar(c.GradientPanelXP1.Controls.Cast(Of Control)().First(Function(x) x.Text = "Aceptar"))
-        Catch ex As Reflection.TargetInvocationException When TypeOf ex.InnerException Is ComponentModel.Win32Exception
-        End Try
+        Pulsar(c.GradientPanelXP1.Controls.Cast(Of Control)().First(Function(x) x.Text = "Aceptar"))
         Assert.Equal("724000012345678;01/02/2020;ABCDEF;OVINO;HEMBRA;7;1;", File.ReadAllLines(Path.Combine(destino, "cal.txt"))(0))
         Assert.Equal("ABCDEF|01022020|8|0007|ES000012345678|H|OVINO|ES000012345678", File.ReadAllLines(Directory.GetFiles(Path.Combine(destino, "Saneamiento")).Single())(1))
     End Sub

@@ -5,16 +5,6 @@ Public Class ConversoresNuevos1Tests
 
     Private Const Chip As String = "12345678724012345678901"
 
-    ' Runs the label; a converter that opens its output with Process.Start finds no desktop here
-    ' (Win32Exception): its output is written all the same.
-    Private Function ConvertirSinEscritorio(ByVal fichero As String, ByVal lineas As String(), ByVal etiqueta As String, ByRef destino As String) As universal.conversiones
-        Try
-            Return Convertir(fichero, lineas, etiqueta, destino)
-        Catch ex As Reflection.TargetInvocationException When TypeOf ex.InnerException Is ComponentModel.Win32Exception
-            Return Nothing
-        End Try
-    End Function
-
     ' The text of the prompt the correction screen puts on the window's panel.
     Private Function Pantalla(ByVal c As universal.conversiones) As String
         Return String.Join("|", c.GradientPanelXP1.Controls.OfType(Of Label)().Select(Function(l) l.Text))
@@ -23,7 +13,7 @@ Public Class ConversoresNuevos1Tests
     <Fact>
     Public Sub CastillaYLeonEscribeElXml()
         Dim destino As String = Nothing
-        ConvertirSinEscritorio("cyl.txt", {"O;" & Chip & ";0001;H;2019;123456789012;01/02/2020;cr;12345678Z;1;"}, "Identificación Castilla y León", destino)
+        Convertir("cyl.txt", {"O;" & Chip & ";0001;H;2019;123456789012;01/02/2020;cr;12345678Z;1;"}, "Identificación Castilla y León", destino)
         Dim xml As String = File.ReadAllText(Path.Combine(destino, "Castilla y Leon", "cyl.xml"))
         For Each dato As String In {"<Especie>O</Especie>", "<Crotal>ES012345678901</Crotal>", "<Raza>0001</Raza>", "<Sexo>H</Sexo>", "<Nacimiento>2019</Nacimiento>",
                                     "<Explotacion>ES123456789012</Explotacion>", "<FechaIdentificacion>01/02/2020</FechaIdentificacion>", "<TipoIdentificacion>Cr</TipoIdentificacion>", "<NIF>12345678Z</NIF>"}
@@ -34,7 +24,7 @@ Public Class ConversoresNuevos1Tests
     <Fact>
     Public Sub CastillaYLeonCebaderoLlevaLaProcedencia()
         Dim destino As String = Nothing
-        ConvertirSinEscritorio("ceb.txt", {"C;" & Chip & ";21;M;01/03/2019;123456789012;210987654321;01/02/2020;Subc;B12345674;0;"}, "Cebadero CYL ", destino)
+        Convertir("ceb.txt", {"C;" & Chip & ";21;M;01/03/2019;123456789012;210987654321;01/02/2020;Subc;B12345674;0;"}, "Cebadero CYL ", destino)
         Dim xml As String = File.ReadAllText(Path.Combine(destino, "Castilla y Leon", "Cebadero", "ceb.xml"))
         Assert.Contains("<ExplotacionProcedencia>ES210987654321</ExplotacionProcedencia>", xml)
         Assert.Contains("<NIF>B12345674</NIF>", xml)
@@ -53,7 +43,7 @@ Public Class ConversoresNuevos1Tests
     <Fact>
     Public Sub ScrapieCLMEscribeUnaLineaPorAnimal()
         Dim destino As String = Nothing
-        ConvertirSinEscritorio("scrapie.txt", {Chip & ";OVI;0001;Cr;2019;H;24;123456789012;01/02/2020;123;"}, "SCRAPIE CLM", destino)
+        Convertir("scrapie.txt", {Chip & ";OVI;0001;Cr;2019;H;24;123456789012;01/02/2020;123;"}, "SCRAPIE CLM", destino)
         Dim salida() As String = File.ReadAllLines(Directory.GetFiles(Path.Combine(destino, "Scrapie CLM")).Single())
         Assert.Equal("ES012345678901;" & Chip & ";OVI;0001;Cr;2019;H;24;ES123456789012;01/02/2020;123", salida(1))
     End Sub
@@ -61,7 +51,7 @@ Public Class ConversoresNuevos1Tests
     <Fact>
     Public Sub RecensoMurciaPasaElAnoACuatroCifras()
         Dim destino As String = Nothing
-        ConvertirSinEscritorio("murcia.txt", {Chip & ";05/03/21;10:30;"}, "Recenso Murcia", destino)
+        Convertir("murcia.txt", {Chip & ";05/03/21;10:30;"}, "Recenso Murcia", destino)
         Dim salida() As String = File.ReadAllLines(Directory.GetFiles(Path.Combine(destino, "Murcia")).Single())
         Assert.Equal("ES012345678901;" & Chip & ";05/03/2021;10:30", salida(1))
     End Sub
@@ -76,7 +66,7 @@ Public Class ConversoresNuevos1Tests
                 f.dtpLectura.Value = New Date(2024, 3, 4)
                 Dialogos.Pulsar(f.cmdAceptar)
             End Sub)
-        ConvertirSinEscritorio("tb.txt", {Chip & ";ES012345678901;1;01/01/2019;01/02/2020;H;10;12;11;15;N;24;ES123456789012;7;X;1;"}, "Tuberculosis (C. Valenciana)", destino)
+        Convertir("tb.txt", {Chip & ";ES012345678901;1;01/01/2019;01/02/2020;H;10;12;11;15;N;24;ES123456789012;7;X;1;"}, "Tuberculosis (C. Valenciana)", destino)
         Dim salida() As String = File.ReadAllLines(Directory.GetFiles(Path.Combine(destino, "RIIAOC")).Single())
         Assert.Equal("ES123456789012;" & Chip & ";ES012345678901;1;01/01/2019;01/02/2020;H;10;12;11;15;N;24;7;X;1;Dr. Pérez;01/03/2024;04/03/2024", salida(1))
     End Sub
@@ -85,7 +75,7 @@ Public Class ConversoresNuevos1Tests
         Dim idioma As String = universal.varios.idioma
         universal.varios.idioma = "it-IT"
         Try
-            Return ConvertirSinEscritorio("italia.txt", {Chip & ";S1234;F;SARDA;OVI;24;" & granja & ";01/02/2020;1;TEAM1;10:30:00;RDR1;5;"}, "Italia (Prionics)", destino)
+            Return Convertir("italia.txt", {Chip & ";S1234;F;SARDA;OVI;24;" & granja & ";01/02/2020;1;TEAM1;10:30:00;RDR1;5;"}, "Italia (Prionics)", destino)
         Finally
             universal.varios.idioma = idioma
         End Try

@@ -5,16 +5,6 @@ Public Class ConversoresNuevos2Tests
     Private Const Chip1 As String = "12345678901234567890123"
     Private Const Chip2 As String = "12345678901234567890124"
 
-    ' Runs the label; a converter that opens its output with Process.Start finds no desktop here
-    ' (Win32Exception): its output is written all the same.
-    Private Function ConvertirSinEscritorio(ByVal fichero As String, ByVal lineas As String(), ByVal etiqueta As String, ByRef destino As String) As universal.conversiones
-        Try
-            Return Convertir(fichero, lineas, etiqueta, destino)
-        Catch ex As Reflection.TargetInvocationException When TypeOf ex.InnerException Is ComponentModel.Win32Exception
-            Return Nothing
-        End Try
-    End Function
-
     ' SIGCA-CLM farm tasks: 18 fields (19 with the alarm digit after the microchip).
     Private Function LineasTareas(ByVal alarma As Boolean) As String()
         Dim l1() As String = {Chip1, "ES001", "01/03/2024", "2", "000101", "M", "000102", "H", "", "", "15/10/2023", "000777", "", "", "", "", "20/05/2024", "LOTE1"}
@@ -75,7 +65,7 @@ Public Class ConversoresNuevos2Tests
     <Fact>
     Public Sub AlnozaSangreEscribeLosAnimalesConTubo()
         Dim destino As String = Nothing
-        ConvertirSinEscritorio("alnoza.txt", lineasAlnoza, "ALNOZA - Sangre", destino)
+        Convertir("alnoza.txt", lineasAlnoza, "ALNOZA - Sangre", destino)
         Dim fichero As String = Directory.GetFiles(Path.Combine(destino, "ALNOZA"), "Sangre_*.txt").Single
         Assert.Equal({"IDENTIFICACION|MARCA OFICIAL|NUM TUBO|FECHA", "724098765432101|ABC123|0012|01/02/2024"}, File.ReadAllLines(fichero))
     End Sub
@@ -123,7 +113,7 @@ Public Class ConversoresNuevos2Tests
     <Fact>
     Public Sub OrdenoGalnetiaEscribeTambienLasLineasSinOrdeno()
         Dim destino As String = Nothing
-        ConvertirSinEscritorio("galnetia.txt", {Chip1 & ";L1;01/03/2024;07:30:00;4500;12;", Chip2 & ";L1;;;;;"}, "Ordeño GALNETIA", destino)
+        Convertir("galnetia.txt", {Chip1 & ";L1;01/03/2024;07:30:00;4500;12;", Chip2 & ";L1;;;;;"}, "Ordeño GALNETIA", destino)
         Assert.Equal({"[|A|A2345678901234567890123|20240301|073000|L1|4,50|12|.|.|.|.|.|.|.|]",
                       "[|A|A2345678901234567890124|||L1|0,00|000|.|.|.|.|.|.|.|]"},
                      File.ReadAllLines(Path.Combine(destino, "Ordeño", "galnetia_OrdeñoCompleto.txt")))
