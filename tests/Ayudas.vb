@@ -19,4 +19,9 @@ Public Module Ayudas
         File.WriteAllText(Path.Combine(Carpeta, "settings.ini"), "[General]" & vbCrLf & "destino=" & destino & vbCrLf)
     End Sub
 
+    ' First line of a data table beside the program: its fields.
+    Public Function Tabla(ByVal nombre As String) As String()
+        Return File.ReadAllLines(Path.Combine(Carpeta, "data", nombre), System.Text.Encoding.Default).First(Function(l) l.Trim <> "").Split(";"c)
+    End Function
+
 End Module

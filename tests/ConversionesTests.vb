@@ -4,25 +4,6 @@ Imports System.Drawing
 
 Public Class ConversionesTests
 
-    ' Writes the data file into a new destino and runs the label from the window that opens for it.
-    Private Shared Function Correr(ByVal fichero As String, ByVal lineas As String(), ByVal etiqueta As String, Optional ByRef destino As String = Nothing) As universal.conversiones
-        destino = NuevaCarpeta()
-        File.WriteAllLines(Path.Combine(destino, fichero), lineas, System.Text.Encoding.Default)
-        Dim c = AbrirConversiones(AbrirPrincipal(destino), fichero)
-        Assert.NotNull(c)
-        Correr(c, etiqueta)
-        Return c
-    End Function
-
-    Private Shared Sub Correr(ByVal c As universal.conversiones, ByVal etiqueta As String)
-        Ejecutar(c, etiqueta)
-    End Sub
-
-    ' First line of a data table beside the program: its fields.
-    Private Shared Function Tabla(ByVal nombre As String) As String()
-        Return File.ReadAllLines(Path.Combine(Carpeta, "data", nombre), System.Text.Encoding.Default).First(Function(l) l.Trim <> "").Split(";"c)
-    End Function
-
     ' A line in the Cárnicas Aries layout (11 fields).
     Private Shared Function LineaAries(ByVal explotacion As String, ByVal raza As String) As String
         Return "10000000724000012345678;1234;02/03/2020;5;" & explotacion & ";02;" & raza & ";ABC;2019;01/01/2019;H;"
@@ -31,7 +12,7 @@ Public Class ConversionesTests
     <Fact>
     Public Sub ExcelGuardaElFicheroComoLibro()
         Dim destino As String = Nothing
-        Correr("excel.txt", {LineaAries("123456789012", "X"), "1;2,5;tres;"}, "Excel", destino)
+        Convertir("excel.txt", {LineaAries("123456789012", "X"), "1;2,5;tres;"}, "Excel", destino)
         Dim libro As New NPOI.HSSF.UserModel.HSSFWorkbook(File.OpenRead(Path.Combine(destino, "excel.xls")))
         Dim hoja = libro.GetSheetAt(0)
         Assert.Equal("10000000724000012345678", hoja.GetRow(0).GetCell(0).ToString.TrimStart("'"c))
@@ -40,7 +21,7 @@ Public Class ConversionesTests
 
     <Fact>
     Public Sub WordEscribeLosCamposSeparadosPorTabuladores()
-        Dim c = Correr("word.txt", {LineaAries("123456789012", "X")}, "Word")
+        Dim c = Convertir("word.txt", {LineaAries("123456789012", "X")}, "Word")
         Assert.Equal(Color.Blue, c.label1.ForeColor)
         Dim ventana As Form = Application.OpenForms.Cast(Of Form)().Last(Function(f) f.GetType.Name = "VentanaDocumento")
         Assert.Contains("1234" & vbTab & "02/03/2020" & vbTab & "5", ventana.Controls(0).Text)
@@ -50,14 +31,14 @@ Public Class ConversionesTests
     Public Sub AriesEscribeUnRegistroPorAnimal()
         Dim raza = Tabla("rzaries.und")
         Dim destino As String = Nothing
-        Dim c = Correr("aries.txt", {LineaAries("123456789012", raza(0))}, "Aries", destino)
+        Dim c = Convertir("aries.txt", {LineaAries("123456789012", raza(0))}, "Aries", destino)
         Assert.Equal({"[|A0000000724000012345678|ES000012345678|02032020|005|ES123456789012|02|" & raza(1) & "|OV#ABC2019|0119|02|]"},
                      File.ReadAllLines(Path.Combine(destino, "Aries", "aries_Aries.txt")))
     End Sub
 
     <Fact>
     Public Sub AriesConExplotacionMalaAbreSuCorreccion()
-        Dim c = Correr("aries.txt", {LineaAries("12345678901", "X")}, "Aries")
+        Dim c = Convertir("aries.txt", {LineaAries("12345678901", "X")}, "Aries")
         Assert.Equal(Color.Red, c.label1.ForeColor)
         Assert.Contains("explotación", c.label1.Text)
         Assert.Contains(c.GradientPanelXP1.Controls.Cast(Of Control)(), Function(x) x.Text = "Aceptar")
@@ -68,7 +49,7 @@ Public Class ConversionesTests
         Dim raza = Tabla("rzarand.und")
         Dim destino As String = Nothing
         Dim linea As String = "10000000724000012345678;ES0000012345678;02/03/2020;USR;123456789012;0;" & raza(0) & ";;;01/01/2019;H;AB;2019;"
-        Dim c = Correr("and.txt", {linea, linea.Replace(";0;", ";1;")}, "Aries    ", destino)
+        Dim c = Convertir("and.txt", {linea, linea.Replace(";0;", ";1;")}, "Aries    ", destino)
         Assert.Equal({"[|A0000000724000012345678|ES0000012345678|02032020|158|ES123456789012|02|" & raza(1) & "|AB2019|0119|02]"},
                      File.ReadAllLines(Path.Combine(destino, "Aries", "and_Aries.txt")))
     End Sub
@@ -81,11 +62,11 @@ Public Class ConversionesTests
         File.WriteAllLines(Path.Combine(destino, "rioja log.txt"), {"724000099999999;1234567890;05/03/2020;"})
         Dim c = AbrirConversiones(AbrirPrincipal(destino), "rioja.txt")
         Dim salida As String = Path.Combine(destino, "La Rioja", Now.ToString("dd-MM-yyyy"))
-        Correr(c, "La Rioja (Altas)")
+        Ejecutar(c, "La Rioja (Altas)")
         Assert.Equal({"[W99]", "[724000012345678|ES261234567890|03|02032020|01012019|02|" & raza(0) & "]", "[W20]"}, File.ReadAllLines(salida & " Altas.txt"))
-        Correr(c, "La Rioja (Censo)")
+        Ejecutar(c, "La Rioja (Censo)")
         Assert.Equal({"[W99]", "[724000099999999|05032020|ES261234567890]", "[W20]"}, File.ReadAllLines(salida & " Censo.txt"))
-        Correr(c, "La Rioja (Censo + Altas)")
+        Ejecutar(c, "La Rioja (Censo + Altas)")
         Assert.Equal({"[W99]", "[724000099999999|05032020|ES261234567890]", "[724000012345678|02032020|ES261234567890]", "[W20]"},
                      File.ReadAllLines(salida & " Censo(1).txt"))
     End Sub
@@ -93,11 +74,11 @@ Public Class ConversionesTests
     <Fact>
     Public Sub LaRiojaCensoDesdeElLogElegido()
         Dim destino As String = Nothing
-        Dim c = Correr("censo.txt", {"724000012345678;1234567890;02/03/2020;", "724000012345679;123;02/03/2020;"}, "La Rioja (Censo) ", destino)
+        Dim c = Convertir("censo.txt", {"724000012345678;1234567890;02/03/2020;", "724000012345679;123;02/03/2020;"}, "La Rioja (Censo) ", destino)
         Assert.Equal(Color.Red, c.label1.ForeColor)
         Assert.Equal("Error de explotación.", c.label1.Text)
         File.WriteAllLines(Path.Combine(destino, "censo.txt"), {"724000012345678;1234567890;02/03/2020;"})
-        Correr(c, "La Rioja (Censo) ")
+        Ejecutar(c, "La Rioja (Censo) ")
         Assert.Equal({"[W99]", "[724000012345678|02032020|ES261234567890]", "[W20]"},
                      File.ReadAllLines(Path.Combine(destino, "La Rioja", Now.ToString("dd-MM-yyyy") & " Censo.txt")))
     End Sub
@@ -105,7 +86,7 @@ Public Class ConversionesTests
     <Fact>
     Public Sub CitaIviaAnnadeElChipHexadecimal()
         Dim destino As String = Nothing
-        Dim c = Correr("cita.txt", {"A1;02/03/2020;10:11:12;5;724000012345678;;"}, "CITA IVIA", destino)
+        Dim c = Convertir("cita.txt", {"A1;02/03/2020;10:11:12;5;724000012345678;;"}, "CITA IVIA", destino)
         Dim linea As String = File.ReadAllLines(Path.Combine(destino, "CITA IVIA", Now.ToString("yyyy-MM-dd") & ".txt"))(0)
         Assert.Matches("^A1;02/03/2020;10:11:12;5;10040000724000012345678;[0-9A-F]{16};;;$", linea)
     End Sub
@@ -114,7 +95,7 @@ Public Class ConversionesTests
     Public Sub QuesosPajareteEscribeElFicheroDelOrdeno()
         If File.Exists("C:\Alpro\setisoin.txt") Then File.Delete("C:\Alpro\setisoin.txt")
         Dim linea As String = "1234;AB123;H;01/02/2020;HEMBRA;02/03/2020;PRENADA;;;;;;;;;;;;;;;;;"
-        Dim c = Correr("quesos.txt", {linea}, "Quesos Pajarete")
+        Dim c = Convertir("quesos.txt", {linea}, "Quesos Pajarete")
         Dim salida = File.ReadAllLines("C:\Alpro\setisoin.txt")
         Assert.Equal(3, salida.Length)
         Assert.StartsWith("VN000000           1234", salida(1))
@@ -125,14 +106,14 @@ Public Class ConversionesTests
     <Fact>
     Public Sub RecensoClmAgrupaPorExplotacion()
         Dim destino As String = Nothing
-        Dim c = Correr("clm log.txt", {"724000012345678;1;12;1;AB;ABC;H;123456789012;O;;;;01/02/2020;10:00:00;;;;02/03/2020;"}, "Recenso", destino)
+        Dim c = Convertir("clm log.txt", {"724000012345678;1;12;1;AB;ABC;H;123456789012;O;;;;01/02/2020;10:00:00;;;;02/03/2020;"}, "Recenso", destino)
         Assert.Equal({"[1|A0040000724000012345678|ES123456789012|02032020]"},
                      File.ReadAllLines(Path.Combine(destino, "Recenso CLM", "ES123456789012.txt")))
     End Sub
 
     <Fact>
     Public Sub RecensoClmConExplotacionMalaAbreSuCorreccion()
-        Dim c = Correr("clm log.txt", {"724000012345678;1;12;1;AB;ABC;H;123456789012;O;;;;01/02/2020;10:00:00;;;;02/03/2020;".Replace(";123456789012;", ";1234567890;")}, "Recenso")
+        Dim c = Convertir("clm log.txt", {"724000012345678;1;12;1;AB;ABC;H;123456789012;O;;;;01/02/2020;10:00:00;;;;02/03/2020;".Replace(";123456789012;", ";1234567890;")}, "Recenso")
         Assert.Equal(Color.Red, c.label1.ForeColor)
         Assert.Equal("Explotación no válida", c.label1.Text)
         Assert.Contains(c.GradientPanelXP1.Controls.Cast(Of Control)(), Function(x) x.Text = "Aceptar")
@@ -164,7 +145,7 @@ Public Class ConversionesTests
         For Each caso In {({"123456789012345;CROTAL;NOMBRE;01/02/20;X;02/03/20;A;03/04/20;B;04/05/20;"}, "Galberex"),
                           ({"123456789012345;C;N;01/02/20;;;;;;;;;;;;;;;"}, "Galberex2")}
             Dim destino As String = Nothing
-            Dim c = Correr("gal.txt", caso.Item1, caso.Item2, destino)
+            Dim c = Convertir("gal.txt", caso.Item1, caso.Item2, destino)
             Assert.Equal(Color.Blue, c.label1.ForeColor)
             Dim libro As New NPOI.HSSF.UserModel.HSSFWorkbook(File.OpenRead(Path.Combine(destino, "Gallebex", Now.ToString("dd-MM-yyyy") & ".xls")))
             Assert.Equal("123456789012345", libro.GetSheetAt(0).GetRow(2).GetCell(0).ToString)
@@ -180,7 +161,7 @@ Public Class ConversionesTests
 
     <Fact>
     Public Sub IsaganMuestraElLibroConSuCabecera()
-        Dim c = Correr("isagan.txt", {"724000012345678;2;M" & New String(";"c, 24)}, "ISAGAN")
+        Dim c = Convertir("isagan.txt", {"724000012345678;2;M" & New String(";"c, 24)}, "ISAGAN")
         Assert.Equal(Color.Blue, c.label1.ForeColor)
         Assert.Equal("EID", Rejilla().Rows(0).Cells(0).Value)
         Assert.Equal("724000012345678", Rejilla().Rows(1).Cells(0).Value)
@@ -189,7 +170,7 @@ Public Class ConversionesTests
 
     <Fact>
     Public Sub ElvizoSeparaUnLibroPorTarea()
-        Dim c = Correr("elvizo.txt", {"724000012345678;1;01/02/2020;02/03/2020;;;;;;;"}, "Elvizo")
+        Dim c = Convertir("elvizo.txt", {"724000012345678;1;01/02/2020;02/03/2020;;;;;;;"}, "Elvizo")
         Assert.Equal(Color.Blue, c.label1.ForeColor)
         Assert.Equal("Proceso finalizado." & vbCrLf & "Líneas procesadas: 1" & vbCrLf & "Total tareas: 2", c.label1.Text)
         Assert.Equal("02/03/2020", Rejilla().Rows(1).Cells(2).Value)
@@ -210,11 +191,11 @@ Public Class ConversionesTests
     <Fact>
     Public Sub SaneamientoYPerdidasClmPorExplotacion()
         Dim destino As String = Nothing
-        Dim c = Correr("san log.txt", {"724000012345678;1;12;1;AB;ABC;H;123456789012;O;;;;01/02/2020;10:00:00;;;;02/03/2020;"}, "Saneamiento", destino)
+        Dim c = Convertir("san log.txt", {"724000012345678;1;12;1;AB;ABC;H;123456789012;O;;;;01/02/2020;10:00:00;;;;02/03/2020;"}, "Saneamiento", destino)
         Dim listado = Textos(Path.Combine(destino, "Saneamiento CLM", "O_ES123456789012.xls"))
         Assert.Contains("ES123456789012", listado)
         Assert.Contains("ES000012345678", listado)
-        Correr(c, "Informe pérdidas")
+        Ejecutar(c, "Informe pérdidas")
         Dim perdidas = Textos(Path.Combine(destino, "Pérdidas CLM", "ES123456789012 " & Now.ToString("dd-MM-yyyy") & ".xls"))
         Assert.Contains("724000012345678", perdidas)
         Assert.Contains("ABC", perdidas)
@@ -232,7 +213,7 @@ Public Class ConversionesTests
     Public Sub ClmRecensoDelLogPorExplotacion()
         Dim destino As String = Nothing
         Dim c = AbrirClm("724000012345678;XX;;;;123456789012;O;;;;;;;;;2019;", destino)
-        Correr(c, "CLM Recenso ")
+        Ejecutar(c, "CLM Recenso ")
         Assert.Equal({"[1|A0040000724000012345678|ES123456789012|2019]"}, File.ReadAllLines(Path.Combine(destino, "Recenso CLM", "ES123456789012.txt")))
     End Sub
 
@@ -240,7 +221,7 @@ Public Class ConversionesTests
     Public Sub ClmSaneamientoConExplotacionMalaAbreSuCorreccion()
         Dim destino As String = Nothing
         Dim c = AbrirClm("724000012345678;XX;;;;1234567890;O;;;;;;;;;2019;", destino)
-        Correr(c, "CLM Saneamiento ")
+        Ejecutar(c, "CLM Saneamiento ")
         Assert.Equal(Color.Red, c.label1.ForeColor)
         Assert.Equal("Explotación no válida", c.label1.Text)
         Assert.Contains(c.GradientPanelXP1.Controls.Cast(Of Control)(), Function(x) x.Text = "Aceptar")
@@ -249,7 +230,7 @@ Public Class ConversionesTests
     <Fact>
     Public Sub CalPrivarelCorrigeLaMarcaOficialYReconvierte()
         Dim destino As String = Nothing
-        Dim c = Correr("cal.txt", {"724000012345678;01/02/2020;ABC;OVINO;HEMBRA;7;1;"}, "Saneamiento Cal Privarel", destino)
+        Dim c = Convertir("cal.txt", {"724000012345678;01/02/2020;ABC;OVINO;HEMBRA;7;1;"}, "Saneamiento Cal Privarel", destino)
         Assert.Equal("Error en código de MARCA OFICIAL. (Línea: 1)", c.label1.Text)
         Assert.Contains(c.GradientPanelXP1.Controls.Cast(Of Control)(), Function(x) x.Text = "Introduzca una marca oficial válida.")
         c.GradientPanelXP1.Controls.OfType(Of TextBox)().First(Function(x) x IsNot c.txtNombre).Text = "ABCDEF"

@@ -5,11 +5,6 @@ Imports System.Drawing
 
 Public Class CorreccionesTests
 
-    ' First line of a data table beside the program: its fields.
-    Private Shared Function Tabla(ByVal nombre As String) As String()
-        Return File.ReadAllLines(Path.Combine(Carpeta, "data", nombre), System.Text.Encoding.Default).First(Function(l) l.Trim <> "").Split(";"c)
-    End Function
-
     ' Adds linea to a file beside the program when the file lacks it.
     Private Shared Sub Asegurar(ByVal relativo As String, ByVal linea As String)
         Dim ruta As String = Path.Combine(Carpeta, relativo)
