@@ -122,20 +122,16 @@ Partial Public Class conversiones
         Dim miRioja As LaRioja
         Dim bRes As Boolean
         Try
-            Select Case tipo
-                Case 0
-                    miRioja = New LaRioja(Me, origen, log)
-                    bRes = miRioja.generarAltas()
-                Case 1
-                    miRioja = New LaRioja(Me, origen, log)
-                    bRes = miRioja.generarCensos(False)
-                Case 2
-                    miRioja = New LaRioja(Me, origen, log)
-                    bRes = miRioja.generarCensos(True)
-                Case 3
-                    miRioja = New LaRioja(Me, "", origen)
-                    bRes = miRioja.generarCensos(False)
-            End Select
+            If tipo = 3 Then
+                miRioja = New LaRioja(Me, "", origen)
+            Else
+                miRioja = New LaRioja(Me, origen, log)
+            End If
+            If tipo = 0 Then
+                bRes = miRioja.generarAltas()
+            Else
+                bRes = miRioja.generarCensos(tipo = 2)
+            End If
             If bRes Then escribe_mensaje(miRioja.toString, Color.Blue)
         Catch ex As Exception
             miErrorLaRioja = miRioja.getError
@@ -184,6 +180,11 @@ Partial Public Class conversiones
 #End Region
 
 #Region "CLM"
+    ' The selected file, or with esLog the " log.txt" file beside it.
+    Private Function OrigenCLM(ByVal esLog As Boolean) As String
+        Return If(esLog, origen.Replace(".txt", " log.txt"), origen)
+    End Function
+
     ''' <summary>
     ''' esLog reads the " log.txt" file beside the selected one. An invalid holding opens its
     ''' correction; other errors are only shown.
@@ -191,7 +192,7 @@ Partial Public Class conversiones
     Private Sub SaneamientoCLM(Optional ByVal esLog As Boolean = False)
         Dim miCLM As New CLM_Saneamiento(Me)
         Try
-            escribe_mensaje(miCLM.generar(If(esLog, origen.Replace(".txt", " log.txt"), origen), ClmConBusquedas), Color.Blue)
+            escribe_mensaje(miCLM.generar(OrigenCLM(esLog), ClmConBusquedas), Color.Blue)
         Catch ex As Exception
             ErrorCLMS(ex.Message, esLog)
         End Try
@@ -204,7 +205,7 @@ Partial Public Class conversiones
     Private Sub PerdidasCLM(Optional ByVal esLog As Boolean = False)
         Dim miCLM As New CLM_Saneamiento(Me)
         Try
-            escribe_mensaje(miCLM.InformePerdidas(If(esLog, origen.Replace(".txt", " log.txt"), origen)), Color.Blue)
+            escribe_mensaje(miCLM.InformePerdidas(OrigenCLM(esLog)), Color.Blue)
         Catch ex As Exception
             escribe_mensaje(ex.Message, Color.Red)
         End Try
@@ -217,7 +218,7 @@ Partial Public Class conversiones
     Private Sub RecensoCLM(ByVal esLog As Boolean, ByVal conSaneamiento As Boolean, ByVal conID As Boolean)
         Dim miCLM As New CLM_Saneamiento(Me)
         Try
-            escribe_mensaje(miCLM.Recenso(If(esLog, origen.Replace(".txt", " log.txt"), origen), ClmConBusquedas, conSaneamiento, conID), Color.Blue)
+            escribe_mensaje(miCLM.Recenso(OrigenCLM(esLog), ClmConBusquedas, conSaneamiento, conID), Color.Blue)
         Catch ex As Exception
             ErrorCLMS(ex.Message, esLog)
         End Try
@@ -238,7 +239,7 @@ Partial Public Class conversiones
     Private Sub SaneamientoCLM2(ByVal esLog As Boolean)
         Dim miCLM As New CLM_Saneamiento2(Me)
         Try
-            escribe_mensaje(miCLM.generar(If(esLog, origen.Replace(".txt", " log.txt"), origen)), Color.Blue)
+            escribe_mensaje(miCLM.generar(OrigenCLM(esLog)), Color.Blue)
         Catch ex As Exception
             ErrorCLMS2(miCLM, ex.Message)
         End Try
@@ -247,7 +248,7 @@ Partial Public Class conversiones
     Private Sub RecensoCLM2(ByVal esLog As Boolean, ByVal conSaneamiento As Boolean, ByVal conID As Boolean)
         Dim miCLM As New CLM_Saneamiento2(Me)
         Try
-            escribe_mensaje(miCLM.Recenso(If(esLog, origen.Replace(".txt", " log.txt"), origen), conSaneamiento, conID), Color.Blue)
+            escribe_mensaje(miCLM.Recenso(OrigenCLM(esLog), conSaneamiento, conID), Color.Blue)
         Catch ex As Exception
             ErrorCLMS2(miCLM, ex.Message)
         End Try
@@ -256,7 +257,7 @@ Partial Public Class conversiones
     Private Sub PerdidasCLM2(Optional ByVal esLog As Boolean = False)
         Dim miCLM As New CLM_Saneamiento2(Me)
         Try
-            escribe_mensaje(miCLM.InformePerdidas(If(esLog, origen.Replace(".txt", " log.txt"), origen)), Color.Blue)
+            escribe_mensaje(miCLM.InformePerdidas(OrigenCLM(esLog)), Color.Blue)
         Catch ex As Exception
             escribe_mensaje(ex.Message, Color.Red)
         End Try
