@@ -77,8 +77,7 @@ Public Class TareasGranja
             Next
         End If
 
-        padre.label1.ForeColor = Color.Blue
-        padre.label1.Text = "Proceso finalizado." & vbCrLf & "Líneas procesadas: " & numlin & vbCrLf & "Total tareas: " & total
+        padre.escribe_mensaje("Proceso finalizado." & vbCrLf & "Líneas procesadas: " & numlin & vbCrLf & "Total tareas: " & total, Color.Blue)
         ' Opens the file, or the folder holding one file per task.
         Process.Start(destino)
     End Sub
