@@ -31,6 +31,7 @@ Partial Public Class conversiones
         L_conversores.Items.Add("GARSANOR")
         L_conversores.Items.Add("GARSANOR (Bajas Corderos)")
         L_conversores.Items.Add("Dranolor")
+        L_conversores.Items.Add("Exportar a HiD Centurion")
     End Sub
 
     ''' <summary>

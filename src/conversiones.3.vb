@@ -556,7 +556,7 @@ Partial Public Class conversiones
 
                     SelberixTecnicosPartos()
 
-                Case "Dranolor"
+                Case "Dranolor", "Elbroc"
 
                     FiveStars()
 

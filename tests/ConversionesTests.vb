@@ -28,6 +28,14 @@ Public Class ConversionesTests
     End Sub
 
     <Fact>
+    Public Sub CenturionExportaLosRegistrosComoCsv()
+        Dim destino As String = Nothing
+        Dim c = Convertir("centurion.txt", {LineaAries("123456789012", "X"), "", "1;2;3"}, "Exportar a HiD Centurion", destino)
+        Assert.Equal(Color.Blue, c.label1.ForeColor)
+        Assert.Equal({LineaAries("123456789012", "X").TrimEnd(";"c), "1;2;3"}, File.ReadAllLines(Path.Combine(destino, "Centurion", "centurion.csv")))
+    End Sub
+
+    <Fact>
     Public Sub AriesEscribeUnRegistroPorAnimal()
         Dim raza = Tabla("rzaries.und")
         Dim destino As String = Nothing
