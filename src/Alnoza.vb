@@ -64,12 +64,7 @@ Public Class Alnoza
                 Return False
             End If
             If Not IO.Directory.Exists(destino) Then IO.Directory.CreateDirectory(destino)
-            ficheroSalida = destino & "\" & tarea & "_" & Now.ToString("yyyyMMdd_HHmm") & ".txt"
-            Dim contador As Integer = 0
-            While IO.File.Exists(ficheroSalida)
-                contador += 1
-                ficheroSalida = destino & "\" & tarea & "_" & Now.ToString("yyyyMMdd_HHmm") & "(" & contador & ").txt"
-            End While
+            ficheroSalida = NombreLibre(destino & "\" & tarea & "_" & Now.ToString("yyyyMMdd_HHmm"), ".txt")
             IO.File.WriteAllLines(ficheroSalida, salida.ToArray)
             mensaje = "Fichero terminado." & vbNewLine & "Líneas procesadas: " & lineas.Length & vbNewLine & tarea & ": " & salida.Count - 1
         Catch ex As Exception

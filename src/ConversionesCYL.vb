@@ -35,12 +35,7 @@ Public Class ConversionesCYL
         If Not Directory.Exists(carpeta) Then Directory.CreateDirectory(carpeta)
         ' Existing files are kept: name.xml becomes name(1).xml, then name(2).xml and so on.
         Dim nombre As String = Path.GetFileNameWithoutExtension(origen.Replace("\", "/"))
-        Dim destino As String = carpeta & "\" & nombre & ".xml"
-        Dim n As Integer = 0
-        Do While File.Exists(destino)
-            n += 1
-            destino = carpeta & "\" & nombre & "(" & n & ").xml"
-        Loop
+        Dim destino As String = NombreLibre(carpeta & "\" & nombre, ".xml")
 
         ' The fattening layout has the farm of origin after the farm, so the later fields move one place.
         Dim d As Integer = If(cebadero, 1, 0)

@@ -44,12 +44,7 @@ Public Class ScrapieCLM
 
         Dim carpeta As String = iniaccess.INIRead(My.Application.Info.DirectoryPath & "\settings.ini", "general", "destino", My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\Unitransfer") & "\Scrapie CLM"
         If Not Directory.Exists(carpeta) Then Directory.CreateDirectory(carpeta)
-        Dim destino As String = carpeta & "\Scrapie " & Now.ToString("yyyyMMdd_HHmm") & ".txt"
-        Dim n As Integer = 0
-        Do While File.Exists(destino)
-            n += 1
-            destino = carpeta & "\Scrapie " & Now.ToString("yyyyMMdd_HHmm") & "(" & n & ").txt"
-        Loop
+        Dim destino As String = NombreLibre(carpeta & "\Scrapie " & Now.ToString("yyyyMMdd_HHmm"), ".txt")
         File.WriteAllLines(destino, salida.ToArray)
         Process.Start(destino)
         mensaje = "Proceso finalizado con éxito" & vbCrLf & "Animales: " & salida.Count - 1

@@ -71,12 +71,7 @@ Public Class TuberculosisValencia
         If Not dest.EndsWith("\") Then dest &= "\"
         dest &= "RIIAOC"
         If Not Directory.Exists(dest) Then Directory.CreateDirectory(dest)
-        Dim nombre As String = dest & "\Tuberculosis " & Now.ToString("yyyyMMdd_HHmm") & ".txt"
-        Dim cont As Integer = 0
-        Do While File.Exists(nombre)
-            cont += 1
-            nombre = dest & "\Tuberculosis " & Now.ToString("yyyyMMdd_HHmm") & "(" & cont & ").txt"
-        Loop
+        Dim nombre As String = NombreLibre(dest & "\Tuberculosis " & Now.ToString("yyyyMMdd_HHmm"), ".txt")
         File.WriteAllLines(nombre, salida.ToArray)
         Process.Start(nombre)
         mensaje = "Proceso finalizado con éxito" & vbNewLine & "Animales: " & salida.Count - 1

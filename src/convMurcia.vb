@@ -36,12 +36,7 @@ Public Class convMurcia
 
         Dim carpeta As String = iniaccess.INIRead(AppDomain.CurrentDomain.BaseDirectory & "\settings.ini", "general", "destino", My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\UniTransfer") & "\Murcia"
         If Not Directory.Exists(carpeta) Then Directory.CreateDirectory(carpeta)
-        Dim destino As String = carpeta & "\Recenso " & Now.ToString("yyyyMMdd_HHmm") & ".txt"
-        Dim n As Integer = 0
-        Do While File.Exists(destino)
-            n += 1
-            destino = carpeta & "\Recenso " & Now.ToString("yyyyMMdd_HHmm") & "(" & n & ").txt"
-        Loop
+        Dim destino As String = NombreLibre(carpeta & "\Recenso " & Now.ToString("yyyyMMdd_HHmm"), ".txt")
         File.WriteAllLines(destino, salida.ToArray)
         Process.Start(destino)
         Return "El proceso ha finalizado con éxito." & vbNewLine & "Animales: " & salida.Count - 1

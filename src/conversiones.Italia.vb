@@ -49,12 +49,7 @@ Partial Public Class conversiones
 
         Dim carpeta As String = iniaccess.INIRead(AppDomain.CurrentDomain.BaseDirectory & "\settings.ini", "general", "destino", My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\UniTransfer") & "\Italia"
         If Not Directory.Exists(carpeta) Then Directory.CreateDirectory(carpeta)
-        Dim destino As String = carpeta & "\Prionics " & Now.ToString("yyyyMMdd_HHmm") & ".txt"
-        Dim n As Integer = 0
-        Do While File.Exists(destino)
-            n += 1
-            destino = carpeta & "\Prionics " & Now.ToString("yyyyMMdd_HHmm") & "(" & n & ").txt"
-        Loop
+        Dim destino As String = NombreLibre(carpeta & "\Prionics " & Now.ToString("yyyyMMdd_HHmm"), ".txt")
         File.WriteAllLines(destino, salida.ToArray)
         Process.Start(destino)
         escribe_mensaje("The process has finished successfully." & vbNewLine & "Samples: " & salida.Count - 1, Color.Blue)

@@ -434,5 +434,18 @@ Module varios
 
     End Function
 
+    ''' <summary>
+    ''' A name for a new output file: base & extension, or the first of base(1), base(2)... &
+    ''' extension that does not exist yet.
+    ''' </summary>
+    Public Function NombreLibre(ByVal base As String, ByVal extension As String) As String
+        Dim fichero As String = base & extension
+        Dim n As Integer = 0
+        Do While File.Exists(fichero)
+            n += 1
+            fichero = base & "(" & n & ")" & extension
+        Loop
+        Return fichero
+    End Function
 
 End Module
