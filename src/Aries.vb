@@ -187,7 +187,7 @@ Public Class Aries
         'Fin
         Ficheroentrada.Close()
         Salida.Close()
-        System.Diagnostics.Process.Start(ficheroSalida)
+        Process.Start(ficheroSalida)
         Return "El proceso ha finalizado con éxito"
     End Function
 

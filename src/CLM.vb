@@ -102,7 +102,7 @@ Public Class CLM
         Me.GenerarFicheroSaneamiento(origen)
 
         If lineasProcesadas > 0 Then
-            Diagnostics.Process.Start(Destino)
+            Process.Start(Destino)
             Return "El proceso ha finalizado con éxito." & vbNewLine & "Líneas procesadas: " & lineasProcesadas
         Else
             Return "No se ha creado ningún archivo de identificación."
@@ -296,7 +296,7 @@ Public Class CLM
         End If
         lector.Close()
         If nLineas > 0 Then
-            Diagnostics.Process.Start(Destino)
+            Process.Start(Destino)
             Return "El proceso ha finalizado correctamente." & vbNewLine & "Líneas procesadas: " & nLineas
         Else
             Return Nothing

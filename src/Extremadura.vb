@@ -193,7 +193,7 @@ Public Class Extremadura
         escritor.Close()
         lector.Close()
 
-        Diagnostics.Process.Start(_Destino)
+        Process.Start(_Destino)
         _Error = "El proceso ha finalizado con éxito." & vbNewLine & "Líneas procesadas: " & NumeroLinea
 
 salida:
@@ -251,7 +251,7 @@ siguiente:
                 Next
                 IO.File.WriteAllLines(Destino, lineasProcesadas.ToArray)
 
-                Diagnostics.Process.Start(Destino)
+                Process.Start(Destino)
                 Mensaje = "Proceso terminado con éxito." & vbNewLine & "Líneas procesadas = " & lineasProcesadas.Count
                 Return True
                 '_______________________________________________________________________________________________
@@ -313,7 +313,7 @@ siguienteExplotacion:
                 Next
                 ' The folder is opened instead of a file because several files may have been
                 ' written.
-                Diagnostics.Process.Start(Carpeta)
+                Process.Start(Carpeta)
                 ' This count includes empty input lines.
                 Mensaje = "Proceso terminado con éxito." & vbNewLine & "Líneas procesadas = " & lineasEntrada.Length & vbNewLine & "Explotaciones = " & lineasProcesadas.Count
                 Return True

@@ -238,7 +238,7 @@ Public Class Extremadura2
 
         oSw.Close()
         oSr.Close()
-        System.Diagnostics.Process.Start(nombrefichero)
+        Process.Start(nombrefichero)
         Return "El proceso ha finalizado con éxito." & vbCrLf & "Líneas procesadas: " & i
     End Function
     Public Function CrearFichero(ByVal _origen As String) As String
@@ -333,7 +333,7 @@ Public Class Extremadura2
 
         oSw.Close()
         oSr.Close()
-        System.Diagnostics.Process.Start(nombrefichero)
+        Process.Start(nombrefichero)
         Return "El proceso ha finalizado con éxito." & vbCrLf & "Líneas procesadas: " & i
     End Function
     ''' <summary>
@@ -387,7 +387,7 @@ Public Class Extremadura2
                     End If
                 Next
                 System.IO.File.WriteAllLines(archivoFinal, Final.ToArray)
-                System.Diagnostics.Process.Start(archivoFinal)
+                Process.Start(archivoFinal)
                 Mensaje = "Proceso terminado con éxito." & vbCrLf & _
                             "Líneas procesadas = " & Final.Count
                 Return True
@@ -451,7 +451,7 @@ Public Class Extremadura2
 
                 Next
 
-                System.Diagnostics.Process.Start(rutaFinal)
+                Process.Start(rutaFinal)
                 Mensaje = "Proceso terminado con éxito." & vbCrLf & _
                     "Líneas procesadas = " & archivoOrigen.Length & vbCrLf & _
                     "Explotaciones = " & final.Count

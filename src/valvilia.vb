@@ -142,7 +142,7 @@ Public Class VALVILIA
                 Fichero.WriteLine(lRegistro)
             Next
             Fichero.Close()
-            System.Diagnostics.Process.Start(lDestino)
+            Process.Start(lDestino)
         End If
 
         If RegistrosBajas.Count > 0 Then
@@ -151,7 +151,7 @@ Public Class VALVILIA
                 Fichero.WriteLine(lRegistro)
             Next
             Fichero.Close()
-            System.Diagnostics.Process.Start(lDestinoBajas)
+            Process.Start(lDestinoBajas)
         End If
 
         If RegistrosBajasCorderos.Count > 0 Then
@@ -160,7 +160,7 @@ Public Class VALVILIA
                 Fichero.WriteLine(lRegistro)
             Next
             Fichero.Close()
-            System.Diagnostics.Process.Start(lDestinoBCorderos)
+            Process.Start(lDestinoBCorderos)
         End If
 
         Return "El proceso ha finalizado con éxito." & vbNewLine & "Se han procesado " & lNumLineas & " líneas."
@@ -303,7 +303,7 @@ Public Class VALVILIA
                 Fichero.WriteLine(lRegistro)
             Next
             Fichero.Close()
-            System.Diagnostics.Process.Start(lDestino)
+            Process.Start(lDestino)
         End If
 
         If RegistrosBajas.Count > 0 Then
@@ -312,7 +312,7 @@ Public Class VALVILIA
                 Fichero.WriteLine(lRegistro)
             Next
             Fichero.Close()
-            System.Diagnostics.Process.Start(lDestinoBajas)
+            Process.Start(lDestinoBajas)
         End If
 
         If RegistrosBajasCorderos.Count > 0 Then
@@ -321,7 +321,7 @@ Public Class VALVILIA
                 Fichero.WriteLine(lRegistro)
             Next
             Fichero.Close()
-            System.Diagnostics.Process.Start(lDestinoBCorderos)
+            Process.Start(lDestinoBCorderos)
         End If
 
         Return "El proceso ha finalizado con éxito." & vbNewLine & "Se han procesado " & lNumLineas & " líneas."

@@ -13,8 +13,11 @@ Public Class ConversoresNuevos1Tests
     <Fact>
     Public Sub CastillaYLeonEscribeElXml()
         Dim destino As String = Nothing
-        Convertir("cyl.txt", {"O;" & Chip & ";0001;H;2019;123456789012;01/02/2020;cr;12345678Z;1;"}, "Identificación Castilla y León", destino)
+        Dim c = Convertir("cyl.txt", {"O;" & Chip & ";0001;H;2019;123456789012;01/02/2020;cr;12345678Z;1;"}, "Identificación Castilla y León", destino)
         Dim xml As String = File.ReadAllText(Path.Combine(destino, "Castilla y Leon", "cyl.xml"))
+        ' Opening the output goes through the desktop stand-in, and the run ends with its message.
+        Assert.StartsWith("El proceso ha finalizado correctamente", c.label1.Text)
+        Assert.Contains(Application.OpenForms.OfType(Of SustitutoEscritorio.VentanaRuta)(), Function(v) v.Contenido.Text = xml)
         For Each dato As String In {"<Especie>O</Especie>", "<Crotal>ES012345678901</Crotal>", "<Raza>0001</Raza>", "<Sexo>H</Sexo>", "<Nacimiento>2019</Nacimiento>",
                                     "<Explotacion>ES123456789012</Explotacion>", "<FechaIdentificacion>01/02/2020</FechaIdentificacion>", "<TipoIdentificacion>Cr</TipoIdentificacion>", "<NIF>12345678Z</NIF>"}
             Assert.Contains(dato, xml)

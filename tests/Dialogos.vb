@@ -45,11 +45,7 @@ Public Module Dialogos
     ' (Pulsar: a click; DobleClic: a double click; Activar: a ListView's ItemActivate).
     Public Sub Lanzar(ByVal control As Control, ByVal metodo As String)
         Dim m As MethodInfo = control.GetType().GetMethod(metodo, BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Public, Nothing, {GetType(EventArgs)}, Nothing)
-        Try
-            m.Invoke(control, {EventArgs.Empty})
-        Catch ex As TargetInvocationException When TypeOf ex.InnerException Is System.ComponentModel.Win32Exception
-            ' Process.Start on an output file or folder: there is no desktop here to open it.
-        End Try
+        m.Invoke(control, {EventArgs.Empty})
         Application.DoEvents()
     End Sub
 
