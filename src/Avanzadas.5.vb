@@ -40,10 +40,10 @@ Partial Public Class Avanzadas
                     Dim convert As New CLM(Nothing)
                     StringFichero = convert.InversoCLM(txtRutaPrincipal.Text)
                 Else
-                    ' The substring keeps the leading backslash, so "C:\d\a.txt" becomes destino &
-                    ' "\a.txt.tmp". A path with no backslash makes Substring(-1) throw.
-                    StringFichero = destino & txtRutaPrincipal.Text.Substring(txtRutaPrincipal.Text.LastIndexOf("\")) & ".tmp"
-                    FileCopy(txtRutaPrincipal.Text, destino & txtRutaPrincipal.Text.Substring(txtRutaPrincipal.Text.LastIndexOf("\")) & ".tmp")
+                    ' The substring keeps the leading separator, so "C:\d\a.txt" becomes destino &
+                    ' "\a.txt.tmp".
+                    StringFichero = destino & txtRutaPrincipal.Text.Substring(txtRutaPrincipal.Text.LastIndexOfAny("\/")) & ".tmp"
+                    FileCopy(txtRutaPrincipal.Text, destino & txtRutaPrincipal.Text.Substring(txtRutaPrincipal.Text.LastIndexOfAny("\/")) & ".tmp")
                 End If
                 ' This is checked before the reader opens. A header line is skipped and never
                 ' written to the output.
@@ -162,14 +162,14 @@ Partial Public Class Avanzadas
                 Dim convert As New CLM_Saneamiento()
                 RutaLogSani = convert.OficialToSaneamientoLOG(txtRutaLog.Text)
             Else
-                RutaLogSani = destino & txtRutaLog.Text.Substring(txtRutaLog.Text.LastIndexOf("\")) & ".tmp"
-                FileCopy(txtRutaLog.Text, destino & txtRutaLog.Text.Substring(txtRutaLog.Text.LastIndexOf("\")) & ".tmp")
+                RutaLogSani = destino & txtRutaLog.Text.Substring(txtRutaLog.Text.LastIndexOfAny("\/")) & ".tmp"
+                FileCopy(txtRutaLog.Text, destino & txtRutaLog.Text.Substring(txtRutaLog.Text.LastIndexOfAny("\/")) & ".tmp")
             End If
             If (optCompletoLog.Checked) Then
                 ' The working copy is copied again, gaining another ".tmp", for example
                 ' "\b.txt.tmp.tmp".
-                FileCopy(RutaLogSani, destino & RutaLogSani.Substring(RutaLogSani.LastIndexOf("\")) & ".tmp")
-                FicheroFinal &= " " & destino & RutaLogSani.Substring(RutaLogSani.LastIndexOf("\")) & ".tmp"
+                FileCopy(RutaLogSani, destino & RutaLogSani.Substring(RutaLogSani.LastIndexOfAny("\/")) & ".tmp")
+                FicheroFinal &= " " & destino & RutaLogSani.Substring(RutaLogSani.LastIndexOfAny("\/")) & ".tmp"
                 estado1 = True
             Else
                 Try

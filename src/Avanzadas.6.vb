@@ -81,7 +81,7 @@ Partial Public Class Avanzadas
             End Try
         End If
 
-        tmpRuta = rutaTmp & tmpRuta.Substring(tmpRuta.LastIndexOf("\") + 1)
+        tmpRuta = rutaTmp & tmpRuta.Substring(tmpRuta.LastIndexOfAny("\/") + 1)
         objWorksheet.SaveAs(tmpRuta, 24)
 
 
@@ -217,7 +217,7 @@ Partial Public Class Avanzadas
 
         End If
         Dim ArchivoOriginal As String = newRuta
-        Dim ArchivoTemporal As String = rutaTmp & ArchivoOriginal.Substring(ArchivoOriginal.LastIndexOf("\") + 1) & ".tmp"
+        Dim ArchivoTemporal As String = rutaTmp & ArchivoOriginal.Substring(ArchivoOriginal.LastIndexOfAny("\/") + 1) & ".tmp"
 
         'Chequeamos la columnas escogidas en la principal.
         'comprobamos si hay algún campo vacío
@@ -325,7 +325,7 @@ Partial Public Class Avanzadas
 
         newRuta = txtRutaLog.Text
         Dim ArchivoOriginal As String = newRuta
-        Dim ArchivoTemporal As String = rutaTmp & ArchivoOriginal.Substring(ArchivoOriginal.LastIndexOf("\") + 1) & ".tmp"
+        Dim ArchivoTemporal As String = rutaTmp & ArchivoOriginal.Substring(ArchivoOriginal.LastIndexOfAny("\/") + 1) & ".tmp"
 
         'Chequeamos la columnas escogidas en la principal.
         'comprobamos si hay algún campo vacío
@@ -745,7 +745,7 @@ Partial Public Class Avanzadas
     ''' </summary>
     Private Function InversoMeldedor(ByVal ruta As String) As String
         Using intermedio As New IntermedioEnvio
-            intermedio.ficheroCreadoTabla = AppDomain.CurrentDomain.BaseDirectory & "Temp\" & IO.Path.ChangeExtension(ruta.Substring(ruta.LastIndexOf("\") + 1), ".tmp")
+            intermedio.ficheroCreadoTabla = AppDomain.CurrentDomain.BaseDirectory & "Temp\" & IO.Path.ChangeExtension(ruta.Substring(ruta.LastIndexOfAny("\/") + 1), ".tmp")
             intermedio.InversoMeldedor2(ruta)
             Return intermedio.RutaFinal
         End Using
@@ -759,16 +759,15 @@ Partial Public Class Avanzadas
         Dim objWorksheet = objWorkbook.Worksheets(1)
         objWorksheet.Columns("A:A").Delete
         objWorksheet.Rows("1:3").Delete
-        ' The trimmed sheet is saved under a new name, for example C:\IN\LOTE.XLS becomes
-        ' C:\IN\LOTE_.XLS. Closing without saving leaves the source file unchanged. The whole path
-        ' is upper-cased.
-        objWorkbook.SaveAs(ruta.ToUpper.Replace(".XLS", "_.XLS"))
+        ' The trimmed sheet is saved under a new name, for example C:\IN\lote.xls becomes
+        ' C:\IN\lote_.xls. Closing without saving leaves the source file unchanged.
+        objWorkbook.SaveAs(ruta.Replace(".xls", "_.xls"))
         objWorkbook.Close(False)
         objFSO.Quit()
-        Dim traducido As String = InversoMeldedor(ruta.ToUpper.Replace(".XLS", "_.XLS"))
+        Dim traducido As String = InversoMeldedor(ruta.Replace(".xls", "_.xls"))
         Dim preparado As String = PrepararFichero(traducido)
         ' The intermediate copy is deleted only after PrepararFichero has produced its output.
-        File.Delete(ruta.ToUpper.Replace(".XLS", "_.XLS"))
+        File.Delete(ruta.Replace(".xls", "_.xls"))
         Return preparado
     End Function
 

@@ -115,7 +115,7 @@ Partial Public Class Avanzadas
             End Try
         End If
         ' The fallback folder text is prefixed as it is, so it has to end with a separator.
-        RutaDeFicheroTemporal = rutaTemp + RutaDeFicheroTemporal.Substring(RutaDeFicheroTemporal.LastIndexOf("\") + 1)
+        RutaDeFicheroTemporal = rutaTemp + RutaDeFicheroTemporal.Substring(RutaDeFicheroTemporal.LastIndexOfAny("\/") + 1)
         '	GUARDAR COMO FICHERO DE TEXTO
         xlbookNew.SaveAs(RutaDeFicheroTemporal, 24)
         xlbookNew.close(False)
@@ -247,7 +247,7 @@ Partial Public Class Avanzadas
                 rutaTemp = txtRutaPrincipal.text
             End Try
         End If
-        RutaDeFicheroTemporal = rutaTemp + RutaDeFicheroTemporal.Substring(RutaDeFicheroTemporal.LastIndexOf("\") + 1)
+        RutaDeFicheroTemporal = rutaTemp + RutaDeFicheroTemporal.Substring(RutaDeFicheroTemporal.LastIndexOfAny("\/") + 1)
         '	GUARDAR COMO FICHERO DE TEXTO
         xlbookNew.SaveAs(RutaDeFicheroTemporal, 24)
         xlbookNew.close(False)

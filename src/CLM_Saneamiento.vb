@@ -88,9 +88,9 @@ Public Class CLM_Saneamiento
         End If
 
         If conIdentificacion Then
-            ' The companion file has the same path with " LOG.TXT" replaced by ".TXT", in upper
-            ' case: "C:\X\FARM LOG.txt" gives "C:\X\FARM.TXT".
-            Dim identificadas As String = origen.ToUpper.Replace(" LOG.TXT", ".TXT")
+            ' The companion file has the same path with " log.txt" replaced by ".txt":
+            ' "C:\X\FARM log.txt" gives "C:\X\FARM.txt".
+            Dim identificadas As String = origen.Replace(" log.txt", ".txt")
             If File.Exists(identificadas) Then
                 Dim Lineas_Identificadas() As String = File.ReadAllLines(identificadas)
                 Dim esexo As String

@@ -103,7 +103,7 @@ Public Class CLM_Saneamiento2
             Next
         End If
         If conIdentificacion Then
-            Dim log As String = origen.ToUpper.Replace(" LOG.TXT", ".TXT")
+            Dim log As String = origen.Replace(" log.txt", ".txt")
             If File.Exists(log) Then
                 Dim archivo As String() = File.ReadAllLines(log)
                 Dim linea As Integer = -1

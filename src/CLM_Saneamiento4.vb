@@ -202,9 +202,9 @@ Public Class CLM_Saneamiento4
         End If
 
         If conIdentificacion Then
-            ' The companion file is the source path upper-cased with " LOG.TXT" replaced by
-            ' ".TXT". If the path does not end that way, the same file is read again.
-            Dim txtIdentificacion As String = origen.ToUpper.Replace(" LOG.TXT", ".TXT")
+            ' The companion file is the source path with " log.txt" replaced by ".txt". If the
+            ' path does not end that way, the same file is read again.
+            Dim txtIdentificacion As String = origen.Replace(" log.txt", ".txt")
             If IO.File.Exists(txtIdentificacion) Then
                 Dim lineasId() As String = IO.File.ReadAllLines(txtIdentificacion)
 

@@ -27,10 +27,9 @@ Public Class CampoOvino
     Public Function GenerarLibro() As Boolean
         'variables para el log
         Dim lineas() As String = System.IO.File.ReadAllLines(Origen)
-        ' The log path is Origen in upper case, with every ".TXT" replaced by " LOG.TXT". For
-        ' example, "c:\datos\finca.txt" becomes "C:\DATOS\FINCA LOG.TXT", which Windows still
-        ' finds because its file names are case-insensitive.
-        Dim lineas2() As String = System.IO.File.ReadAllLines(Origen.ToUpper.Replace(".TXT", " LOG.TXT"))
+        ' The log path is Origen with every ".txt" replaced by " log.txt". For example,
+        ' "c:\datos\finca.txt" becomes "c:\datos\finca log.txt".
+        Dim lineas2() As String = System.IO.File.ReadAllLines(Origen.Replace(".txt", " log.txt"))
         'variables para las listas
         Dim ListaParideras As New List(Of String)
         Dim ListaAltas As New List(Of String)
@@ -206,7 +205,7 @@ Public Class CampoOvino
         Dim Contador As Integer = 0
         ' Reads the log again from disk on every call, so each call sees the file as it is at that
         ' moment.
-        Dim lineas2() As String = System.IO.File.ReadAllLines(Origen.ToUpper.Replace(".TXT", " LOG.TXT"))
+        Dim lineas2() As String = System.IO.File.ReadAllLines(Origen.Replace(".txt", " log.txt"))
 
         For Each Linea As String In lineas2
             Dim elementos() As String = Linea.Split(";")

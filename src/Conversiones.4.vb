@@ -555,7 +555,7 @@ Partial Public Class conversiones
     Private Sub ExplotacionCValencianaLOG()
     Dim miIiaoc As New RIIAOC(Me)
 
-        If miIiaoc.LibroExplotacion(origen.ToUpper.Replace(".TXT", " LOG.TXT")) Then
+        If miIiaoc.LibroExplotacion(origen.Replace(".txt", " log.txt")) Then
             escribe_mensaje(miIiaoc.getResultado, Color.Blue)
         Else
             escribe_mensaje(miIiaoc.getResultado, Color.Red)
@@ -575,7 +575,7 @@ Partial Public Class conversiones
     Private Sub SaneamientoCValencianaLOG()
     Dim miIiaoc As New RIIAOC(Me)
 
-        If miIiaoc.Saneamiento(origen.ToUpper.Replace(".TXT", " LOG.TXT")) Then
+        If miIiaoc.Saneamiento(origen.Replace(".txt", " log.txt")) Then
             escribe_mensaje(miIiaoc.getResultado, Color.Blue)
         Else
             escribe_mensaje(miIiaoc.getResultado, Color.Red)
@@ -622,13 +622,13 @@ Partial Public Class conversiones
     Dim miIiaoc As New RIIAOC(Me)
 
         If Not nuevo Then
-            If miIiaoc.Lectura(origen.ToUpper.Replace(".TXT", " LOG.TXT")) Then
+            If miIiaoc.Lectura(origen.Replace(".txt", " log.txt")) Then
                 escribe_mensaje(miIiaoc.getResultado, Color.Blue)
             Else
                 escribe_mensaje(miIiaoc.getResultado, Color.Red)
             End If
         Else
-            If miIiaoc.LecturaNuevo(origen.ToUpper.Replace(".TXT", " LOG.TXT")) Then
+            If miIiaoc.LecturaNuevo(origen.Replace(".txt", " log.txt")) Then
                 escribe_mensaje(miIiaoc.getResultado, Color.Blue)
             Else
                 escribe_mensaje(miIiaoc.getResultado, Color.Red)
@@ -650,13 +650,13 @@ Partial Public Class conversiones
     Private Sub EcografiasDramerix(ByVal esLog As Boolean)
     Dim miIiaoc As New RIIAOC(Me)
         If Not esLog Then
-            If miIiaoc.EcografiasDramerix(origen.ToUpper.Replace(".TXT", " LOG.TXT")) Then
+            If miIiaoc.EcografiasDramerix(origen.Replace(".txt", " log.txt")) Then
                 escribe_mensaje(miIiaoc.getResultado, Color.Blue)
             Else
                 escribe_mensaje(miIiaoc.getResultado, Color.Red)
             End If
         Else
-            If miIiaoc.EcografiasDramerix(origen.ToUpper) Then
+            If miIiaoc.EcografiasDramerix(origen) Then
                 escribe_mensaje(miIiaoc.getResultado, Color.Blue)
             Else
                 escribe_mensaje(miIiaoc.getResultado, Color.Red)
@@ -688,11 +688,9 @@ Partial Public Class conversiones
             End If
         Next
 
-        ' Upper-casing the whole path makes any ".txt" casing match. For example, "c:\a\b.Txt"
-        ' becomes "C:\A\B LOG.TXT". Windows paths are case-insensitive, so the lookup still finds
-        ' the file.
-        If IO.File.Exists(origen.ToUpper.Replace(".TXT", " LOG.TXT")) Then
-            Dim contenidoLog() As String = File.ReadAllLines(origen.ToUpper.Replace(".TXT", " LOG.TXT"))
+        ' The log is the same path with ".txt" replaced by " log.txt", as detection names it.
+        If IO.File.Exists(origen.Replace(".txt", " log.txt")) Then
+            Dim contenidoLog() As String = File.ReadAllLines(origen.Replace(".txt", " log.txt"))
             ' Length + 1 slots exactly: header at 0, records at 1 to Length.
             Array.Resize(log, contenidoLog.Length + 1)
             log(0) = "LEID;TIPO_NACIMIENTO;CROTAL;SEXO;FECHA_PARTO;HORA_PARTO;"

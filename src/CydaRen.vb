@@ -138,9 +138,9 @@ Public Class CydaRen
         Dim lineas() As String
         lineas = IO.File.ReadAllLines(origen)
         ' The array gets one row per log line, plus the header row. The log path is the input path
-        ' uppercased with ".TXT" replaced by " LOG.TXT", so "partos.txt" reads "PARTOS LOG.TXT".
+        ' with ".txt" replaced by " log.txt", so "partos.txt" reads "partos log.txt".
         ' Unlike BuscaCorderos, this read throws if the log is missing.
-        Dim SALIDA(IO.File.ReadAllLines(origen.ToUpper.Replace(".TXT", " LOG.TXT")).Length(), 7) As String
+        Dim SALIDA(IO.File.ReadAllLines(origen.Replace(".txt", " log.txt")).Length(), 7) As String
 
 
         Dim R As Integer = 0
@@ -227,7 +227,7 @@ Public Class CydaRen
     Public Function Partos(ByVal origen As String) As Boolean
         Dim lineas() As String
         lineas = IO.File.ReadAllLines(origen)
-        Dim SALIDA(IO.File.ReadAllLines(origen.ToUpper.Replace(".TXT", " LOG.TXT")).Length(), 6) As String
+        Dim SALIDA(IO.File.ReadAllLines(origen.Replace(".txt", " log.txt")).Length(), 6) As String
 
 
         Dim R As Integer = 0
@@ -307,10 +307,10 @@ Public Class CydaRen
     Private Function BuscaCorderos(ByVal archivo As String, ByVal madre As String) As String()
         Dim SALIDA(0) As String
         Dim enc As Boolean = False, C As Integer = 0
-        If IO.File.Exists(archivo.ToUpper.Replace(".TXT", " LOG.TXT")) Then
+        If IO.File.Exists(archivo.Replace(".txt", " log.txt")) Then
 
 
-            For Each li As String In IO.File.ReadAllLines(archivo.ToUpper.Replace(".TXT", " LOG.TXT"))
+            For Each li As String In IO.File.ReadAllLines(archivo.Replace(".txt", " log.txt"))
 
                 If li.Split(";")(0) = madre Then
                     enc = True

@@ -43,10 +43,10 @@ Public Class IsagriPartos
             sw.WriteLine("MADRE" & vbTab & "F.NAC" & vbTab & "COR1" & vbTab & "SEXO1" & vbTab & "F.BAJA" & vbTab & "CAUSA" & vbTab & "OBSERVACIONES")
         End If
         Dim m2 As Integer = 0
-        ' Companion path: the source path is upper-cased and " LOG.TXT" becomes ".txt". For
-        ' example, "C:\x\Datos log.txt" becomes "C:\X\DATOS.txt".
-        If System.IO.File.Exists(origen.ToUpper.Replace(" LOG.TXT", ".txt")) Then
-            lineasIxvonor = System.IO.File.ReadAllLines(origen.ToUpper.Replace(" LOG.TXT", ".txt"))
+        ' Companion path: " log.txt" becomes ".txt". For example, "C:\x\Datos log.txt" becomes
+        ' "C:\x\Datos.txt".
+        If System.IO.File.Exists(origen.Replace(" log.txt", ".txt")) Then
+            lineasIxvonor = System.IO.File.ReadAllLines(origen.Replace(" log.txt", ".txt"))
         End If
         While Not sr.EndOfStream
             m2 = m2 + 1

@@ -277,11 +277,11 @@ Public Class OvinoGardenix
 
     End Sub
     ''' <summary>
-    ''' Needs a companion file whose name is the uppercased path with ".TXT" replaced by " LOG.TXT",
-    ''' e.g. "C:\DATOS\P.txt" becomes "C:\DATOS\P LOG.TXT".
+    ''' Needs a companion file whose name is the path with ".txt" replaced by " log.txt",
+    ''' e.g. "C:\DATOS\P.txt" becomes "C:\DATOS\P log.txt".
     ''' </summary>
     Public Function Partos(ByVal origen As String) As Boolean
-        If Not File.Exists(origen.ToUpper.Replace(".TXT", " LOG.TXT")) Then
+        If Not File.Exists(origen.Replace(".txt", " log.txt")) Then
             Throw New Exception("Falta el archivo de corderos")
         End If
         Dim lineasOri() As String = File.ReadAllLines(origen)
@@ -300,7 +300,7 @@ Public Class OvinoGardenix
             ' least eleven ';' fields.
             If Not fechaParto.Trim() = "" Then
                 contador += 1
-                Dim corderos() As String = BuscarCorderos(origen.ToUpper.Replace(".TXT", " LOG.TXT"), bolo)
+                Dim corderos() As String = BuscarCorderos(origen.Replace(".txt", " log.txt"), bolo)
                 ' Up to three lambs with four fields each. Missing lambs leave Nothing, which
                 ' concatenates as empty fields.
                 escritos &= "[" & bolo & "|" & fechaParto & "|" & estadoUbre & "|" & corderos(0) & "|" & corderos(1) & "|" & _

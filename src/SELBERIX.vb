@@ -53,7 +53,7 @@ Public Class SELBERIX
 
         Next
 
-        Dim Destino As String = iniaccess.INIRead(My.Application.Info.DirectoryPath & "\Settings.ini", "GENERAL", "Destino", My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\Unitransfer\")
+        Dim Destino As String = iniaccess.INIRead(My.Application.Info.DirectoryPath & "\settings.ini", "GENERAL", "Destino", My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\Unitransfer\")
         If Not Destino.EndsWith("\") Then
             Destino &= "\"
         End If
@@ -733,7 +733,7 @@ Public Class SELBERIX
 
         Next
 
-        Dim Destino As String = iniaccess.INIRead(My.Application.Info.DirectoryPath & "\Settings.ini", "GENERAL", "Destino", My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\Unitransfer\")
+        Dim Destino As String = iniaccess.INIRead(My.Application.Info.DirectoryPath & "\settings.ini", "GENERAL", "Destino", My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\Unitransfer\")
         If Not Destino.EndsWith("\") Then
             Destino &= "\"
         End If

@@ -108,19 +108,16 @@ Public Class convAragon
         Dim linea As String()
         Dim cont As Integer = 0
 
-        ' The whole path is upper-cased and every "LOG " is removed, so "C:\x\log log a.txt"
-        ' becomes "C:\X\A.TXT".
-        If Ruta.ToUpper.Contains("LOG LOG") Then Ruta = Ruta.ToUpper.Replace("LOG ", "")
+        ' Every "log " is removed, so "C:\x\a log log.txt" becomes "C:\x\a log.txt".
+        If Ruta.ToUpper.Contains("LOG LOG") Then Ruta = Ruta.Replace("log ", "")
 
         Dim lector As New IO.StreamReader(Ruta)
         'ACTUALIZACIÓN PARA IDENTIFICAR ANIMALES NUEVOS DIFERENTES
         Dim ruta_destino As String
         If SoloNuevos = True Then
-            ' The path is lower-cased before ".txt" is replaced, so an upper-case extension still
-            ' matches. The output path is therefore all lower-case.
-            ruta_destino = Ruta.ToLower.Replace(".txt", "_Aragón_Nuevos.txt")
+            ruta_destino = Ruta.Replace(".txt", "_Aragón_Nuevos.txt")
         Else
-            ruta_destino = Ruta.ToLower.Replace(".txt", "_Aragón.txt")
+            ruta_destino = Ruta.Replace(".txt", "_Aragón.txt")
         End If
         Dim writer As New IO.StreamWriter(ruta_destino)
         Dim salida As String

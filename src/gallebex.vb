@@ -63,9 +63,8 @@ Public Class Gallebex
 
         log = Nothing
 
-        ' Example: "C:\in\data.txt" becomes "C:\IN\DATA log.txt". The lookup still matches because
-        ' Windows paths ignore case.
-        Dim logsanea As String = ruta.ToUpper.Replace(".TXT", " log.txt")
+        ' Example: "C:\in\data.txt" becomes "C:\in\data log.txt".
+        Dim logsanea As String = ruta.Replace(".txt", " log.txt")
         If System.IO.File.Exists(logsanea) Then
             log = System.IO.File.ReadAllLines(logsanea)
             Dim logsaneatabla(log.Length, 5) As String
@@ -179,7 +178,7 @@ Public Class Gallebex
 
         log = Nothing
 
-        Dim logsanea As String = ruta.ToUpper.Replace(".TXT", " log.txt")
+        Dim logsanea As String = ruta.Replace(".txt", " log.txt")
         If System.IO.File.Exists(logsanea) Then
             log = System.IO.File.ReadAllLines(logsanea)
             Dim logsaneatabla(log.Length, 5) As String

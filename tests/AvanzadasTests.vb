@@ -32,11 +32,11 @@ Public Class AvanzadasTests
         Pulsar(boton)
     End Sub
 
-    ' A file in a new folder, given to the program with the backslashes a user's path has.
+    ' A file in a new folder, given to the program as the open-file dialog returns it.
     Private Function Fichero(ByVal nombre As String, ByVal ParamArray lineas() As String) As String
         Dim ruta As String = Path.Combine(NuevaCarpeta(), nombre)
         File.WriteAllLines(ruta, lineas)
-        Return ruta.Replace("/", "\")
+        Return ruta
     End Function
 
     Private Function Hoja(ByVal nombre As String, ByVal filas As Object()()) As String
@@ -52,7 +52,7 @@ Public Class AvanzadasTests
         Using fs As New FileStream(ruta, FileMode.Create)
             libro.Write(fs)
         End Using
-        Return ruta.Replace("/", "\")
+        Return ruta
     End Function
 
     <Fact>

@@ -9,7 +9,7 @@ Public Module Ayudas
 
     ' A new empty folder under the system's temporary folder.
     Public Function NuevaCarpeta() As String
-        Dim ruta As String = Path.Combine(Path.GetTempPath(), "unitransfer_" & Guid.NewGuid().ToString("N"))
+        Dim ruta As String = Path.Combine(Path.GetTempPath(), "Unitransfer_" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(ruta)
         Return ruta
     End Function

@@ -176,6 +176,18 @@ Public Class ConversionesTests
         Assert.Equal("M", Rejilla().Rows(1).Cells(2).Value)
     End Sub
 
+    ' The lambs come from the companion "<name> log.txt", found beside the file in a destino with capitals.
+    <Fact>
+    Public Sub CydaRenPartosLeeLosCorderosDeSuLog()
+        Dim destino As String = NuevaCarpeta()
+        File.WriteAllLines(Path.Combine(destino, "partos.txt"), {"724000012345678;ABC;01/03/2024;;1;"})
+        File.WriteAllLines(Path.Combine(destino, "partos log.txt"), {"724000012345678;S;ES0123;H;N;"})
+        Dim c = AbrirConversiones(AbrirPrincipal(destino), "partos.txt")
+        Ejecutar(c, "CydaRen (Partos)")
+        Assert.Equal(Color.Blue, c.label1.ForeColor)
+        Assert.Equal("ES0123", Rejilla().Rows(1).Cells(4).Value)
+    End Sub
+
     <Fact>
     Public Sub ElvizoSeparaUnLibroPorTarea()
         Dim c = Convertir("elvizo.txt", {"724000012345678;1;01/02/2020;02/03/2020;;;;;;;"}, "Elvizo")

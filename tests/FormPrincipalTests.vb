@@ -92,21 +92,21 @@ Public Class FormPrincipalTests
     <Fact>
     Public Sub EnviarPoneElProgramaYLosDatosPreparadosEnElLector()
         Dim destino As String = NuevaCarpeta()
-        File.WriteAllLines(Path.Combine(destino, "d.txt"), {"12345678901234567890123;ES123456789012;01/02/2020"})
+        File.WriteAllLines(Path.Combine(destino, "partida.txt"), {"Crotal;Explotacion;Fecha;Raza;", "724000012345678;ES071234567890;01/03/2024;Rasa"})
         Dim nombre As String = Programa({"LOG_false"})
         LlenarLector("viejo;")
         Dim f As universal.Form1 = Principal(destino)
         Try
             Elegir(f.Lprogramas, nombre)
             Dialogos.AlAbrirse(Of universal.Avanzadas)(Sub(a)
-                                                          a.txtRutaPrincipal.Text = destino & "\d.txt"
+                                                          a.txtRutaPrincipal.Text = Path.Combine(destino, "partida.txt")
                                                           a.optCompleto.Checked = True
                                                           Dialogos.Pulsar(a.cmdAceptar)
                                                       End Sub)
             Dialogos.Pulsar(f.b_enviar_datos)
             Assert.Equal({"LOG_false"}, File.ReadAllLines(Path.Combine(lector, "programa", nombre)))
-            Dim datos As String = Directory.GetFiles(lector).Single()
-            Assert.Equal({"12345678901234567890123;123456789012;01/02/2020;"}, File.ReadAllLines(datos))
+            Assert.Equal({"partida.txt.tmp"}, Directory.GetFiles(lector).Select(Function(x) Path.GetFileName(x)))
+            Assert.Equal({"724000012345678;071234567890;01/03/2024;Rasa;"}, File.ReadAllLines(Path.Combine(lector, "partida.txt.tmp")))
         Finally
             f.Close()
             File.Delete(Path.Combine(Carpeta, "programas", nombre))
