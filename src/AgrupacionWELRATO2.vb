@@ -172,7 +172,7 @@ Public Class AgrupacionWELRATO2
                 padre.Label1.Text = "Procesando línea (LOG): " & cuenta_log
                 System.Windows.Forms.Application.DoEvents()
             End If
-            ' Each log line needs at least 22 fields, indices 0 to 21, or indexing throws.
+            ' Each log line needs at least 23 fields, indices 0 to 22, or indexing throws.
             valores_log = lineas_log(i).Split(";")
             datos_log(cuenta_log, COL_Microchip_log) = valores_log(COL_Microchip_log)
             datos_log(cuenta_log, COL_Cordero_log) = valores_log(COL_Cordero_log)
@@ -196,6 +196,7 @@ Public Class AgrupacionWELRATO2
             datos_log(cuenta_log, COL_Peso_canal_log) = valores_log(COL_Peso_canal_log)
             datos_log(cuenta_log, COL_Precio_log) = valores_log(COL_Precio_log)
             datos_log(cuenta_log, COL_Rendimiento_log) = valores_log(COL_Rendimiento_log)
+            datos_log(cuenta_log, COL_Fecha_venta_log) = valores_log(COL_Fecha_venta_log)
         Next i
 
 

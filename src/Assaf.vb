@@ -13,7 +13,7 @@ Public Class Assaf
     ''' </summary>
     Public Function LibroAssaf(ByVal origen As String) As String
         'Leer todas las líneas a un array, crear un array y una vez procesados, pasarlos a un libro Excel
-        Dim Destino = iniaccess.INIRead(My.Application.Info.DirectoryPath & "\settings.ini", "General", "Destino", My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\Unitransfer") & "Assaf\"
+        Dim Destino = iniaccess.INIRead(My.Application.Info.DirectoryPath & "\settings.ini", "General", "Destino", My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\Unitransfer") & "\Assaf\"
         If Not (IO.Directory.Exists(Destino)) Then IO.Directory.CreateDirectory(Destino)
         Dim Fichero = Destino & "Libro " & Now.ToString("dd-MM-yyyy") & ".xls"
         Dim ContFicheros = 0

@@ -254,6 +254,7 @@ Partial Public Class Avanzadas
         Next
 
         Dim sr As New StreamReader(ArchivoOriginal)
+        If varios.TieneCabeceras(ArchivoOriginal) Then sr.ReadLine()
         Dim sw As New StreamWriter(ArchivoTemporal)
         While Not sr.EndOfStream
             Dim Campos() As String = sr.ReadLine.Split(";")

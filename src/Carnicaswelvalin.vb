@@ -159,7 +159,7 @@ Public Class CarnicasWelvalin
             Next
 
             Excel.visible = True
-            mensaje = "Proceso finalizado con éxito." + vbCrLf + "Líneas procesadas : " + datos.Length.ToString
+            mensaje = "Proceso finalizado con éxito." + vbCrLf + "Líneas procesadas : " + File.ReadAllLines(origen).Length.ToString
             Return True
         Catch ex As Exception
             mensaje = "Se ha producido un error."

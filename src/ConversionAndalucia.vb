@@ -306,7 +306,7 @@ Public Class ConversionAndalucia
         Loop
         Dim _Leer As New StreamReader(origen)
         Dim _Escribir As New StreamWriter(_FiltroProcesar)
-        _Escribir.WriteLine("ID;Iden_elec;Pais;NumExplo;FNaci;FId;Espe;Espe_ID;Dupli;Raza;Tipo_Iden;Tec;Cr;Sexo;Cebo")
+        _Escribir.WriteLine("ID;Iden_elec;Pais;NumExplo;FNaci;FId;Espe;Espe_ID;Dupli;Raza;Tipo_Iden;Tec;Cr;Sexo;Cebo;")
         Dim linea As String
         Dim _CadenaEscribir As String
         Do Until _Leer.EndOfStream

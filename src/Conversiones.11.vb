@@ -298,11 +298,10 @@ Partial Public Class conversiones
             lector = Nothing
             escritor.Close()
 
-            ' The cut rows replace the original file under the same path, which stays in
-            ' FicherosSeparados.
+            ' The cut rows replace the file cut (a split file or the source's copy) under the
+            ' same path, which stays in FicherosSeparados.
             File.Delete(ruta)
             Rename(ruta & ".tmp", ruta)
-            ruta = ruta.Replace(".txt", "_" & formatoseperado(0).ToString & ".txt")
         End If
     End Sub
     Public Sub CorteHorizontal(ByVal formato As String, ByVal RutaOrigen As String)
@@ -439,10 +438,11 @@ Partial Public Class conversiones
 
             lector.Close()
         Else
-            Files.Add(RutaOrigen)
+            Files.Add(RutaOrigen.Replace(".txt", "_" & formatoseperado(0).ToString & ".txt"))
+            File.Copy(RutaOrigen, Files(0), True)
         End If
 
-        ' Every file produced, or the untouched source, goes through the column cut.
+        ' Every file produced, or a copy of the source, goes through the column cut.
         For i = 0 To Files.Count - 1 Step 1
             CorteVertical(formato, Files.Item(i).ToString)
         Next

@@ -462,6 +462,7 @@ Partial Public Class conversiones
         miAry = New Aries(Me)
         bRes = miAry.CrearFicheroRmtg(archivoTmp, explotacion)
         File.Delete(archivoTmp)
+        escribe_mensaje(bRes, If(bRes.StartsWith("El proceso"), Color.Blue, Color.Red))
     End Sub
 
     Private Sub CampoOvino()

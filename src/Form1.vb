@@ -812,7 +812,7 @@ Partial Public Class Form1
                 End If
             End If
             '' ISAGRI(RG-Corderos)
-            cabecera = "^\w{0,15};\w{0,1};\d{0,3};([0-9]{2}/[0-9]{2}/[0-9]{4}){0,1};\w{0,4};\w{0,7};\w{0,1};[\w|\W]{0,9};([0-9]{2}/[0-9]{2}/[0-9]{4}){0,1};\w{0,9};\d{0,10};"
+            cabecera = "^\w{0,15};\w{0,1};\d{0,3};([0-9]{2}/[0-9]{2}/[0-9]{4}){0,1};\w{0,7};\w{0,7};\w{0,1};[\w|\W]{0,9};([0-9]{2}/[0-9]{2}/[0-9]{4}){0,1};\w{0,9};\d{0,10};"
             If ebuscar.MatchRegex(primeralinea, cabecera) Then
                 If cabecera.Split(";").Length = primeralinea.Split(";").Length Then
                     lista_conversores.Add("ISAGRI(RG-Corderos)")

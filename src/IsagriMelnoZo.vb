@@ -69,8 +69,8 @@ Public Class IsagriMelnoZo
                 ' wording, whatever field 8 held.
                 If linea(9) <> "" And linea(10) <> "" Then
                     CausaSalida = Causa("venta")
-                    NombreDestino = getCliente(linea(9))
-                    NIFDestino = linea(10)
+                    NombreDestino = getCliente(linea(10))
+                    NIFDestino = linea(11)
                 Else
                     NombreDestino = ""
                     NIFDestino = ""

@@ -91,10 +91,10 @@ Public Class Meldedor_NUEVO4
         objApp = CreateObject("Excel.Application")
         objLibro = objApp.Workbooks.Open(My.Application.Info.DirectoryPath & "\Data\PlanLgns_NUEVO4.xls")
         objHojaOperaciones = objLibro.Worksheets(1)
-        ' Data starts at row 5; e.g. 3 lines leave contador at 2, giving B5:P7. Excel fills the 15
+        ' Data starts at row 5; e.g. 3 lines leave contador at 2, giving B5:Q7. Excel fills the 16
         ' columns from the left of the array. With no lines contador stays -1 and no values are
         ' written.
-        Rango = objHojaOperaciones.Range("B" & 5 & ":P" & contador + 5)
+        Rango = objHojaOperaciones.Range("B" & 5 & ":Q" & contador + 5)
         If contador > -1 Then Rango.Value = miExcel
 
         With Rango

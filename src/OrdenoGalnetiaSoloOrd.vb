@@ -149,6 +149,7 @@ Class OrdenoGalnetiaSoloOrd
             Next
 
             escritura.WriteLine(aOrdenar(h))
+            aOrdenar.RemoveAt(h)
         Next
 
         escritura.Close()

@@ -458,9 +458,8 @@ Public Class RIIAOC
                 .value = _lineas
                 .columns.autofit()
             End With
-            ' No separator is added before "RIIAOC", so a Destino setting must end with a
-            ' backslash. The default does.
-            Dim dest As String = iniaccess.INIRead(My.Application.Info.DirectoryPath & "\settings.ini", "General", "Destino", My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\") + "RIIAOC"
+            Dim dest As String = iniaccess.INIRead(My.Application.Info.DirectoryPath & "\settings.ini", "General", "Destino", My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\")
+            dest &= If(dest.EndsWith("\"), "RIIAOC", "\RIIAOC")
             If Not Directory.Exists(dest) Then
                 Directory.CreateDirectory(dest)
             End If
@@ -525,7 +524,8 @@ Public Class RIIAOC
                 .value = _lineas
                 .columns.autofit()
             End With
-            Dim dest As String = iniaccess.INIRead(My.Application.Info.DirectoryPath & "\settings.ini", "General", "Destino", My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\") + "RIIAOC"
+            Dim dest As String = iniaccess.INIRead(My.Application.Info.DirectoryPath & "\settings.ini", "General", "Destino", My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\")
+            dest &= If(dest.EndsWith("\"), "RIIAOC", "\RIIAOC")
             If Not Directory.Exists(dest) Then
                 Directory.CreateDirectory(dest)
             End If
@@ -722,7 +722,8 @@ Public Class RIIAOC
             ' Data starts on row 3 of the template, so n kept rows fill A3:O(n+2). For example, 10
             ' rows give A3:O12.
             ws.Range("A3:O" & lineasValidas + 2).value = _lineas
-            Dim dest As String = iniaccess.INIRead(My.Application.Info.DirectoryPath & "\settings.ini", "General", "Destino", My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\") + "RIIAOC"
+            Dim dest As String = iniaccess.INIRead(My.Application.Info.DirectoryPath & "\settings.ini", "General", "Destino", My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\")
+            dest &= If(dest.EndsWith("\"), "RIIAOC", "\RIIAOC")
             If Not Directory.Exists(dest) Then
                 Directory.CreateDirectory(dest)
             End If

@@ -299,9 +299,9 @@ Public Class Extremadura2
                 ''/////////////compruebo la especie y si no es ovino lo paso por el caprino//////
                 str = str & compruebaEspecie(datos(2)) & "|"
                 ''///////////////////rellenamos la columna de raza///////////////////////////////////////////////
-                If datos(2) = "2" Then
+                If datos(2) = "2" Or datos(2) = "0" Then
                     str = str & RazaOvino(datos(3)) & "||"
-                ElseIf datos(2) = "3" Then
+                ElseIf datos(2) = "3" Or datos(2) = "1" Then
                     str = str & "|" & RazaCaprino(datos(4)) & "|"
                 End If
                 ''//////////////////////////////////Sexo del animal//////////////////////////////////////////////
