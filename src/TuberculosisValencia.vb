@@ -44,7 +44,7 @@ Public Class TuberculosisValencia
     Private Sub Convertir()
         Dim lineas() As String = File.ReadAllLines(origen)
         Dim salida As New List(Of String)
-        salida.Add("Explotacion;Crotal;Chip;Especie;Nacimiento;Identificacion;Sexo;Aviar0;Aviar72;Bovina0;Bovina72;Resultado;Campo12;Tubo;Campo15;Campo16;Veterinario;Inoculacion;Lectura")
+        salida.Add("Explotacion;Chip;Crotal;Especie;Nacimiento;Identificacion;Sexo;Aviar0;Aviar72;Bovina0;Bovina72;Resultado;Campo12;Tubo;Campo15;Campo16;Veterinario;Inoculacion;Lectura")
         Dim fechas As String = ";" & txtVeterinario.Text & ";" & dtpInoculacion.Value.ToString("dd/MM/yyyy") & ";" & dtpLectura.Value.ToString("dd/MM/yyyy")
         For j As Integer = 0 To lineas.Length - 1
             If lineas(j).Trim = "" Then Continue For

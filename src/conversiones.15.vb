@@ -137,7 +137,31 @@ Partial Public Class conversiones
         Catch ex As Exception
             miErrorLaRioja = miRioja.getError
             escribe_mensaje(ex.Message, Color.Red)
+            If miErrorLaRioja IsNot Nothing Then genera_controles_LaRioja(tipo)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' The correction screen of genera_controles_SELBERIX for the value ErrorLaRioja points at;
+    ''' Aceptar mends the file and runs variant tipo again.
+    ''' </summary>
+    Private Sub genera_controles_LaRioja(ByVal tipo As Integer)
+        Dim lbl As New Label With {.AutoSize = False, .BackColor = Color.Transparent, .ForeColor = Color.Blue, .TextAlign = ContentAlignment.TopCenter, .Text = "Introduce el valor correcto.", .Location = New Point(225, 70), .Width = 150, .Height = 40}
+        Dim txt As New TextBox With {.Name = "txtLaRioja", .Location = New Point(255, 110), .Width = 80}
+        Dim chkTodos As New CheckBox With {.Name = "chkLaRioja", .Text = "Aplicar a todos los registros con el mismo error.", .Checked = True, .BackColor = Color.Transparent, .ForeColor = Color.Blue, .AutoSize = False, .Width = 160, .Height = 30, .Location = New Point(225, 135)}
+        Dim OK As New Lybra.Forms.Controls.HoverGradientButton With {.Name = "cmdAceptarLaRioja", .Text = "Aceptar", .Height = 30, .Width = 100, .ForeColor = Color.Blue, .BorderStyle = BorderStyle.FixedSingle, .Location = New Point(245, 165)}
+        AddHandler OK.Click, Sub() aceptar_LaRioja_click(tipo, txt.Text, chkTodos.Checked)
+        Me.GradientPanelXP1.Controls.AddRange({lbl, txt, chkTodos, OK})
+        Me.Width = 400
+    End Sub
+
+    ' Clears the controls right of x 220, as aceptar_SELBERIX_click does, then mends and reruns.
+    Private Sub aceptar_LaRioja_click(ByVal tipo As Integer, ByVal nuevoValor As String, ByVal todos As Boolean)
+        For i As Integer = Me.GradientPanelXP1.Controls.Count - 1 To 0 Step -1
+            If Me.GradientPanelXP1.Controls.Item(i).Location.X > 220 Then Me.GradientPanelXP1.Controls.RemoveAt(i)
+        Next
+        Me.Width = 236
+        If miErrorLaRioja.Corregir(nuevoValor, todos) Then LaRioja(tipo)
     End Sub
 
 #Region "Aries"
