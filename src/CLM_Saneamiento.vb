@@ -118,8 +118,7 @@ Public Class CLM_Saneamiento
         End If
 
         ' Splitting on vbCr leaves a leading line feed on every record after the first. Trim
-        ' removes it where a group is started. Elsewhere it only affects field 0, so comparing
-        ' field 2, the farm, still matches.
+        ' removes it.
         lineas = arch.Split(vbCr)
         Dim arrayaux As New ArrayList
 
@@ -136,7 +135,7 @@ Public Class CLM_Saneamiento
                         ' order of first appearance.
                         If linex.Split("|")(2) = arrayaux(j).ToString.Split(vbCr)(0).Split("|")(2) Then
                             agregado = True
-                            arrayaux(j) = arrayaux(j).ToString & linex & vbCrLf
+                            arrayaux(j) = arrayaux(j).ToString & linex.Trim & vbCrLf
                         End If
                     Next
                     If agregado = False Then arrayaux.Add(linex.Trim & vbCrLf)
@@ -355,15 +354,15 @@ My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\Unitransfer") &
                             If array(7 + conBusquedas).Length > 5 Then
                                 ' Breed text is cut to six characters after the "O." or "C. "
                                 ' prefix.
-                                datosHojas(registros, 7 + conBusquedas) = "O." & array(7 + conBusquedas).Substring(0, 6).ToLower
+                                datosHojas(registros, 7) = "O." & array(7 + conBusquedas).Substring(0, 6).ToLower
                             Else
-                                datosHojas(registros, 7 + conBusquedas) = "O." & array(7 + conBusquedas).ToLower
+                                datosHojas(registros, 7) = "O." & array(7 + conBusquedas).ToLower
                             End If
                         Else
                             If array(8 + conBusquedas).Length > 5 Then
-                                datosHojas(registros, 7 + conBusquedas) = "C. " & array(8 + conBusquedas).Substring(0, 6).ToLower
+                                datosHojas(registros, 7) = "C. " & array(8 + conBusquedas).Substring(0, 6).ToLower
                             Else
-                                datosHojas(registros, 7 + conBusquedas) = "C. " & array(8 + conBusquedas).ToLower
+                                datosHojas(registros, 7) = "C. " & array(8 + conBusquedas).ToLower
                             End If
                         End If
                         datosHojas(registros, 8) = array(14 + conBusquedas)

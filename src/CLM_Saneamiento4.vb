@@ -64,6 +64,10 @@ Public Class CLM_Saneamiento4
         archivo = _archivo
     End Sub
 
+    Public Function getError() As ErrorCLM
+        Return miError
+    End Function
+
     ''' <summary>
     ''' Normalises a tag code, or returns Nothing when it cannot. 15 digits get "A0040000" in front.
     ''' 23 digits get their first character replaced by "A". Two characters plus 12 digits get

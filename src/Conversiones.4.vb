@@ -29,6 +29,7 @@ Partial Public Class conversiones
 
         miCLM = New CLM_Saneamiento4(Me, origenCLM)
 
+        Try
         Select Case tipo
         Case TipoCLM.Saneamiento
             bRes = miCLM.Saneamiento()
@@ -45,8 +46,10 @@ Partial Public Class conversiones
             Case TipoCLM.Perdidas
                 bRes = miCLM.InformePerdidas(origenCLM)
         End Select
+        Catch ex As Exception
+            ErrorCLMS2(miCLM, ex.Message)
+        End Try
 
-        ' Only success is reported here. A failed run writes no message from this method.
         If bRes Then
             escribe_mensaje(miCLM.ToString, Color.Blue)
         End If

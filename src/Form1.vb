@@ -25,8 +25,9 @@ Partial Public Class Form1
         ' The same path is rebuilt wherever a companion log is needed.
         primeralinea = ebuscar.PrimeraLineaTexto(ficheroconversor & "\" & LDatos.SelectedItems(0).Text, TieneCabeceras(ficheroconversor & "\" & LDatos.SelectedItems(0).Text))
         ' The list is emptied first so that detecting another file does not keep the converters
-        ' found for the previous one.
+        ' found for the previous one, nor its column shift.
         lista_conversores.Clear()
+        clmConBusquedas = 0
         ' idioma is upper-cased before the comparison, so "es-ES", "ES-es" and "es-es" all run the
         ' Spanish layouts. Any other value runs only the Italy block. The Elbroc check at the end
         ' of the method runs for every language.

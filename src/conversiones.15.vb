@@ -231,6 +231,7 @@ Partial Public Class conversiones
             tipoError = If(esLog, "Explo_CLMSL", "Explo_CLMS")
         ElseIf mensaje = "Especie no válida" Then
             tipoError = "Especie_CLMR"
+            miErrorCLM = New ErrorCLM(OrigenCLM(esLog), lineaError - 1, 6 + ClmConBusquedas, ErrorCLM.TipoErrorCLM.Especie, _Especie, If(esLog, ErrorCLM.TipoArchivoCLM.Log, ErrorCLM.TipoArchivoCLM.Table))
         Else
             Exit Sub
         End If
@@ -271,7 +272,7 @@ Partial Public Class conversiones
     ''' <summary>
     ''' The converter keeps the located error; its kind picks the correction screen.
     ''' </summary>
-    Private Sub ErrorCLMS2(ByVal miCLM As CLM_Saneamiento2, ByVal mensaje As String)
+    Private Sub ErrorCLMS2(ByVal miCLM As Object, ByVal mensaje As String)
         escribe_mensaje(mensaje, Color.Red)
         miErrorCLM = miCLM.getError
         If miErrorCLM Is Nothing Then Exit Sub

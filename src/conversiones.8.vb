@@ -467,7 +467,7 @@ Partial Public Class conversiones
     End Sub
 
     ''' <summary>
-    ''' Same as CorregirExplotacionCLMS, but on column 7 of the log file with no column offset.
+    ''' Same as CorregirExplotacionCLMS, but on column 7 of the error's file, with no column offset.
     ''' </summary>
     Private Sub CorregirExplotacionCLMS2()
         Dim newDNI As String = txtDNI.Text.ToUpper
@@ -486,7 +486,7 @@ Partial Public Class conversiones
         End If
         Dim origenAux As String
         If tipoError = "Explo_CLMS2" Then
-            origenAux = origen.Replace(".txt", " log.txt")
+            origenAux = miErrorCLM.getarchivo
         End If
         Dim ArchivoCorregido() As String = IO.File.ReadAllLines(origenAux)
         If chkTodos IsNot Nothing Then
@@ -519,45 +519,11 @@ Partial Public Class conversiones
         End If
         IO.File.Delete(origenAux)
         IO.File.WriteAllLines(origenAux, ArchivoCorregido)
-        If tipoError = "Explo_CLMS2" And origenAux.ToLower.Contains("log") = False Then
-            origenAux = origen.Replace(".txt", " log.txt")
-            ArchivoCorregido = IO.File.ReadAllLines(origenAux)
-            If chkTodos IsNot Nothing Then
-                If chkTodos.Checked Then
-                    For fila As Integer = 0 To ArchivoCorregido.Length - 1
-                        Dim linea() As String = ArchivoCorregido(fila).Split(";")
-                        If linea(7) = _Explotacion Then linea(7) = newDNI
-                        ArchivoCorregido(fila) = ""
-                        For i As Integer = 0 To linea.Length - 2
-                            ArchivoCorregido(fila) &= linea(i) & ";"
-                        Next
-                    Next
-                Else
-                    Dim linea() As String = ArchivoCorregido(lineaError - 1).Split(";")
-                    linea(7) = newDNI
-                    Dim nuevaLinea As String = ""
-                    For Each campo As String In linea
-                        nuevaLinea &= campo & ";"
-                    Next
-                    ArchivoCorregido(lineaError - 1) = nuevaLinea.Remove(nuevaLinea.Length - 1)
-                End If
-            Else
-                Dim linea() As String = ArchivoCorregido(lineaError - 1).Split(";")
-                linea(7) = newDNI
-                Dim nuevaLinea As String = ""
-                For Each campo As String In linea
-                    nuevaLinea &= campo & ";"
-                Next
-                ArchivoCorregido(lineaError - 1) = nuevaLinea.Remove(nuevaLinea.Length - 1)
-            End If
-            IO.File.Delete(origenAux)
-            IO.File.WriteAllLines(origenAux, ArchivoCorregido)
-        End If
         escribe_mensaje("Se ha corregido el archivo. Inicie de nuevo el proceso...", Color.Blue)
     End Sub
 
     ''' <summary>
-    ''' Species fix for CLM files, in column 4 plus ClmConBusquedas.
+    ''' Species fix for CLM files, in column 6 plus ClmConBusquedas of the error's file.
     ''' </summary>
     Private Sub CorregirEspecieCLMR()
         Dim newEspecie As String = cmbRazas.Text.ToUpper
@@ -572,7 +538,7 @@ Partial Public Class conversiones
         Update()
         Dim origenAux As String
         If tipoError = "Especie_CLMR" Then
-            origenAux = origen
+            origenAux = miErrorCLM.getarchivo
         End If
         Dim ArchivoCorregido() As String = IO.File.ReadAllLines(origenAux)
         If chkTodos IsNot Nothing Then
@@ -581,7 +547,7 @@ Partial Public Class conversiones
                     Dim linea() As String = ArchivoCorregido(fila).Split(";")
                     ' Only the first character of the upper-cased choice is written, e.g. "ovino"
                     ' becomes "O".
-                    If linea(4 + ClmConBusquedas) = _Especie Then linea(4 + ClmConBusquedas) = newEspecie(0)
+                    If linea(6 + ClmConBusquedas) = _Especie Then linea(6 + ClmConBusquedas) = newEspecie(0)
                     ArchivoCorregido(fila) = ""
                     For i As Integer = 0 To linea.Length - 2
                         ArchivoCorregido(fila) &= linea(i) & ";"
@@ -590,7 +556,7 @@ Partial Public Class conversiones
             Else
                 Dim linea() As String = ArchivoCorregido(lineaError - 1).Split(";")
 
-                linea(ClmConBusquedas + 4) = newEspecie(0)
+                linea(ClmConBusquedas + 6) = newEspecie(0)
                 Dim nuevaLinea As String = ""
                 For Each campo As String In linea
                     nuevaLinea &= campo & ";"
@@ -599,7 +565,7 @@ Partial Public Class conversiones
             End If
         Else
             Dim linea() As String = ArchivoCorregido(lineaError - 1).Split(";")
-            linea(ClmConBusquedas + 4) = newEspecie(0)
+            linea(ClmConBusquedas + 6) = newEspecie(0)
 
             Dim nuevaLinea As String = ""
             For Each campo As String In linea

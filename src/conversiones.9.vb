@@ -21,7 +21,7 @@ Partial Public Class conversiones
 
         Dim archivo As String
 
-        If tipoError = "Especie_CLMS2" Then archivo = origen
+        If tipoError = "Especie_CLMS2" Then archivo = miErrorCLM.getarchivo
 
         Dim strLista As String() = File.ReadAllLines(archivo)
         ' If chkTodos was never created, only the reported error line is changed.
@@ -79,9 +79,8 @@ Partial Public Class conversiones
         Me.Width = 226
         Me.Update()
 
-        ' The sex fix edits the log file beside the source, e.g. "a.txt" becomes "a log.txt".
-        ' Replace acts on every ".txt" in the path.
-        Dim archivo As String = origen.Replace(".txt", " log.txt")
+        ' The sex fix edits the file that holds the error.
+        Dim archivo As String = miErrorCLM.getarchivo
         Dim strLista As String() = File.ReadAllLines(archivo)
         If Not chkTodos Is Nothing Then
             If chkTodos.Checked = True Then
