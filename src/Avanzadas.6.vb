@@ -761,13 +761,13 @@ Partial Public Class Avanzadas
         objWorksheet.Rows("1:3").Delete
         ' The trimmed sheet is saved under a new name, for example C:\IN\lote.xls becomes
         ' C:\IN\lote_.xls. Closing without saving leaves the source file unchanged.
-        objWorkbook.SaveAs(ruta.Replace(".xls", "_.xls"))
+        objWorkbook.SaveAs(ruta.Insert(ruta.LastIndexOf("."), "_"))
         objWorkbook.Close(False)
         objFSO.Quit()
-        Dim traducido As String = InversoMeldedor(ruta.Replace(".xls", "_.xls"))
+        Dim traducido As String = InversoMeldedor(ruta.Insert(ruta.LastIndexOf("."), "_"))
         Dim preparado As String = PrepararFichero(traducido)
         ' The intermediate copy is deleted only after PrepararFichero has produced its output.
-        File.Delete(ruta.Replace(".xls", "_.xls"))
+        File.Delete(ruta.Insert(ruta.LastIndexOf("."), "_"))
         Return preparado
     End Function
 
