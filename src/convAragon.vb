@@ -115,9 +115,9 @@ Public Class convAragon
         'ACTUALIZACIÓN PARA IDENTIFICAR ANIMALES NUEVOS DIFERENTES
         Dim ruta_destino As String
         If SoloNuevos = True Then
-            ruta_destino = Ruta.Replace(".txt", "_Aragón_Nuevos.txt")
+            ruta_destino = Ruta.Insert(Ruta.LastIndexOf("."), "_Aragón_Nuevos")
         Else
-            ruta_destino = Ruta.Replace(".txt", "_Aragón.txt")
+            ruta_destino = Ruta.Insert(Ruta.LastIndexOf("."), "_Aragón")
         End If
         Dim writer As New IO.StreamWriter(ruta_destino)
         Dim salida As String
