@@ -57,7 +57,8 @@ Public Class AvanzadasTests
 
     <Fact>
     Public Sub TablaPrincipalTxtCompletaYPorColumnas()
-        Dim datos As String = Fichero("d.txt", "724000012345678;01/02/2020;ES000000000001;", "724000012345679;03/04/2021;ES000000000002;")
+        ' The header line is skipped both for the whole file and by columns.
+        Dim datos As String = Fichero("d.txt", "Crotal;Fecha;Explotacion;", "724000012345678;01/02/2020;ES000000000001;", "724000012345679;03/04/2021;ES000000000002;")
         Using av = Abrir(False)
             Assert.Equal(av.panelTablaPrincipal.Width, av.Width)
             Elegir(av.cmdExPrincipal, datos)

@@ -45,4 +45,14 @@ Public Module AyudasConversiones
         Return c
     End Function
 
+    ' Fills the correction screen now shown: the value goes into its combo or text box, then Aceptar.
+    Public Function Corregir(ByVal c As universal.conversiones, ByVal valor As String) As Control
+        Dim controles = c.GradientPanelXP1.Controls.Cast(Of Control)()
+        Dim entrada As Control = controles.Last(Function(x) x.Visible AndAlso (TypeOf x Is ComboBox OrElse TypeOf x Is TextBox))
+        If TypeOf entrada Is ComboBox Then Assert.Contains(valor, CType(entrada, ComboBox).Items.Cast(Of Object)().Select(Function(o) o.ToString))
+        entrada.Text = valor
+        Pulsar(controles.Last(Function(x) x.Text = "Aceptar"))
+        Return entrada
+    End Function
+
 End Module

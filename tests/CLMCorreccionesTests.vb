@@ -13,13 +13,6 @@ Public Class CLMCorreccionesTests
         Return destino
     End Function
 
-    ' Fills the correction screen now shown (combo or text box), then Aceptar.
-    Private Shared Sub Corregir(ByVal c As universal.conversiones, ByVal valor As String)
-        Dim controles = c.GradientPanelXP1.Controls.Cast(Of Control)()
-        controles.Last(Function(x) x.Visible AndAlso (TypeOf x Is ComboBox OrElse TypeOf x Is TextBox)).Text = valor
-        Pulsar(controles.Last(Function(x) x.Text = "Aceptar"))
-    End Sub
-
     <Fact>
     Public Sub EspecieYExplotacionSeCorrigenEnSuFicheroYSeReconvierte()
         Dim v1 As String = "{0};XX;;;;{1};{2};;;;;;;;;2019;"

@@ -1,5 +1,5 @@
 ' Converters' outputs on good input where a one-line slip once gave a wrong result, each run from
-' the conversions window (or the send window) on a data file in the layout Form1 offers its label for.
+' the conversions window on a data file in the layout Form1 offers its label for.
 Imports NPOI.HSSF.UserModel
 
 Public Class ConversoresMendsTests
@@ -90,10 +90,8 @@ Public Class ConversoresMendsTests
         Dim destino As String = Nothing
         Dim c = Convertir("andalucia.txt", {Chip & ";ES0000012345678;02/03/2020;12345678Z;040130000001;0;NOEXISTE;;B;01/01/2019;H;AB;2019;"}, "Identificación Andalucia", destino)
         ' The breed's correction screen: a mixed breed, which opens the mixed-breed dialog.
-        Dim controles = c.GradientPanelXP1.Controls.Cast(Of Control)()
-        controles.Last(Function(x) x.Visible AndAlso TypeOf x Is ComboBox).Text = "CTO. MESTIZO"
         Dialogos.AlAbrirse(Of universal.F_AndaluciaMestizo)(Sub(f) Pulsar(f.cmdAceptar))
-        Pulsar(controles.Last(Function(x) x.Text = "Aceptar"))
+        Assert.IsType(Of ComboBox)(Corregir(c, "CTO. MESTIZO"))
         Assert.EndsWith(";Sexo;Cebo;", File.ReadLines(Directory.GetFiles(Path.Combine(destino, "Andalucia")).Single).First)
     End Sub
 
@@ -109,29 +107,6 @@ Public Class ConversoresMendsTests
         Finally
             File.Delete(programa)
         End Try
-    End Sub
-
-    <Fact>
-    Public Sub EnviarPorColumnasSaltaLaCabecera()
-        Dim datos As String = Path.Combine(NuevaCarpeta(), "c.txt")
-        File.WriteAllLines(datos, {"Crotal;Fecha;Explotacion;", "724000012345678;01/02/2020;ES000000000001;"})
-        File.WriteAllLines(Path.Combine(Carpeta, "programas", "cabecera.prg"), {"NOMBRE_PRUEBA", "CAMPOS_3"})
-        Dim principal As universal.Form1 = universal.My.MyProject.Forms.Form1
-        principal.Show()
-        principal.Lprogramas.Items.Add("cabecera.prg").Selected = True
-        Using av As New universal.Avanzadas()
-            av.Show()
-            AlAbrirse(Of Form)(Sub(f)
-                                   f.Controls.OfType(Of ComboBox)().First(Function(x) x.DropDownStyle <> ComboBoxStyle.DropDownList).Text = datos.Replace("/", "\")
-                                   CType(f.AcceptButton, Button).PerformClick()
-                               End Sub)
-            Pulsar(av.cmdExPrincipal)
-            av.optColumnas.Checked = True
-            av.radioNuevo.Checked = True
-            av.txtCampos.Text = "3,1"
-            Pulsar(av.cmdAceptar)
-            Assert.Equal({"000000000001;724000012345678;"}, File.ReadAllLines(av.FicheroFinal))
-        End Using
     End Sub
 
 End Class

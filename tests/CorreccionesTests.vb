@@ -11,16 +11,6 @@ Public Class CorreccionesTests
         If Not File.Exists(ruta) OrElse Not File.ReadAllLines(ruta).Contains(linea) Then File.AppendAllText(ruta, linea & vbCrLf)
     End Sub
 
-    ' Fills the correction screen now shown: the value goes into its combo or text box, then Aceptar.
-    Private Shared Function Corregir(ByVal c As universal.conversiones, ByVal valor As String) As Control
-        Dim controles = c.GradientPanelXP1.Controls.Cast(Of Control)()
-        Dim entrada As Control = controles.Last(Function(x) x.Visible AndAlso (TypeOf x Is ComboBox OrElse TypeOf x Is TextBox))
-        If TypeOf entrada Is ComboBox Then Assert.Contains(valor, CType(entrada, ComboBox).Items.Cast(Of Object)().Select(Function(o) o.ToString))
-        entrada.Text = valor
-        Pulsar(controles.Last(Function(x) x.Text = "Aceptar"))
-        Return entrada
-    End Function
-
     Private Shared Function Campos(ByVal destino As String, ByVal fichero As String) As String()
         Return File.ReadAllLines(Path.Combine(destino, fichero), System.Text.Encoding.Default)(0).Split(";"c)
     End Function
