@@ -3,6 +3,8 @@
 ' namespace comes before the imported System.Diagnostics. It asks the system first; where that
 ' throws Win32Exception (no desktop), it shows the path in a plain window: a folder as the list of
 ' its entries, an .xls/.xlsx through the Excel stand-in, any other file as read-only text.
+' The unqualified Shell(x, estilo) binds to universal.Escritorio.Shell the same way: where the
+' system has no such program (Explorer's "/select, a,b,"), it shows the first file's folder.
 Imports System.IO
 
 Namespace universal
@@ -27,6 +29,18 @@ Namespace universal
             Return Nothing
         End Function
     End Class
+
+    Public Module Escritorio
+        Public Function Shell(ByVal orden As String, ByVal estilo As AppWinStyle) As Integer
+            Try
+                Return Interaction.Shell(orden, estilo)
+            Catch ex As FileNotFoundException
+                Dim primero As String = orden.Substring(orden.IndexOf("/select,") + 8).Split(","c)(0).Trim
+                Process.Start(primero.Substring(0, primero.LastIndexOfAny("\/")))
+                Return 0
+            End Try
+        End Function
+    End Module
 
 End Namespace
 

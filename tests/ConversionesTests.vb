@@ -221,6 +221,17 @@ Public Class ConversionesTests
         Assert.Contains("ABC", perdidas)
     End Sub
 
+    ' Two holdings give two listings: their folder is shown and the converter's message ends the run.
+    <Fact>
+    Public Sub SaneamientoClmDeDosExplotacionesMuestraSuCarpeta()
+        Dim destino As String = Nothing
+        Dim c = AbrirClm("724000012345678;1;12;;;;H;450010000001;O;+;-;01/02/2020;;;;;;", destino)
+        File.AppendAllLines(Path.Combine(destino, "sig log.txt"), {"724000012345679;1;;7;;;M;450020000002;C;-;-;01/02/2020;;;;;;"})
+        Ejecutar(c, "Saneamiento CLM ")
+        Assert.Equal("Proceso finalizado correctamente." & vbCrLf & "Listados generados = 2" & vbCrLf & "Total animales = 2", c.label1.Text)
+        Assert.Contains(Application.OpenForms.OfType(Of SustitutoEscritorio.VentanaRuta)(), Function(v) v.Contenido.Lines.SequenceEqual({"ES450010000001 - Ovino.xls", "ES450020000002 - Caprino.xls"}))
+    End Sub
+
     ' A SIGCA table and its log in no known log layout: the "CLM ..." labels read the log.
     Private Shared Function AbrirClm(ByVal log As String, ByRef destino As String) As universal.conversiones
         destino = NuevaCarpeta()
