@@ -20,8 +20,9 @@ Public Class ADSMitaVia
         End If
         Dim destino As String = NombrarFichero(carpeta, origen.Substring(origen.LastIndexOf("\") + 1))
         Dim fOrigen As New StreamReader(origen)
-
-        Dim fDestino As New StreamWriter(destino)
+        Dim fDestino As StreamWriter = Nothing
+        Try
+        fDestino = New StreamWriter(destino)
 
         Dim linea As String = fOrigen.ReadLine
         ' The first line needs at least five fields. An empty file throws here.
@@ -59,9 +60,11 @@ Public Class ADSMitaVia
                 fDestino.WriteLine(lista(contadorInterior))
             Next
         Next
+        Finally
         ' Closed before opening so the written text is flushed.
-        fDestino.Close()
+        If fDestino IsNot Nothing Then fDestino.Close()
         fOrigen.Close()
+        End Try
         Process.Start(destino)
     End Sub
 
