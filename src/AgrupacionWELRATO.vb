@@ -35,7 +35,7 @@ Public Class AgrupacionWELRATO
         Dim lineaslog As String() = IO.File.ReadAllLines(ruta.Replace(".txt", " log.txt"))
 
         'saco todos los datos
-        Dim matriz(lineas.Length * 2, 6) As String
+        Dim matriz(lineas.Length * 4, 6) As String
         ' Row 0 holds the headers. m is the next free data row, and lcor counts the data rows
         ' written.
         matriz(0, 0) = "Oveja"
