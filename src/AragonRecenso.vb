@@ -36,6 +36,9 @@ Public Class AragonRecenso
                 IO.Directory.CreateDirectory(destino)
             Catch ex As Exception
                 padre.label1.Text = "No hay permisos para crear la carpeta"
+                brOrigen.Close()
+                IO.File.Delete(nombreArchivoNuevo)
+                Exit Sub
             End Try
         End If
         destino = destino & "\" & Now.ToString("HHmmss") & ".txt"
