@@ -24,11 +24,11 @@ Public Class Aragon_Inspeccion
             ContFicheros += 1
             ' The replace runs on the current name, so the names tried are "x.csv", then
             ' "x(1).csv", then "x(1)(2).csv".
-            Fichero = Fichero.Replace(".csv", "(" & ContFicheros & ").csv")
+            Fichero = If(Fichero.Contains(".csv"), Fichero.Replace(".csv", "(" & ContFicheros & ").csv"), Fichero & "(" & ContFicheros & ")")
         End While
         Dim lineas() As String = IO.File.ReadAllLines(origen)
         Dim NumLineas As Integer = 0
-        Dim Salida As New IO.StreamWriter(Fichero)
+        Using Salida As New IO.StreamWriter(Fichero)
         Salida.WriteLine("BOLO;EXPLOTACION;CARGADO;LEIDO")
         For f = 0 To lineas.Length - 1
             If (f Mod 10 = 0) Then
@@ -60,6 +60,7 @@ Public Class Aragon_Inspeccion
         resultado = "Proceso finalizado con éxito." & vbNewLine & "Líneas procesadas = " & lineas.Length
         Salida.Flush()
         Salida.Close()
+        End Using
         Return True
     End Function
 
