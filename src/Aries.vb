@@ -163,12 +163,20 @@ Public Class Aries
 
             End Try
 
-            'Paso la Año de nacimiento
-            miLinea(8) = FechaDeNacimiento(miLinea(9))
-            'Paso el sexo
-            'Destino Aries: 01- macho; 02 hembra
-            'Destino UniT : H M
-            miLinea(9) = Sexo(miLinea(10))
+            Try
+                'Paso la Año de nacimiento
+                miLinea(8) = FechaDeNacimiento(miLinea(9))
+                'Paso el sexo
+                'Destino Aries: 01- macho; 02 hembra
+                'Destino UniT : H M
+                miLinea(9) = Sexo(miLinea(10))
+            Catch es As Exception
+                'Cerrar ficheros, borrar fichero, y avisar de error y abortar
+                Ficheroentrada.Close()
+                Salida.Close()
+                IO.File.Delete(ficheroSalida)
+                Return "Error en el sexo del animal." & vbCr & "(Línea: " & Contador & ")"
+            End Try
             'grabo la linea
             Dim Escritura As String = "[|"
             ' Only fields 0 to 9 are written, as "[|f0|...|f9|]". Field 10 must still exist
@@ -213,8 +221,8 @@ Public Class Aries
     End Function
 
     ''' <summary>
-    ''' Accepts full words or initials. Anything else throws an Exception that is not caught in
-    ''' CrearFicheroRmtg.
+    ''' Accepts full words or initials. Anything else throws an Exception, which CrearFicheroRmtg
+    ''' reports as an error for the line.
     ''' </summary>
     Private Function Sexo(ByVal _Sexo As String) As String
         Select Case _Sexo.ToUpper
