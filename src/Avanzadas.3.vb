@@ -29,7 +29,9 @@ Partial Public Class Avanzadas
 
             ' The header line is skipped so the split below counts fields in the first data line.
             If Cabeceras = True Then objStreamReader.ReadLine()
-            primeraLinea = objStreamReader.ReadLine.Split(";"c)
+            Dim lineaLeida As String = objStreamReader.ReadLine()
+            If lineaLeida Is Nothing Then lineaLeida = ""
+            primeraLinea = lineaLeida.Split(";"c)
 
 
             ' One less than the number of pieces is stored, so "a;b;c" gives 2.
