@@ -25,7 +25,7 @@ Partial Public Class Avanzadas
             ' Only the first line is read, as the header. camposEnFicheroLog is the element count
             ' minus one, so a header ending in ";" counts only real fields. For example, "a;b;c;"
             ' splits into 4 and gives 3.
-            primeraLineaLOG = (objReader.ReadLine()).Split(";") 'cogemos los campos en vez de ; porque no se cuales son 
+            primeraLineaLOG = (If(objReader.ReadLine(), "")).Split(";") 'cogemos los campos en vez de ; porque no se cuales son 
             camposEnFicheroLog = primeraLineaLOG.Length - 1
             lblIndicarLog.Text = m.GetString("Columnas") & camposEnFicheroLog & ")"
             objReader.Close() : objReader.Dispose() : objReader = Nothing
@@ -148,7 +148,7 @@ Partial Public Class Avanzadas
                         Next
                         If existe Then
                             ' The letter is mapped to a 0-based header index, so "B" gives 1.
-                            txtPrevisualizacion.Text += PrimeraLineaExcel(Asc(letraA) - 65) & ";"
+                            txtPrevisualizacion.Text += PrimeraLineaExcel(i - 65) & ";"
                         Else
                             ' Keeping positions writes an empty field for each unmarked column, so
                             ' every header stays at its original place.
@@ -170,7 +170,7 @@ Partial Public Class Avanzadas
                             If existeColumna(e) = letraA Then existe = True : Exit For
                         Next
                         If existe Then
-                            txtPrevisualizacion.Text += PrimeraLineaExcel(Asc(letraA) - 65) & ";"
+                            txtPrevisualizacion.Text += PrimeraLineaExcel(i - 65) & ";"
                         End If
                     Next
                 End If
@@ -206,7 +206,7 @@ Partial Public Class Avanzadas
                             If existeColumna(e) = letraA Then existe = True : Exit For
                         Next
                         If existe Then
-                            txtPrevisualizacionLOG.Text += primeraLineaExcelLog(Asc(letraA) - 65) & ";"
+                            txtPrevisualizacionLOG.Text += primeraLineaExcelLog(i - 65) & ";"
                         Else
                             txtPrevisualizacionLOG.Text += ";"
                         End If
@@ -226,7 +226,7 @@ Partial Public Class Avanzadas
                             If existeColumna(e) = letraA Then existe = True : Exit For
                         Next
                         If existe Then
-                            txtPrevisualizacionLOG.Text += primeraLineaExcelLog(Asc(letraA) - 65) & ";"
+                            txtPrevisualizacionLOG.Text += primeraLineaExcelLog(i - 65) & ";"
                         End If
                     Next
                 End If
@@ -255,10 +255,10 @@ Partial Public Class Avanzadas
             For comprobacion As Integer = 0 To campos.Length - topedifdos
                 Try
                     Dim num As Long = Long.Parse(campos(comprobacion))
-                    ' A field number above the header count stops the preview. The bad entry is
-                    ' kept in ValorDelError, and the box flashes red and is then set back to
-                    ' LightCyan.
-                    If num > camposEnFicheroLog Then
+                    ' A field number above the header count or below 1 stops the preview. The bad
+                    ' entry is kept in ValorDelError, and the box flashes red and is then set back
+                    ' to LightCyan.
+                    If num > camposEnFicheroLog OrElse num < 1 Then
                         ValorDelError = campos(comprobacion)
                         txtPrevisualizacionLOG.Text = m.GetString("Error num campos")
                         txtPrevisualizacionLOG.BackColor = Color.Red
@@ -321,7 +321,7 @@ Partial Public Class Avanzadas
                     Dim num As Long = Long.Parse(campos(comprobacion))
                     ' This check must finish over all entries before the text box is cleared
                     ' below, so an invalid list leaves only the error message.
-                    If num > Me.camposEnFichero Then
+                    If num > Me.camposEnFichero OrElse num < 1 Then
                         ValorDelError = campos(comprobacion)
                         txtPrevisualizacion.Text = m.GetString("Error num campos")
                         txtPrevisualizacion.BackColor = Color.Red
