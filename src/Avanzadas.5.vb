@@ -11,7 +11,7 @@ Partial Public Class Avanzadas
     ''' </summary>
     Private Sub cmdAceptar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdAceptar.Click
         Dim estado0, estado1 As Boolean
-        ' If the folder can't be created, the main file's path is used as the destination instead.
+        ' If the folder can't be created, the system temp folder is used as the destination instead.
         Dim destino As String = System.AppDomain.CurrentDomain.BaseDirectory & "Temp"
         estado0 = False
 
@@ -25,7 +25,7 @@ Partial Public Class Avanzadas
                 ' This replaces every existing attribute with Hidden alone.
                 di.Attributes = FileAttributes.Hidden
             Catch ex As Exception
-                destino = txtRutaPrincipal.Text
+                destino = Path.GetTempPath().TrimEnd("\"c)
             End Try
         End If
 
@@ -48,6 +48,9 @@ Partial Public Class Avanzadas
                 ' This is checked before the reader opens. A header line is skipped and never
                 ' written to the output.
                 hayCabeceras = varios.TieneCabeceras(StringFichero)
+                archivoalee = Nothing
+                archivoescribe = Nothing
+                Try
                 archivoalee = New StreamReader(StringFichero)
                 archivoescribe = New StreamWriter(StringFichero & ".tmp")
                 If hayCabeceras = True Then
@@ -78,6 +81,10 @@ Partial Public Class Avanzadas
                 ' by the rewritten one.
                 archivoalee.Close()
                 archivoescribe.Close()
+                Finally
+                    If archivoalee IsNot Nothing Then archivoalee.Close()
+                    If archivoescribe IsNot Nothing Then archivoescribe.Close()
+                End Try
                 File.Delete(StringFichero)
                 Rename(StringFichero & ".tmp", StringFichero)
 
