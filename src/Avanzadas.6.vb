@@ -57,6 +57,8 @@ Partial Public Class Avanzadas
                 End While
             Catch ex As Exception
                 MsgBox(m.GetString("E_adaptacion"), MsgBoxStyle.Critical, "ERROR")
+                objWorkbook.close(False)
+                objFSO.Quit
                 Return Nothing
             End Try
         End If
@@ -77,7 +79,7 @@ Partial Public Class Avanzadas
             Try
                 Directory.CreateDirectory(rutaTmp)
             Catch ex As Exception
-                rutaTmp = txtRutaPrincipal.Text
+                rutaTmp = Path.GetTempPath()
             End Try
         End If
 
@@ -122,7 +124,7 @@ Partial Public Class Avanzadas
 
     Private Sub TextBox1_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtCampos.KeyPress
         If Char.IsDigit(e.KeyChar) = False And e.KeyChar <> "," And e.KeyChar <> vbBack Then
-
+            If Not Char.IsControl(e.KeyChar) Then e.Handled = True
             Exit Sub
         Else
             Try
@@ -142,7 +144,7 @@ Partial Public Class Avanzadas
 
     Private Sub TxtCamposLog_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtCamposLOG.KeyPress
         If Char.IsDigit(e.KeyChar) = False And e.KeyChar <> "," And e.KeyChar <> vbBack Then
-
+            If Not Char.IsControl(e.KeyChar) Then e.Handled = True
             Exit Sub
         Else
             Try
@@ -212,7 +214,7 @@ Partial Public Class Avanzadas
             Try
                 Directory.CreateDirectory(rutaTmp)
             Catch ex As Exception
-                rutaTmp = txtRutaPrincipal.Text
+                rutaTmp = Path.GetTempPath()
             End Try
 
         End If
@@ -256,6 +258,7 @@ Partial Public Class Avanzadas
         Dim sr As New StreamReader(ArchivoOriginal)
         If varios.TieneCabeceras(ArchivoOriginal) Then sr.ReadLine()
         Dim sw As New StreamWriter(ArchivoTemporal)
+        Try
         While Not sr.EndOfStream
             Dim Campos() As String = sr.ReadLine.Split(";")
             Dim linea As String = ""
@@ -301,8 +304,10 @@ Partial Public Class Avanzadas
             sw.WriteLine(linea)
 
         End While
+        Finally
         sr.Close()
         sw.Close()
+        End Try
         sr.Dispose()
         sw.Dispose()
         Return ArchivoTemporal
@@ -359,6 +364,7 @@ Partial Public Class Avanzadas
 
         Dim sr As New StreamReader(ArchivoOriginal)
         Dim sw As New StreamWriter(ArchivoTemporal)
+        Try
         While Not sr.EndOfStream
             Dim Campos() As String = sr.ReadLine.Split(";")
             Dim linea As String = ""
@@ -398,8 +404,10 @@ Partial Public Class Avanzadas
             sw.WriteLine(linea)
 
         End While
+        Finally
         sr.Close()
         sw.Close()
+        End Try
         sr.Dispose()
         sw.Dispose()
         Return ArchivoTemporal
