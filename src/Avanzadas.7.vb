@@ -7,6 +7,7 @@ Partial Public Class Avanzadas
     '	FUNCION CONVERSION DE EXCEL A TXT
     Function xls_txt(ByVal RutaDeFichero As String) As String
         Dim xlApp As Object = CreateObject("Excel.Application")
+        Try
         Dim xlBook As Object = xlApp.Workbooks.Open(RutaDeFichero)
         Dim xlHoja As Object = xlBook.Worksheets(1)
 
@@ -111,7 +112,7 @@ Partial Public Class Avanzadas
             Try
                 Directory.CreateDirectory(rutaTemp)
             Catch ex As Exception
-                rutaTemp = txtRutaPrincipal.text
+                rutaTemp = Path.GetTempPath()
             End Try
         End If
         ' The fallback folder text is prefixed as it is, so it has to end with a separator.
@@ -121,6 +122,7 @@ Partial Public Class Avanzadas
         xlbookNew.close(False)
         ' Excel is closed before the saved text file is opened for reading.
         xlApp.Quit()
+        xlApp = Nothing
 
         Dim srom As New StreamReader(RutaDeFicheroTemporal)
         '	QUITAR EL '.TXT' DEL NOMBRE PARA EL FICHERO DEFINITIVO
@@ -153,11 +155,17 @@ Partial Public Class Avanzadas
         swfinaux.Close()
 
         Return RutaDeFicheroTemporal
+        Catch ex As Exception When xlApp IsNot Nothing
+            xlApp.DisplayAlerts = False
+            xlApp.Quit()
+            Throw
+        End Try
     End Function
 
     '	FUNCION CONVERSION DE EXCEL A TXT
     Function xls_txtLOG(ByVal RutaDeFichero As String) As String
         Dim xlApp As Object = CreateObject("Excel.Application")
+        Try
         Dim xlBook As Object = xlApp.Workbooks.Open(RutaDeFichero)
         Dim xlHoja As Object = xlBook.Worksheets(1)
 
@@ -244,7 +252,7 @@ Partial Public Class Avanzadas
             Try
                 Directory.CreateDirectory(rutaTemp)
             Catch ex As Exception
-                rutaTemp = txtRutaPrincipal.text
+                rutaTemp = Path.GetTempPath()
             End Try
         End If
         RutaDeFicheroTemporal = rutaTemp + RutaDeFicheroTemporal.Substring(RutaDeFicheroTemporal.LastIndexOfAny("\/") + 1)
@@ -252,6 +260,7 @@ Partial Public Class Avanzadas
         xlbookNew.SaveAs(RutaDeFicheroTemporal, 24)
         xlbookNew.close(False)
         xlApp.Quit()
+        xlApp = Nothing
 
         Dim srom As New StreamReader(RutaDeFicheroTemporal)
         '	QUITAR EL '.TXT' DEL NOMBRE PARA EL FICHERO DEFINITIVO
@@ -266,6 +275,11 @@ Partial Public Class Avanzadas
         swfinaux.Close()
 
         Return RutaDeFicheroTemporal
+        Catch ex As Exception When xlApp IsNot Nothing
+            xlApp.DisplayAlerts = False
+            xlApp.Quit()
+            Throw
+        End Try
 
     End Function
 
