@@ -15,8 +15,8 @@ Public Class Brilator
         Dim t As Thread = Thread.CurrentThread
         ' The culture is set on the calling thread and stays es-ES after this method returns.
         t.CurrentCulture = New CultureInfo("es-ES")
-        Dim utf7 As New Text.UTF7Encoding
-        ' The file is decoded as UTF-7.
+        Dim utf7 As Text.Encoding = Text.Encoding.Default
+        ' The file is decoded with the system ANSI code page.
         Dim lineas() As String = File.ReadAllLines(origen, utf7)
         Dim cult As CultureInfo = CultureInfo.CurrentCulture
         ' The array has rows 0 to Length+1 and columns 0 to 43. Only 39 header columns are filled,
