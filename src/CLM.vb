@@ -33,14 +33,14 @@ Public Class CLM
         While File.Exists(Destino)
             iArchivo += 1
             ' For example, "x.txt" becomes "x(1).txt", then "x(2).txt", and so on.
-            Destino = Carpeta & origen.Replace(".txt", "(" & iArchivo & ").txt").Substring(origen.LastIndexOf("\"))
+            Destino = Carpeta & "\" & Path.GetFileNameWithoutExtension(origen) & "(" & iArchivo & ")" & Path.GetExtension(origen)
         End While
         Dim lector As StreamReader = New StreamReader(origen)
         Dim escritor As StreamWriter = Nothing
         While (Not lector.EndOfStream)
             Dim lineas As String() = lector.ReadLine().Split(CChar(";"))
             nLineas += 1
-            If Not lineas(9) = "" Then
+            If lineas.Length > 9 AndAlso Not lineas(9) = "" Then
                 If escritor Is Nothing Then
                     escritor = New StreamWriter(Destino)
                 End If
@@ -135,8 +135,8 @@ Public Class CLM
         Catch ex As Exception
             _FechaNac = FN
             _FechaIde = FId
-            If ex.Message = "La fecha de nacimiento no puede ser anterior a la de identificación." Then
-                Throw New Exception("La fecha de nacimiento no puede ser anterior a la de identificación.")
+            If ex.Message = "La fecha de nacimiento tiene que ser anterior a la de identificación." Then
+                Throw New Exception("La fecha de nacimiento tiene que ser anterior a la de identificación.")
             Else
                 Throw New Exception("La fecha de nacimiento y/o de identificación no son válidas.")
             End If
@@ -265,13 +265,13 @@ Public Class CLM
         Dim Destino As String = Carpeta & origen.Substring(origen.LastIndexOf("\")).Replace(".txt", ".Saneamiento.txt")
         While File.Exists(Destino)
             iArchivo += 1
-            Destino = Carpeta & origen.Replace(".txt", "Saneamiento(" & iArchivo & ").txt").Substring(origen.LastIndexOf("\"))
+            Destino = Carpeta & "\" & Path.GetFileNameWithoutExtension(origen) & "Saneamiento(" & iArchivo & ")" & Path.GetExtension(origen)
         End While
         Dim sArray As String()
         Dim escritor As StreamWriter = Nothing
         While (Not lector.EndOfStream)
             sArray = lector.ReadLine.Split(CChar(";"))
-            If Not sArray(12) = "" Then
+            If sArray.Length > 12 AndAlso Not sArray(12) = "" Then
                 nLineas += 1
                 Try
                     If escritor Is Nothing Then
@@ -286,6 +286,8 @@ Public Class CLM
                     ' Any failure shows a dialog and returns Nothing, with no line number.
                     Dim frmError As MsgBoxError = New MsgBoxError("Se ha producido un error inesperado en la conversión de saneamiento. No se creará fichero.")
                     escritor.Close()
+                    lector.Close()
+                    File.Delete(Destino)
                     frmError.ShowDialog()
                     Return Nothing
                 End Try
@@ -347,6 +349,7 @@ Public Class CLM
         nlinea = 0
         ' Only 9-field lines whose second field matches one of the two chip patterns are written.
         ' Other lines are dropped silently.
+        Try
         While Not lector.EndOfStream
             nlinea += 1
             Dim linea As String = lector.ReadLine()
@@ -376,6 +379,11 @@ Public Class CLM
                 End If
             End If
         End While
+        Catch
+            escritor.Close()
+            lector.Close()
+            Throw
+        End Try
         escritor.Close()
         lector.Close()
         Return destino
