@@ -27,9 +27,9 @@ Public Class CLM2
         Dim nombreDestino As String = destino & origen.Substring(origen.LastIndexOf("\"))
         While File.Exists(nombreDestino)
             contador += 1
-            ' The index is taken from the unmodified path, and the "(n)" is inserted after the
-            ' last backslash. For C:\in\a.txt the first retry gives destino\a(1).txt.
-            nombreDestino = destino & origen.Replace(".txt", "(" & contador & ")" & ".txt").Substring(origen.LastIndexOf("\"))
+            ' The "(n)" is inserted between the file name and its extension. For C:\in\a.txt the
+            ' first retry gives destino\a(1).txt.
+            nombreDestino = destino & "\" & Path.GetFileNameWithoutExtension(origen) & "(" & contador & ")" & Path.GetExtension(origen)
         End While
 
         Dim sr As New StreamReader(origen)
@@ -38,7 +38,7 @@ Public Class CLM2
             Dim linea() As String = sr.ReadLine.Split(";")
             totalLineasLeidas += 1
             'Solo se genera si la fecha de identificación contiene algún valor
-            If linea(8) <> "" Then
+            If linea.Length > 8 AndAlso linea(8) <> "" Then
                 ' The writer is opened lazily, so no file is created when no line qualifies, which
                 ' is the case reported at the end.
                 If sw Is Nothing Then sw = New StreamWriter(nombreDestino)
@@ -130,7 +130,7 @@ Public Class CLM2
         Dim nombreDestino As String = destino & origen.Substring(origen.LastIndexOf("\"))
         While File.Exists(nombreDestino)
             contador += 1
-            nombreDestino = destino & origen.Replace(".txt", "(" & contador & ")" & ".txt").Substring(origen.LastIndexOf("\"))
+            nombreDestino = destino & "\" & Path.GetFileNameWithoutExtension(origen) & "(" & contador & ")" & Path.GetExtension(origen)
         End While
 
         Dim sr As New StreamReader(origen)
@@ -139,7 +139,7 @@ Public Class CLM2
             Dim linea() As String = sr.ReadLine.Split(";")
             totalLineasLeidas += 1
             'Solo se genera si la fecha de identificación contiene algún valor
-            If linea(8) <> "" Then
+            If linea.Length > 8 AndAlso linea(8) <> "" Then
                 If sw Is Nothing Then sw = New StreamWriter(nombreDestino)
                 totalLineasGeneradas += 1
                 'El proceso de cambio no se hace directamente, ya que se pueden generar errores en mitad del proceso, y como trabajamos
@@ -221,8 +221,8 @@ Public Class CLM2
         Catch ex As Exception
             varios._FechaNac = FN
             varios._FechaIde = FId
-            If ex.Message = "La fecha de nacimiento no puede ser anterior a la de identificación." Then
-                Throw New Exception("La fecha de nacimiento no puede ser anterior a la de identificación.")
+            If ex.Message = "La fecha de nacimiento tiene que ser anterior a la de identificación." Then
+                Throw New Exception("La fecha de nacimiento tiene que ser anterior a la de identificación.")
             Else
                 Throw New Exception("La fecha de nacimiento y/o de identificación no son válidas.")
             End If
@@ -362,14 +362,14 @@ Public Class CLM2
         Dim nombreDestino As String = destino & origen.Substring(origen.LastIndexOf("\")).Replace(".txt", ".Saneamiento.txt")
         While File.Exists(nombreDestino)
             contador += 1
-            nombreDestino = destino & origen.Replace(".txt", "Saneamiento(" & contador & ")" & ".txt").Substring(origen.LastIndexOf("\"))
+            nombreDestino = destino & "\" & Path.GetFileNameWithoutExtension(origen) & "Saneamiento(" & contador & ")" & Path.GetExtension(origen)
         End While
 
         Dim linea() As String
         Dim sw As StreamWriter = Nothing
         While Not sr.EndOfStream
             linea = sr.ReadLine.Split(";")
-            If linea(12) <> "" Then
+            If linea.Length > 12 AndAlso linea(12) <> "" Then
                 totalLineasLeidas += 1
 
                 Try
@@ -386,7 +386,9 @@ Public Class CLM2
                     sw.WriteLine(resultado)
                 Catch ex As Exception
                     Dim msg As New MsgBoxError("Se ha producido un error inesperado en la conversión de saneamiento. No se creará fichero.")
-                    sw.Close()
+                    If sw IsNot Nothing Then sw.Close()
+                    sr.Close()
+                    File.Delete(nombreDestino)
                     msg.ShowDialog()
                     Return Nothing
                 End Try
@@ -450,6 +452,7 @@ Public Class CLM2
         ' The file is reopened so the conversion pass reads it again from the start.
         sr = New StreamReader(origen)
         Dim lineasProcesadas As Integer = 0
+        Try
         While Not sr.EndOfStream
             lineasProcesadas += 1
             Dim linea_ As String = sr.ReadLine
@@ -479,8 +482,10 @@ Public Class CLM2
                 End If
             End If
         End While
-        sw.Close()
-        sr.Close()
+        Finally
+            sw.Close()
+            sr.Close()
+        End Try
         Return destino
     End Function
 
