@@ -270,8 +270,8 @@ Public Class CLM_Saneamiento2
         Try
             SepararExplotaciones(origen, True)
         Catch ex As Exception
-            ' Messages not rethrown below, including "Animal sin explotación", are swallowed and
-            ' generation continues with the groups already collected. The ErrorCLM set before the
+            ' Only "Animal sin explotación" is swallowed, and generation continues with the groups
+            ' already collected. The ErrorCLM set before the
             ' throw stays available through getError.
             If ex.Message = "Explotación no válida" Then
                 Throw New Exception(ex.Message)
@@ -281,6 +281,8 @@ Public Class CLM_Saneamiento2
                 Throw New Exception(ex.Message)
             ElseIf ex.Message = "Sexo no válido" Then 'sexo
                 Throw New Exception(ex.Message)
+            Else
+                Throw
             End If
         End Try
         'Listado de archivos generados
@@ -457,7 +459,9 @@ Public Class CLM_Saneamiento2
                             listado2(tot_reg, 17) = "Fecha"
                             ' Date.Parse uses the current culture; the page header shows the date
                             ' as dd/MM/yy.
-                            listado2(tot_reg, 19) = Date.Parse(decubito).ToString("dd/MM/yy")
+                            If Not decubito = "" Then
+                                listado2(tot_reg, 19) = Date.Parse(decubito).ToString("dd/MM/yy")
+                            End If
                             tot_reg += 3
                             listado2(tot_reg, 0) = "TUBO"
                             listado2(tot_reg, 2) = "CROTAL"
@@ -682,6 +686,7 @@ Public Class CLM_Saneamiento2
     ''' </summary>
     Sub SepararExplotaciones(ByVal RutaOrigen As String, ByVal paraSaneamiento As Boolean)
         Dim archi As New StreamReader(RutaOrigen)
+        Try
         Dim StrReg As String = ""
         Archivos.Clear()
         padre.label1.Text = "Separando explotaciones" & vbCrLf
@@ -797,6 +802,9 @@ Public Class CLM_Saneamiento2
                 End If
             End If
         Loop
+        Finally
+            archi.Close()
+        End Try
     End Sub
 
     ''' <summary>
@@ -865,6 +873,7 @@ Public Class CLM_Saneamiento2
                     Dim temp As String = a.Item(i).ToString
                     a.Item(i) = a.Item(j).ToString
                     a.Item(j) = temp
+                    ini = fin
                     sw = 1
                 End If
             Next
@@ -1014,6 +1023,7 @@ Public Class CLM_Saneamiento2
         Dim explotaciones As New ArrayList
         Dim lineas As String() = IO.File.ReadAllLines(origen)
         For Each l As String In lineas
+            If l.Trim = "" Then Continue For
             If explotaciones.Count = 0 Then
                 explotaciones.Add(l)
             Else
@@ -1037,7 +1047,7 @@ Public Class CLM_Saneamiento2
             Dim rango(49, 3) As String
             Dim fila = 0
             Dim columna = 2
-            Dim columnafinal = 50
+            Dim columnafinal = 51
             Dim noinif As Boolean = True
             Dim sw As Boolean = False
             Dim perdidos As Integer = 0
@@ -1061,8 +1071,8 @@ Public Class CLM_Saneamiento2
                         oHoja.Cells(columna - 1, "B").Value = "EID"
                         oHoja.cells(columna - 1, "C").value = "Elemento perdido"
                         oHoja.Range("A" & columna & ":" & "C" & columnafinal).Value = rango
-                        columna += 50
-                        columnafinal += 50
+                        columna += 51
+                        columnafinal += 51
                         Array.Clear(rango, 0, rango.Length)
                         noinif = True
                     End If
@@ -1122,7 +1132,7 @@ Public Class CLM_Saneamiento2
             cSaneamiento &= iExplotacion(cFields(6)) & ";"
             cSaneamiento &= iEspecie(cFields(0)) & ";"
             cSaneamiento &= iRazaOvino(cFields(4)) & ";"
-            cSaneamiento &= iRazaOvino(cFields(3)) & ";"
+            cSaneamiento &= iRazaCaprino(cFields(3)) & ";"
             cSaneamiento &= iFnac(cFields(7)) & ";"
             cSaneamiento &= ";;;;"
             codesFinal(i) = cSaneamiento
