@@ -329,6 +329,7 @@ Public Class CLM_Saneamiento4
 
             ' Only animals with a test date in field 11 go onto the forms.
             If d(11) = "" Then Continue For
+            If Not (d(8) = "C" Or d(8) = "O") Then Continue For
             cont += 1
 
             Dim nuevoAnimal = New Animal
@@ -574,12 +575,8 @@ Public Class CLM_Saneamiento4
         If tabla.Count = 1 Then
             Process.Start(tabla(0))
         ElseIf tabla.Count > 1 Then
-            Dim rutas As String = ""
-            For Each ruta In tabla
-                rutas = rutas & ruta & ","
-            Next
-            ' With several files, Explorer is started with the comma-joined list of paths.
-            Shell("explorer /select, " & rutas, AppWinStyle.NormalFocus)
+            ' With several files, Explorer opens their folder with the first file selected.
+            Shell("explorer /select,""" & tabla(0) & """", AppWinStyle.NormalFocus)
         End If
 
         Return True
@@ -625,6 +622,7 @@ Public Class CLM_Saneamiento4
         ' Lines are grouped by holding (field 7) into one string joined with ♥, giving one
         ' workbook per holding.
         For Each P In lineasPerdidos
+            If P.Trim = "" Then Continue For
             If listPerdidos.Count = 0 Then
                 'es el primero
                 listPerdidos.Add(P)
@@ -657,7 +655,7 @@ Public Class CLM_Saneamiento4
             Dim temporalArray(49, 3) As String
             Dim temporalX = 0
             Dim rowTitleX = 2
-            Dim rowMax = 50
+            Dim rowMax = 51
 
             Dim noEstaVacio As Boolean = True
             Dim esta As Boolean = False
@@ -695,8 +693,8 @@ Public Class CLM_Saneamiento4
 
                         rangeSeleccionador.Value = temporalArray
 
-                        rowTitleX += 50
-                        rowMax += 50
+                        rowTitleX += 51
+                        rowMax += 51
                         ' The array is cleared so that entries from a full block do not reappear
                         ' in a shorter last block.
                         Array.Clear(temporalArray, 0, temporalArray.Length)

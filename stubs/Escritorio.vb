@@ -4,7 +4,7 @@
 ' throws Win32Exception (no desktop), it shows the path in a plain window: a folder as the list of
 ' its entries, an .xls/.xlsx through the Excel stand-in, any other file as read-only text.
 ' The unqualified Shell(x, estilo) binds to universal.Escritorio.Shell the same way: where the
-' system has no such program (Explorer's "/select, a,b,"), it shows the first file's folder.
+' system has no such program (Explorer's /select,"a"), it shows that file's folder.
 Imports System.IO
 
 Namespace universal
@@ -35,8 +35,8 @@ Namespace universal
             Try
                 Return Interaction.Shell(orden, estilo)
             Catch ex As FileNotFoundException
-                Dim primero As String = orden.Substring(orden.IndexOf("/select,") + 8).Split(","c)(0).Trim
-                Process.Start(primero.Substring(0, primero.LastIndexOfAny("\/")))
+                Dim fichero As String = orden.Substring(orden.IndexOf("/select,") + 8).Trim.Trim(""""c)
+                Process.Start(fichero.Substring(0, fichero.LastIndexOfAny("\/")))
                 Return 0
             End Try
         End Function
