@@ -33,7 +33,7 @@ Partial Public Class conversiones
             If YYY.CrearArchivo(listado) Then
                 escribe_mensaje(YYY.ToString, Color.Blue)
             Else
-                escribe_mensaje(YYY.ToString, Color.Blue)
+                escribe_mensaje(YYY.ToString, Color.Red)
             End If
 
         End If
@@ -43,15 +43,17 @@ Partial Public Class conversiones
                 Dim flx As FlowLayoutPanel = ctl1
                 For Each ctl2 As System.Windows.Forms.Control In flx.Controls
                     flx.Controls.Remove(ctl2)
+                    ctl2.Dispose()
                 Next
                 GradientPanelXP1.Controls.Remove(ctl1)
+                ctl1.Dispose()
             End If
         Next
         ' The buttons may already be gone, so each lookup is checked for Nothing.
         Dim btCancel As Lybra.Forms.Controls.HoverGradientButton = BuscarControl("fvCancelar")
-        If Not btCancel Is Nothing Then GradientPanelXP1.Controls.Remove(btCancel)
+        If Not btCancel Is Nothing Then GradientPanelXP1.Controls.Remove(btCancel) : btCancel.Dispose()
         btCancel = BuscarControl("fvCMD")
-        If Not btCancel Is Nothing Then GradientPanelXP1.Controls.Remove(btCancel)
+        If Not btCancel Is Nothing Then GradientPanelXP1.Controls.Remove(btCancel) : btCancel.Dispose()
     End Sub
 
     Public Enum TipoCLM
