@@ -27,6 +27,7 @@ Public Class CalPrivarel
 
         Salida.WriteLine("MARCA OFICIAL|DATA|ACTUACIO|NUM TUB|ID ELECTRONIC|ESPECIE|CROTAL ANTERIOR|ID ELECTRONIC")
 
+        Try
         While Not ficheroOrigen.EndOfStream
             ContLineas += 1
             Dim miLinea() As String = ficheroOrigen.ReadLine.Split(";")
@@ -79,6 +80,12 @@ Public Class CalPrivarel
 
             Salida.WriteLine(linea)
         End While
+        Catch
+            ficheroOrigen.Close()
+            Salida.Close()
+            IO.File.Delete(ficheroSalida)
+            Throw
+        End Try
 
         Salida.Close()
         ficheroOrigen.Close()
