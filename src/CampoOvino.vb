@@ -58,27 +58,29 @@ Public Class CampoOvino
         Application.DoEvents()
         'cargamos las diferentes listas
         For Each s As String In lineas
-            If s(5) <> "" Then ListaParideras.Add(s)
-            If s(8) <> "" Then ListaAltas.Add(s)
-            If s(12) <> "" Then ListaMuertes.Add(s)
-            If s(15) <> "" Then ListaVentas.Add(s)
-            If s(18) <> "" Then ListaControlLechero.Add(s)
-            If s(23) <> "" Then ListaSaneamiento.Add(s)
-            If s(26) <> "" Then ListaEcografias.Add(s)
-            If s(30) <> "" Then ListaTratamiento.Add(s)
-            If s(33) <> "" Then ListaVacunaciones.Add(s)
-            If s(35) <> "" Then ListaCambioCinta.Add(s)
-            If s(36) <> "" Then ListaCortePezuña.Add(s)
-            If s(37) <> "" Then ListaEsquile.Add(s)
-            If s(38) <> "" Then ListaRecenso.Add(s)
-            If s(39) <> "" Then ListaLectura.Add(s)
-            If s(40) <> "" Then ListaEsponja.Add(s)
-            If s(41) <> "" Then ListaImplante.Add(s)
-            If s(42) <> "" Then ListaOtros.Add(s)
+            Dim campos() As String = s.Split(";")
+            If campos(5) <> "" Then ListaParideras.Add(s)
+            If campos(8) <> "" Then ListaAltas.Add(s)
+            If campos(12) <> "" Then ListaMuertes.Add(s)
+            If campos(15) <> "" Then ListaVentas.Add(s)
+            If campos(18) <> "" Then ListaControlLechero.Add(s)
+            If campos(23) <> "" Then ListaSaneamiento.Add(s)
+            If campos(26) <> "" Then ListaEcografias.Add(s)
+            If campos(30) <> "" Then ListaTratamiento.Add(s)
+            If campos(33) <> "" Then ListaVacunaciones.Add(s)
+            If campos(35) <> "" Then ListaCambioCinta.Add(s)
+            If campos(36) <> "" Then ListaCortePezuña.Add(s)
+            If campos(37) <> "" Then ListaEsquile.Add(s)
+            If campos(38) <> "" Then ListaRecenso.Add(s)
+            If campos(39) <> "" Then ListaLectura.Add(s)
+            If campos(40) <> "" Then ListaEsponja.Add(s)
+            If campos(41) <> "" Then ListaImplante.Add(s)
+            If campos(42) <> "" Then ListaOtros.Add(s)
         Next
         For Each s As String In lineas2
-            If s(5) <> "" Then ListaMuerteCorderos.Add(s)
-            If s(6) <> "" Then ListaVentaCorderos.Add(s)
+            Dim campos() As String = s.Split(";")
+            If campos(5) <> "" Then ListaMuerteCorderos.Add(s)
+            If campos(6) <> "" Then ListaVentaCorderos.Add(s)
         Next
         'creamos el libro de excel
         Dim Aplicacion, libro As Object
@@ -86,6 +88,7 @@ Public Class CampoOvino
         ' installed. Every member call on Aplicacion, libro and the sheets is resolved at run
         ' time.
         Aplicacion = CreateObject("Excel.Application")
+        Try
         libro = Aplicacion.Workbooks.Add()
         'aumentamos las hojas a 19
         While libro.Worksheets.Count < 19
@@ -130,6 +133,11 @@ Public Class CampoOvino
         ' Sheets 18 and 19 are filled from the lamb log, not from the main export.
         MuerteCorderos(ListaMuerteCorderos, libro.Worksheets(18))
         VentaCorderos(ListaVentaCorderos, libro.Worksheets(19))
+        Catch
+            Aplicacion.DisplayAlerts = False
+            Aplicacion.Quit()
+            Throw
+        End Try
 
         ' The workbook is left open and unsaved in a visible Excel, so the farmer can review it
         ' and save it.
