@@ -138,7 +138,7 @@ Public Class Canarias
         End If
     End Function
     Private Function CompruebaFechas(ByVal FechaN As String, ByVal FechaID As String) As Boolean
-        If FechaN = "" Then Exit Function
+        If FechaN = "" Then Return True
         Dim _FechaN As Date = Date.Parse(FechaN)
         Dim _FechaID As Date = Date.Parse(FechaID)
         ' Equal dates pass. Both raw values are kept in varios for the error report.
