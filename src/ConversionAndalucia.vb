@@ -76,6 +76,9 @@ Public Class ConversionAndalucia
             Do While bin.Length < 38
                 bin = "0" & bin
             Loop
+            If bin.Length > 38 Then
+                Throw New Exception("Error en el número de microchip")
+            End If
             binario += bin
             microchip1 = Convert.ToUInt32(binario.Substring(0, 32), 2)
             microchip2 = Convert.ToUInt32(binario.Substring(32, 32), 2)
@@ -204,9 +207,11 @@ Public Class ConversionAndalucia
                 If _Raza2(1) = "16" Then
                     OvMestiza = True
                 End If
+                _fichLee.Close()
                 Return _Raza2(1)
             End If
         Loop
+        _fichLee.Close()
         _RazaAntigua = _Raza
         Throw New Exception("La raza ovina " & _Raza.ToUpper & " no existe.")
     End Function
@@ -305,7 +310,13 @@ Public Class ConversionAndalucia
             _FiltroProcesar = _DirDestino & "\" & Now.ToString("yyyyMMdd_HHmm") & "(" & _ContAdmInterno & ").txt"
         Loop
         Dim _Leer As New StreamReader(origen)
-        Dim _Escribir As New StreamWriter(_FiltroProcesar)
+        Dim _Escribir As StreamWriter
+        Try
+            _Escribir = New StreamWriter(_FiltroProcesar)
+        Catch ex As Exception
+            _Leer.Close()
+            Throw
+        End Try
         _Escribir.WriteLine("ID;Iden_elec;Pais;NumExplo;FNaci;FId;Espe;Espe_ID;Dupli;Raza;Tipo_Iden;Tec;Cr;Sexo;Cebo;")
         Dim linea As String
         Dim _CadenaEscribir As String
