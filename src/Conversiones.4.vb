@@ -181,7 +181,7 @@ Partial Public Class conversiones
         If origen.ToUpper.EndsWith(" LOG.TXT") Then
             archivoLog = origen
         Else
-            archivoLog = origen.Replace(".txt", " log.txt")
+            archivoLog = Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text)
         End If
 
         Try
@@ -459,12 +459,15 @@ Partial Public Class conversiones
             listaLineas(i) = miLinea
         Next
         ' The temporary file goes in the application folder, named after the current time to the
-        ' second. It is deleted once the Aries file has been built.
+        ' second. It is deleted once the Aries build ends, whether or not it succeeds.
         archivoTmp = My.Application.Info.DirectoryPath & "\" & Now.ToString("yyyMMddHHmmss") & ".tmp"
         File.WriteAllLines(archivoTmp, listaLineas)
-        miAry = New Aries(Me)
-        bRes = miAry.CrearFicheroRmtg(archivoTmp, explotacion)
-        File.Delete(archivoTmp)
+        Try
+            miAry = New Aries(Me)
+            bRes = miAry.CrearFicheroRmtg(archivoTmp, explotacion)
+        Finally
+            File.Delete(archivoTmp)
+        End Try
         escribe_mensaje(bRes, If(bRes.StartsWith("El proceso"), Color.Blue, Color.Red))
     End Sub
 
