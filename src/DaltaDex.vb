@@ -26,7 +26,7 @@ Public Class DaltaDex
 
             Dim lineas As String() = actual.Split(";")
             ' Only lines with a non-empty tenth field are kept.
-            If lineas(9) <> "" Then
+            If lineas.Length > 9 AndAlso lineas(9) <> "" Then
                 Dim linea As String = lineas(4) & "|"
                 Try
                     ' An unparseable date leaves the field empty, so the record still has the same
@@ -104,7 +104,7 @@ Public Class DaltaDex
             End If
 
             Dim lineas As String() = actual.Split(";")
-            If lineas(8) <> "" Then
+            If lineas.Length > 8 AndAlso lineas(8) <> "" Then
                 Dim linea As String = lineas(4) & "|"
                 Try
                     linea &= Date.Parse(lineas(8).ToString).ToString("ddMMyyyy") & "|"
