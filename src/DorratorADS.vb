@@ -85,7 +85,6 @@ Public Class DorratorADS
         ' The name is the day and month plus a number from 001 to 099. An existing file with that
         ' name is overwritten.
         Dim destino = My.Application.Info.DirectoryPath & "\" & Now.ToString("ddMM") & generador.Next(1, 100).ToString("000")
-        Dim arrayControles = New StreamWriter(destino)
 
         Dim index As Integer = 0
         Dim cadenaEscritura As String = ""
@@ -94,14 +93,15 @@ Public Class DorratorADS
             Dim separarRegistro = registro.Split(";")
             Bolo = separarRegistro(0)
             Ex = separarRegistro(2)
-            ' A record is kept when its first field is empty or does not yet occur anywhere in the
-            ' text kept so far. The test is a substring match over all earlier kept lines, not
-            ' only their first fields.
-            If Not cadenaEscritura.Contains(Bolo) Or Bolo = "" Then
+            ' A record is kept when its first field is empty or does not equal the first field of
+            ' any earlier kept line.
+            If Bolo = "" OrElse Not arrayControl.Contains(Bolo) Then
                 cadenaEscritura &= registro & vbCrLf
+                arrayControl.Add(Bolo)
             End If
             index += 1
         End While
+        Dim arrayControles = New StreamWriter(destino)
         arrayControles.Write(cadenaEscritura)
         arrayControles.Close()
         Return destino
@@ -229,6 +229,7 @@ Public Class DorratorADS
         Dim BoloActual As String
         Dim numOrden As Integer
         Dim aplicacioneXLSSangShow As Object = CreateObject("Excel.Application")
+        Try
 
         For i = 0 To arrayGeneral.Count - 1
             Dim _Tabla As ArrayList = arrayGeneral(i)
@@ -280,7 +281,12 @@ Public Class DorratorADS
                     numOrden = CInt(datosLinea(3))
                     If datosLinea(2) = "" Then
                         ' Without field 2, field 0 must have at least 12 characters.
-                        boloMicrochip = "ES" & datosLinea(0).Substring(datosLinea(0).Length - 12)
+                        If datosLinea(0).Length < 12 Then
+                            cuentaErrores += 1
+                            borrarLinea = True
+                        Else
+                            boloMicrochip = "ES" & datosLinea(0).Substring(datosLinea(0).Length - 12)
+                        End If
                     Else
                         boloMicrochip = datosLinea(2)
                     End If
@@ -326,11 +332,9 @@ Public Class DorratorADS
                 ' Excel's default format.
                 hojaSangradoShow.SaveAs(archivoSangrado, 56)
                 libroSangradoShow.close(False)
-                aplicacioneXLSSangShow.Quit()
             Catch exception As Exception
                 hojaSangradoShow.SaveAs(archivoSangrado)
                 libroSangradoShow.close(False)
-                aplicacioneXLSSangShow.Quit()
             End Try
 
             ' Only holdings with at least one record flagged "S" keep their sheet.
@@ -340,6 +344,9 @@ Public Class DorratorADS
                 File.Delete(archivoSangrado)
             End If
         Next
+        Finally
+            aplicacioneXLSSangShow.Quit()
+        End Try
     End Sub
 
     Private Sub Perdidas()
@@ -415,6 +422,7 @@ Public Class DorratorADS
         arrayExcel(0, 5) = "Tubo"
         arrayExcel(0, 6) = "Explotación"
         Dim contEscribir = 0, cont = 0
+        Dim erroresLineas As String = ""
         For Each linea As String In _lineas
             cont += 1
             If cont Mod 10 = 0 Then
@@ -426,8 +434,7 @@ Public Class DorratorADS
             If Not (linea.Split(";")(12) = "" And linea.Split(";")(13) = "" And linea.Split(";")(14) = "" And linea.Split(";")(21) = "") Then
                 contEscribir += 1
                 Try
-                    ' If a later field fails, the cells already filled stay and the row is still
-                    ' counted.
+                    ' If a later field fails, the row is cleared and not counted.
                     arrayExcel(contEscribir, 0) = "A" & linea.Split(";")(0).Substring(1)
                     arrayExcel(contEscribir, 1) = linea.Split(";")(12)
                     arrayExcel(contEscribir, 2) = linea.Split(";")(13)
@@ -442,7 +449,11 @@ Public Class DorratorADS
                     End Try
                     arrayExcel(contEscribir, 6) = "ES" & linea.Split(";")(21)
                 Catch ex As Exception
-
+                    For k = 0 To 6
+                        arrayExcel(contEscribir, k) = Nothing
+                    Next
+                    contEscribir -= 1
+                    erroresLineas &= vbCrLf & "Línea " & cont & ": " & ex.Message
                 End Try
             End If
             'GENERACION DEL ARRAY DE REPOSICION
@@ -483,7 +494,7 @@ Public Class DorratorADS
                 End If
 
             Catch ex As Exception
-
+                erroresLineas &= vbCrLf & "Línea " & cont & ": " & ex.Message
             End Try
         Next
 
@@ -560,9 +571,9 @@ Public Class DorratorADS
         IO.File.WriteAllLines(_libroDestino, arrayReposicion)
         Process.Start(_libroDestino)
 
-        mensaje = "El proceso ha finalizado con éxito." &
+        mensaje = If(erroresLineas = "", "El proceso ha finalizado con éxito.", "El proceso ha finalizado con errores.") &
             vbCrLf & "Líneas reposición : " & contEscribir &
-             vbCrLf & "Líneas RIIA : " & arrayReposicion.Length
+             vbCrLf & "Líneas RIIA : " & arrayReposicion.Length & erroresLineas
         Return True
     End Function
 
