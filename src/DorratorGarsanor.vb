@@ -191,15 +191,16 @@ Public Class DorratorGarsanor
         End If
 
         ' Each file is opened with its associated program, in the order it was created.
+        Dim totalArchivos As Integer = 0
         For Each f As String In arrayRetorno
             If f IsNot Nothing Then
                 Process.Start(f)
+                totalArchivos += 1
             End If
 
         Next
-        ' The file count is the array length, so it includes an empty last slot if the final text
-        ' file was not written.
-        resultado = "Proceso finalizado con éxito." & vbNewLine & "Líneas procesadas: " & dorrator.Length & vbNewLine & "Total archivos: " & arrayRetorno.Length
+        ' The file count covers only the files actually written.
+        resultado = "Proceso finalizado con éxito." & vbNewLine & "Líneas procesadas: " & dorrator.Length & vbNewLine & "Total archivos: " & totalArchivos
 
         ' Reached only if nothing above throws. A table with no data rows is skipped, not reported
         ' as a failure.
@@ -212,14 +213,14 @@ Public Class DorratorGarsanor
         Try
             arrayRetorno(0) = "CROTAL;SEXO;CAUSA;FECHA"
 
-            ' "flock.txt" becomes "flock log.txt", and every ".txt" in the path is replaced. On
-            ' any failure, including a log line with fewer than 8 fields, the rows gathered so far
-            ' are returned, which is at least the header.
-            Dim cotevelog() As String = IO.File.ReadAllLines(origen.Replace(".txt", " log.txt"))
+            ' "flock.txt" becomes "flock log.txt", and every ".txt" in the path is replaced. Log
+            ' lines with fewer than 8 fields are skipped. On any other failure the rows gathered
+            ' so far are returned, which is at least the header.
+            Dim cotevelog() As String = IO.File.ReadAllLines(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text))
 
             For Each l In cotevelog
                 Dim arrLinea() As String = l.Split(";")
-                If arrLinea(7) <> "" Then
+                If arrLinea.Length > 7 AndAlso arrLinea(7) <> "" Then
                     ReDim Preserve arrayRetorno(arrayRetorno.Length)
                     Dim cadena As String = arrLinea(3) & ";" & arrLinea(4) & ";" & arrLinea(6) & ";" & arrLinea(7)
                     arrayRetorno(arrayRetorno.Length - 1) = cadena
@@ -237,13 +238,13 @@ Public Class DorratorGarsanor
         Try
             arrayRetorno(0) = "CROTAL;MOTIVO;OBSERVACIONES;FECHA"
 
-            ' Same log file and failure rule as BuscaBajasCorderos; each line needs at least 11
-            ' fields.
-            Dim cotevelog() As String = IO.File.ReadAllLines(origen.Replace(".txt", " log.txt"))
+            ' Same log file and failure rule as BuscaBajasCorderos; lines with fewer than 11
+            ' fields are skipped.
+            Dim cotevelog() As String = IO.File.ReadAllLines(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text))
 
             For Each l In cotevelog
                 Dim arrLinea() As String = l.Split(";")
-                If arrLinea(10) <> "" Then
+                If arrLinea.Length > 10 AndAlso arrLinea(10) <> "" Then
                     ReDim Preserve arrayRetorno(arrayRetorno.Length)
                     Dim cadena As String = arrLinea(3) & ";" & arrLinea(8) & ";" & arrLinea(9) & ";" & arrLinea(10)
                     arrayRetorno(arrayRetorno.Length - 1) = cadena
@@ -258,7 +259,7 @@ Public Class DorratorGarsanor
     Private Function buscaPartos(ByVal madre As String) As String()
         ' The log is read again for every lambing row and there is no Try here, so a missing log
         ' file makes CrearArchivo throw.
-        Dim cotevelog() As String = IO.File.ReadAllLines(origen.Replace(".txt", " log.txt"))
+        Dim cotevelog() As String = IO.File.ReadAllLines(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text))
         Dim arrRetorno(1) As String
         Dim cuenta As Integer = 0
         arrRetorno(0) = ""
@@ -272,7 +273,7 @@ Public Class DorratorGarsanor
             If arrLinea(0) = madre Then
                 If arrRetorno(0).Length = 0 Then
                     arrRetorno(0) = arrLinea(2) & ";" & arrLinea(3) & ";" & arrLinea(4)
-                Else
+                ElseIf cuenta < 4 Then
                     arrRetorno(0) &= ";" & arrLinea(2) & ";" & arrLinea(3) & ";" & arrLinea(4)
                 End If
                 cuenta += 1
@@ -281,7 +282,7 @@ Public Class DorratorGarsanor
         arrRetorno(1) = CStr(cuenta)
         ' Pads to four birth groups so each lambing row lines up with the 16-column header. With
         ' one match, "a;b;c" plus three ";;;" gives 12 fields; with no match the result is 12
-        ' semicolons, or 13 empty fields. More than four matches gives more than 12 fields.
+        ' semicolons, or 13 empty fields. Only the first four matches are kept as groups.
         While cuenta < 4
             arrRetorno(0) &= ";;;"
             cuenta += 1
@@ -304,13 +305,14 @@ Public Class DorratorGarsanor
     End Function
 
     Private Function CreaExcel(ByVal tarea As String, ByVal lineas(,) As String) As String
+        Dim objApp_Excel As Object = Nothing
         Try
             ' The upper bound equals the row count, so > 1 needs the header plus at least one data
             ' row, and a header-only table gives no file. A Nothing table throws here and is
             ' caught, which also returns Nothing.
             If lineas.GetUpperBound(0) > 1 Then
                 Dim ctdDuplicadoSalvar As Integer = 0
-                Dim objApp_Excel, objLibro_Excel, objHoja As Object
+                Dim objLibro_Excel, objHoja As Object
 
                 ' Excel is started through late-bound automation. If it cannot be started, the
                 ' catch returns Nothing and that table gets no spreadsheet.
@@ -348,9 +350,11 @@ Public Class DorratorGarsanor
                 objHoja.Columns("A:" & letraDesdeNum).EntireColumn.AutoFit
 
                 'Ordenamos más antigua arriba
-                If tarea.ToUpper = "BAJAS" Or tarea.ToUpper = "PARIDERAS" Then
-                    ' Header argument 1 keeps row 1 in place. Bajas and Parideras sort ascending
-                    ' on column E, the others on column D.
+                If tarea.ToUpper = "BAJAS" Then
+                    ' Header argument 1 keeps row 1 in place. Bajas sorts ascending on column F,
+                    ' Listas on column E, the others on column D.
+                    objHoja.Columns.Sort(objHoja.Range("F:F"), 1, , , , , , 1, , , 1, 1, 0)
+                ElseIf tarea.ToUpper = "LISTAS" Then
                     objHoja.Columns.Sort(objHoja.Range("E:E"), 1, , , , , , 1, , , 1, 1, 0)
                 Else
                     objHoja.Columns.Sort(objHoja.Range("D:D"), 1, , , , , , 1, , , 1, 1, 0)
@@ -382,6 +386,13 @@ Public Class DorratorGarsanor
                 Return Nothing
             End If
         Catch ex As Exception
+            If objApp_Excel IsNot Nothing Then
+                Try
+                    objApp_Excel.DisplayAlerts = False
+                    objApp_Excel.Quit()
+                Catch
+                End Try
+            End If
             Return Nothing
         End Try
 
@@ -478,7 +489,7 @@ Public Class DorratorGarsanor
 
     Private Function esFecha(ByVal cad As String) As Boolean
         Dim fecha As New DateTime
-        Return Date.TryParse(cad, fecha)
+        Return Date.TryParse(cad, fecha) AndAlso cad.Contains("/")
     End Function
 
     Private Function esHora(ByVal cad As String) As Boolean
