@@ -27,7 +27,9 @@ Public Class EliminarDuplicados
         Dim orden As ArrayList = New ArrayList
         Dim nombre_Antiguo As String
         Dim nombre_Actual As String = ""
-        sw = New StreamWriter(origen.Replace(".txt", "_sin_dup.txt"))
+        Dim destino As String = Path.Combine(Path.GetDirectoryName(origen), Path.GetFileNameWithoutExtension(origen) & "_sin_dup" & Path.GetExtension(origen))
+        sw = New StreamWriter(destino)
+        Try
 
         ' Walking the sorted list backwards writes the output in descending order and keeps, for
         ' each first field, the line that sorts last; the other lines with that first field are
@@ -53,8 +55,10 @@ Public Class EliminarDuplicados
             End If
 
         Next
-        sw.Close()
-        Process.Start(origen.Replace(".txt", "_sin_dup.txt"))
+        Finally
+            sw.Close()
+        End Try
+        Process.Start(destino)
         Return "El proceso ha finalizado correctamente"
     End Function
 
