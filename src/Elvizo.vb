@@ -143,9 +143,9 @@ Public Class Elvizo
             ' blank column B of the array would overwrite them.
             For i As Integer = 0 To ArrAltas.Count - 1
                 ' The microchip goes into the formula as a bare literal and is looked up in column
-                ' A of Hoja1 of inventario.xls, returning column B. FALSO asks for an exact match.
+                ' A of Hoja1 of inventario.xls, returning column B. FALSE asks for an exact match.
                 ' Row i + 2 skips the header.
-                hoja.Cells(i + 2, "B").value = "=BUSCARV(" & ArrAltas(i).ToString.Split(";")(0) & ";" & path_excel & "Hoja1'!A$1:B$65536;2;FALSO)"
+                hoja.Cells(i + 2, "B").value = "=VLOOKUP(" & ArrAltas(i).ToString.Split(";")(0) & "," & path_excel & "Hoja1'!A$1:B$65536,2,FALSE)"
             Next
             hoja.Name = "ALTAS"
 
@@ -175,7 +175,7 @@ Public Class Elvizo
             rango = hoja.Range("A" & 1 & ":D" & ArrCubriciones.Count + 1)
             rango.Value = campos_array
             For i As Integer = 0 To ArrCubriciones.Count - 1
-                hoja.Cells(i + 2, "B").value = "=BUSCARV(" & ArrCubriciones(i).ToString.Split(";")(0) & ";" & path_excel & "Hoja1'!A$1:B$65536;2;FALSO)"
+                hoja.Cells(i + 2, "B").value = "=VLOOKUP(" & ArrCubriciones(i).ToString.Split(";")(0) & "," & path_excel & "Hoja1'!A$1:B$65536,2,FALSE)"
             Next
             hoja.Name = "CUBRICIONES"
             'cerramos libro
@@ -211,7 +211,7 @@ Public Class Elvizo
             rango = hoja.Range("A" & 1 & ":E" & ArrEcoPositivas.Count + 1)
             rango.Value = campos_array
             For i As Integer = 0 To ArrEcoPositivas.Count - 1
-                hoja.Cells(i + 2, "B").value = "=BUSCARV(" & ArrEcoPositivas(i).ToString.Split(";")(0) & ";" & path_excel & "Hoja1'!A$1:B$65536;2;FALSO)"
+                hoja.Cells(i + 2, "B").value = "=VLOOKUP(" & ArrEcoPositivas(i).ToString.Split(";")(0) & "," & path_excel & "Hoja1'!A$1:B$65536,2,FALSE)"
             Next
             hoja.Name = "ECO POSITIVAS"
             'cerramos libro
@@ -245,7 +245,7 @@ Public Class Elvizo
             rango = hoja.Range("A" & 1 & ":E" & ArrEcoNegativas.Count + 1)
             rango.Value = campos_array
             For i As Integer = 0 To ArrEcoNegativas.Count - 1
-                hoja.Cells(i + 2, "B").value = "=BUSCARV(" & ArrEcoNegativas(i).ToString.Split(";")(0) & ";" & path_excel & "Hoja1'!A$1:B$65536;2;FALSO)"
+                hoja.Cells(i + 2, "B").value = "=VLOOKUP(" & ArrEcoNegativas(i).ToString.Split(";")(0) & "," & path_excel & "Hoja1'!A$1:B$65536,2,FALSE)"
             Next
             hoja.Name = "ECO NEGATIVAS"
             'cerramos libro
@@ -279,7 +279,7 @@ Public Class Elvizo
             rango = hoja.Range("A" & 1 & ":E" & ArrPartos.Count + 1)
             rango.Value = campos_array
             For i As Integer = 0 To ArrPartos.Count - 1
-                hoja.Cells(i + 2, "B").value = "=BUSCARV(" & ArrPartos(i).ToString.Split(";")(0) & ";" & path_excel & "Hoja1'!A$1:B$65536;2;FALSO)"
+                hoja.Cells(i + 2, "B").value = "=VLOOKUP(" & ArrPartos(i).ToString.Split(";")(0) & "," & path_excel & "Hoja1'!A$1:B$65536,2,FALSE)"
             Next
             hoja.Name = "PARTOS"
             'cerramos libro
@@ -312,7 +312,7 @@ Public Class Elvizo
             rango = hoja.Range("A" & 1 & ":D" & ArrSecados.Count + 1)
             rango.Value = campos_array
             For i As Integer = 0 To ArrSecados.Count - 1
-                hoja.Cells(i + 2, "B").value = "=BUSCARV(" & ArrSecados(i).ToString.Split(";")(0) & ";" & path_excel & "Hoja1'!A$1:B$65536;2;FALSO)"
+                hoja.Cells(i + 2, "B").value = "=VLOOKUP(" & ArrSecados(i).ToString.Split(";")(0) & "," & path_excel & "Hoja1'!A$1:B$65536,2,FALSE)"
             Next
             hoja.Name = "SECADO"
             'cerramos libro
@@ -345,7 +345,7 @@ Public Class Elvizo
             rango = hoja.Range("A" & 1 & ":D" & ArrBajas.Count + 1)
             rango.Value = campos_array
             For i As Integer = 0 To ArrBajas.Count - 1
-                hoja.Cells(i + 2, "B").value = "=BUSCARV(" & ArrBajas(i).ToString.Split(";")(0) & ";" & path_excel & "Hoja1'!A$1:B$65536;2;FALSO)"
+                hoja.Cells(i + 2, "B").value = "=VLOOKUP(" & ArrBajas(i).ToString.Split(";")(0) & "," & path_excel & "Hoja1'!A$1:B$65536,2,FALSE)"
             Next
             hoja.Name = "BAJAS"
             'cerramos libro
