@@ -26,9 +26,11 @@ Public Class Extremadura
         While Not (lector.EndOfStream)
             Dim linea As String() = lector.ReadLine().Split(CChar(";"))
             If (linea(0).ToUpper = _Raza.ToUpper) Then
+                lector.Close()
                 Return linea(1)
             End If
         End While
+        lector.Close()
         _RazaAntigua = _Raza
         Throw New Exception("La raza ovina " & _Raza.ToUpper & " no existe.")
     End Function
@@ -144,7 +146,7 @@ Public Class Extremadura
         Dim _contar As Integer = 0
         While (File.Exists(_Destino))
             _contar += 1
-            _Destino = _Carpeta & _origen.Substring(_origen.LastIndexOf("\")).Replace(".txt", "(" & _contar & ").txt")
+            _Destino = _Carpeta & "\" & Path.GetFileNameWithoutExtension(_origen) & "(" & _contar & ")" & Path.GetExtension(_origen)
         End While
         Dim escritor As New StreamWriter(_Destino)
         Dim lector As New StreamReader(_origen)
@@ -162,10 +164,11 @@ Public Class Extremadura
                 nLinea &= Me.CompruebaExplotacion(linea(1)) & "|"
                 ' CInt and compruebaEspecie throw for anything but 2 or 3, so exactly one breed
                 ' branch below runs.
-                nLinea &= Me.compruebaEspecie(CInt(linea(2))) & "|"
-                If linea(2) = "2" Then
+                Dim especie As Integer = Me.compruebaEspecie(CInt(linea(2)))
+                nLinea &= especie & "|"
+                If especie = 2 Then
                     nLinea &= Me.RazaOvino(linea(3)) & "||"
-                ElseIf linea(2) = "3" Then
+                ElseIf especie = 3 Then
                     nLinea &= "|" & Me.RazaCaprino(linea(4)) & "|"
                 End If
                 nLinea &= Me.CompruebaSexo(linea(5)) & "|"
