@@ -88,6 +88,7 @@ Public Class F_AndaluciaMestizo
         Dim RazaCbMestiza As String
         Dim reader As New StreamReader(Ruta)
         Dim writer As New StreamWriter(Ruta + ".tmp")
+        Try
         While Not reader.EndOfStream
             Dim linea As String = reader.ReadLine()
             Dim Dato() As String = linea.Split(";")
@@ -147,6 +148,12 @@ Public Class F_AndaluciaMestizo
             Next
             writer.WriteLine(Cadena)
         End While
+        Catch
+            writer.Close()
+            reader.Close()
+            File.Delete(Ruta & ".tmp")
+            Throw
+        End Try
         ' Both streams are closed before the delete and rename so neither file is still open.
         writer.Close()
         reader.Close()
