@@ -17,9 +17,10 @@ Public Class FiveStars
     End Sub
 
     Public Function CrearArchivo(ByVal indices As List(Of String)) As Boolean
+        Dim Exc As Object = Nothing
         Try
             Dim origen() As String = IO.File.ReadAllLines(archivo)
-            Dim Exc As Object = CreateObject("Excel.Application")
+            Exc = CreateObject("Excel.Application")
             Dim oWB As Object = Exc.Workbooks.add()
             Dim oWSNew As Object
             Dim varrayIdentificaciones As Object
@@ -80,6 +81,14 @@ Public Class FiveStars
             Mensaje = "File created successfully."
             Return True
         Catch ex As Exception
+            If Exc IsNot Nothing Then
+                Try
+                    Exc.DisplayAlerts = False
+                    Exc.Quit()
+                    ReleaseComObject(Exc)
+                Catch
+                End Try
+            End If
             Mensaje = "An error occurred while creating the file."
         End Try
     End Function
