@@ -17,7 +17,7 @@ Partial Public Class Form1
         Dim fichero As New FileInfo(ruta)
         ' Length throws FileNotFoundException when the path does not exist, so check existence
         ' first; only a zero-byte file counts as empty.
-        If fichero.Length = 0 Then
+        If fichero.Exists AndAlso fichero.Length = 0 Then
             Return True
         Else
             Return False
@@ -41,7 +41,7 @@ Partial Public Class Form1
                         Case 0
                             versionOS = "Windows 95"
                         Case 10
-                            If .Version.Revision.ToString() = "2222A" Then
+                            If .Version.Build = 2222 Then
                                 versionOS = "Windows 98 Second Edition"
                             Else
                                 versionOS = "Windows 98"
