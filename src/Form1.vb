@@ -83,9 +83,10 @@ Partial Public Class Form1
                         ' pieces.
                         cabecera = "[C,O]{0,1};[0-9]{23};[0-9]{0,4};[M,H]{0,1};([0-9]{2}/[0-9]{2}/[0-9]{4}){0,1};[0-9]{0,12};[0-9]{0,12};([0-9]{2}/[0-9]{2}/[0-9]{4}){0,1};[A-Z,a-z,0,1,.]{0,4};[A-Z,a-z,0-9]{0,10};[0-9]{0,1};"
                         Dim cabeceralog As String
-                        ' Only the log's first line is compared. An empty log file has no element
-                        ' 0, so this line throws.
-                        cabeceralog = System.IO.File.ReadAllLines(fichero_correspondiente)(0)
+                        ' Only the log's first line is compared. An empty log file is read as an
+                        ' empty line.
+                        Dim lineascyl() As String = System.IO.File.ReadAllLines(fichero_correspondiente)
+                        cabeceralog = If(lineascyl.Length > 0, lineascyl(0), "")
                         ' And evaluates both operands, so the field count is computed even when
                         ' the regex fails. The result is the same as with short-circuiting.
                         If ebuscar.MatchRegex(cabeceralog, cabecera) And cabecera.Split(";").Length = cabeceralog.Split(";").Length Then
@@ -193,7 +194,7 @@ Partial Public Class Form1
                 ' The log lookup sits outside the field-count check. The two log-based Aragón
                 ' entries are added whenever the regex matches and the log exists, even if the
                 ' line has a different number of fields.
-                Dim fichero_correspondiente As String = ficheroconversor & "\" & LDatos.SelectedItems(0).Text.Replace(".txt", " log.txt")
+                Dim fichero_correspondiente As String = ficheroconversor & "\" & Microsoft.VisualBasic.Strings.Replace(LDatos.SelectedItems(0).Text, ".txt", " log.txt", 1, -1, Microsoft.VisualBasic.CompareMethod.Text)
                 If System.IO.File.Exists(fichero_correspondiente) Then
                     lista_conversores.Add("Aragón (Animales presentes)")
                     contador += 1
@@ -342,7 +343,8 @@ Partial Public Class Form1
                         ' semicolons to pass the count check.
                         cabecera = "^\w{0,15};\d{0,1};\d{1,4};\d{1,4};\w{2};\w{2,6};\w{0,1};\d{12};\w{0,1};\w{0,10};\w{0,10};(\w\W){0,3};([0-9]{2}/[0-9]{2}/[0-9]{4}){0,1};([0-9]{2}:[0-9]{2}:[0-9]{2}){0,1};\d|\.{0,3};\d|\.{0,3};\w{0,10};([0-9]{2}:[0-9]{2}:[0-9]{2}){0,1};$"
                         Dim cabeceralog As String
-                        cabeceralog = System.IO.File.ReadAllLines(fichero_correspondiente)(0)
+                        Dim lineaslog() As String = System.IO.File.ReadAllLines(fichero_correspondiente)
+                        cabeceralog = If(lineaslog.Length > 0, lineaslog(0), "")
                         ' When the log matches this layout, the names without a "CLM" prefix or
                         ' suffix are offered and clmConBusquedas is set to 1. clmConBusquedas is
                         ' set to 1 only on this path and its twins in the Cebaderos block and the
@@ -431,7 +433,8 @@ Partial Public Class Form1
                     If System.IO.File.Exists(fichero_correspondiente) Then
                         cabecera = "^\w{0,15};\d{0,1};\d{1,4};\d{1,4};\w{2};\w{2,6};\w{0,1};\d{12};\w{0,1};\w{0,10};\w{0,10};(\w\W){0,3};([0-9]{2}/[0-9]{2}/[0-9]{4}){0,1};([0-9]{2}:[0-9]{2}:[0-9]{2}){0,1};\d|\.{0,3};\d|\.{0,3};\w{0,10};([0-9]{2}:[0-9]{2}:[0-9]{2}){0,1};$"
                         Dim cabeceralog As String
-                        cabeceralog = System.IO.File.ReadAllLines(fichero_correspondiente)(0)
+                        Dim lineaslog() As String = System.IO.File.ReadAllLines(fichero_correspondiente)
+                        cabeceralog = If(lineaslog.Length > 0, lineaslog(0), "")
                         If ebuscar.MatchRegex(cabeceralog, cabecera) And cabecera.Split(";").Length = cabeceralog.Split(";").Length Then
                             lista_conversores.Add("Saneamiento ")
                             contador += 1
@@ -703,7 +706,7 @@ Partial Public Class Form1
 
 
             '' Lectura continua
-            cabecera = "^[0-9]{0,23};([0-9]{2}/[0-9]{2}/[0-9]{4}){0,1};([0-9]{2}:[0-9]{2}:[0-9]{2}){0,1};MACHO|HEMBRA;\d{12};"
+            cabecera = "^[0-9]{0,23};([0-9]{2}/[0-9]{2}/[0-9]{4}){0,1};([0-9]{2}:[0-9]{2}:[0-9]{2}){0,1};(MACHO|HEMBRA);\d{12};"
             ' The line is upper-cased for the regex only, so "macho" or "Macho" fits the uppercase
             ' words. The count check uses the original line, which has the same semicolons.
             If ebuscar.MatchRegex(primeralinea.ToUpper, cabecera) Then
@@ -761,8 +764,8 @@ Partial Public Class Form1
                     Dim fichero_correspondiente As String = ficheroconversor & "\" & LDatos.SelectedItems(0).Text.Replace(" log.txt", ".txt")
                     ' When the name has no " log.txt", Replace leaves it unchanged and File.Exists
                     ' would find the selected file itself. Requiring "LOG" in the upper-cased path
-                    ' rules that case out. The test covers the whole path, folder names included.
-                    If System.IO.File.Exists(fichero_correspondiente) And (ficheroconversor & "\" & LDatos.SelectedItems(0).Text).ToUpper.Contains("LOG") Then
+                    ' rules that case out. The test covers only the file name, not the folder names.
+                    If System.IO.File.Exists(fichero_correspondiente) And LDatos.SelectedItems(0).Text.ToUpper.Contains("LOG") Then
                         lista_conversores.Add("Recenso (+ Identificación)")
                         contador += 1
                         lista_conversores.Add("Recenso (+Saneamiento + ID)")
@@ -1231,9 +1234,9 @@ Partial Public Class Form1
                 Dim fichero_correspondiente As String = ficheroconversor & "\" & LDatos.SelectedItems(0).Text.Replace(".txt", " log.txt")
                 If System.IO.File.Exists(fichero_correspondiente) Then
                     Dim lineas_log() As String
-                    ' Only element 0 is used. With an empty log, lineas_log(0) throws at the next
-                    ' test.
+                    ' Only element 0 is used. An empty log is read as a single empty line.
                     lineas_log = System.IO.File.ReadAllLines(fichero_correspondiente)
+                    If lineas_log.Length = 0 Then lineas_log = New String() {""}
                     cabecera = "\d{0,23};[\W\w]{0,3};\w{0,14};\w{0,7};\d{0,4};([0-9]{2}/[0-9]{2}/[0-9]{4}){0,1};\w{0,2};\w{0,7};\w{0,14};\d{0,4};([0-9]{2}/[0-9]{2}/[0-9]{4}){0,1};\w{0,7};([0-9]{2}/[0-9]{2}/[0-9]{4}){0,1};\d{0,4};\w{0,4};([0-9]{2}/[0-9]{2}/[0-9]{4}){0,1};\w{0,14};[\w\W]{0,10};"
                     If ebuscar.MatchRegex(lineas_log(0), cabecera) Then
                         If cabecera.Split(";").Length = lineas_log(0).Split(";").Length Then
@@ -1276,6 +1279,7 @@ Partial Public Class Form1
                 If System.IO.File.Exists(fichero_correspondiente) Then
                     Dim lineas_log() As String
                     lineas_log = System.IO.File.ReadAllLines(fichero_correspondiente)
+                    If lineas_log.Length = 0 Then lineas_log = New String() {""}
                     cabecera = "\d{0,23};[\W\w]{0,3};\w{0,14};\w{0,7};\d{0,4};([0-9]{2}/[0-9]{2}/[0-9]{4}){0,1};\w{0,2};\w{0,7};\w{0,14};\d{0,4};([0-9]{2}/[0-9]{2}/[0-9]{4}){0,1};\w{0,7};([0-9]{2}/[0-9]{2}/[0-9]{4}){0,1};\d{0,4};\w{0,4};([0-9]{2}/[0-9]{2}/[0-9]{4}){0,1};\w{0,14};[\w\W]{0,10};"
                     If ebuscar.MatchRegex(lineas_log(0), cabecera) Then
                         If cabecera.Split(";").Length = lineas_log(0).Split(";").Length Then
