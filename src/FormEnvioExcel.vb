@@ -206,7 +206,7 @@ Public Class FormEnvioExcel
             ' en que empiezan los datos
             FilaInicio = CInt(numFilaInicio.Value)
             ' Worked: a start row of 4 deletes rows 1:3, so the first data row becomes row 1.
-            objSheettemp.Rows("1:" & (FilaInicio - 1)).Delete()
+            If FilaInicio > 1 Then objSheettemp.Rows("1:" & (FilaInicio - 1)).Delete()
 
         ElseIf optAuto.Checked Then
             Dim lc As String
@@ -214,7 +214,7 @@ Public Class FormEnvioExcel
             ' Cogemos el primer campo de textoy nos fijamos si corresponde
             ' con un formato numérico. De ser así, no hay cabeceras y forzamos
             ' una en la primera fila sin borrar nada.
-            lc = objSheettemp.Cells(1, vColumnas(0)).Value()
+            lc = objSheettemp.Cells(1, If(radioMantener.Checked, vColumnas(0), "A")).Value()
 
             ' If row 1 already holds one of the three code patterns, there is no header and
             ' nothing is deleted.
@@ -222,7 +222,7 @@ Public Class FormEnvioExcel
                 ' No hay cabecera
             Else
                 ' En la fila 1 no hay nada numérico. Comprobamos la fila 2
-                lc = objSheettemp.Cells(2, vColumnas(0)).Value()
+                lc = objSheettemp.Cells(2, If(radioMantener.Checked, vColumnas(0), "A")).Value()
                 ' Only one header row is detected: when row 2 holds a code, row 1 alone is
                 ' removed.
                 If (reg.MatchRegex(lc, "[0-9]{23}") Or reg.MatchRegex(lc, "[0-9]{15}") Or reg.MatchRegex(lc, "A[0-9]{22}")) Then
@@ -234,6 +234,7 @@ Public Class FormEnvioExcel
                     ' se forzar el uso de cabeceras y obligamos al usuario
                     ' a indicar la fila de inicio de datos.
                     objBooktemp.close(False)
+                    objAppc.Quit()
 
                     ' Realizamos los cambios en la pantalla
                     OptCabeSi.Checked = True
@@ -351,7 +352,7 @@ Public Class FormEnvioExcel
             ' Hay cabeceras y se ha especificado el # de fila
             ' en que empiezan los datos
             FilaInicio = CInt(numFilaInicio.Value)
-            objSheet.Rows("1:" & (FilaInicio - 1)).Delete()
+            If FilaInicio > 1 Then objSheet.Rows("1:" & (FilaInicio - 1)).Delete()
 
         ElseIf optAuto.Checked Then
             Dim lc As String
@@ -376,6 +377,7 @@ Public Class FormEnvioExcel
                     ' se forza el uso de cabeceras y obligamos al usuario
                     ' a indicar la fila de inicio de datos.
                     objBook.close(False)
+                    objAppc.Quit()
 
                     ' Realizamos los cambios en la pantalla
                     OptCabeSi.Checked = True
@@ -417,7 +419,7 @@ Public Class FormEnvioExcel
         End If
 
         ' Generamos el fichero txt.tmp
-        objSheet.SaveAs(varios.RutaXls.Replace(".xls", ".txt.tmp"), 24)
+        objSheet.SaveAs(Strings.Replace(varios.RutaXls, ".xls", ".txt.tmp", Compare:=CompareMethod.Text), 24)
         ' The row deletions and code rewrites reach only the .txt.tmp file through SaveAs.
         ' close(False) then discards them, so the source workbook on disk is left as it was.
         objBook.close(False)
@@ -426,8 +428,8 @@ Public Class FormEnvioExcel
         ' Añadimos el último punto y coma a cada registro
         Dim objStream As System.IO.StreamReader
         Dim objStreamW As System.IO.StreamWriter
-        objStream = New System.IO.StreamReader(varios.RutaXls.Replace(".xls", ".txt.tmp"))
-        objStreamW = New System.IO.StreamWriter(varios.RutaXls.Replace(".xls", ".txt"))
+        objStream = New System.IO.StreamReader(Strings.Replace(varios.RutaXls, ".xls", ".txt.tmp", Compare:=CompareMethod.Text))
+        objStreamW = New System.IO.StreamWriter(Strings.Replace(varios.RutaXls, ".xls", ".txt", Compare:=CompareMethod.Text))
 
         Do Until objStream.EndOfStream = True
             objStreamW.WriteLine(objStream.ReadLine() & ";")
@@ -437,9 +439,9 @@ Public Class FormEnvioExcel
         objStreamW.Close()
 
         ' Borramos el fichero tmp
-        System.IO.File.Delete(varios.RutaXls.Replace(".xls", ".txt.tmp"))
+        System.IO.File.Delete(Strings.Replace(varios.RutaXls, ".xls", ".txt.tmp", Compare:=CompareMethod.Text))
 
-        Return varios.RutaXls.Replace(".xls", ".txt")
+        Return Strings.Replace(varios.RutaXls, ".xls", ".txt", Compare:=CompareMethod.Text)
 
     End Function
 
@@ -591,7 +593,7 @@ Public Class FormEnvioExcel
         Else
             ' Removing "nom;" keeps the trailing ";" format. An empty list sends the dialog back
             ' to whole-file mode.
-            columnasMarcadas = columnasMarcadas.Replace(nom & ";", "")
+            columnasMarcadas = (";" & columnasMarcadas).Replace(";" & nom & ";", ";").Substring(1)
             If columnasMarcadas.Length = 0 Then
                 optCompleto.Checked = True
             End If
