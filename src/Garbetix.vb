@@ -89,9 +89,12 @@ Public Class Garbetix
             ObjLibro.close(False)
             ObjExcel.Quit()
         Catch ex As Exception
-            objHoja.SaveAs(archivo)
-            ObjLibro.close(False)
-            ObjExcel.Quit()
+            Try
+                objHoja.SaveAs(archivo)
+            Finally
+                ObjLibro.close(False)
+                ObjExcel.Quit()
+            End Try
         End Try
         Return archivo
     End Function
@@ -220,9 +223,12 @@ Public Class Garbetix
             ObjLibro.close(False)
             ObjExcel.Quit()
         Catch ex As Exception
-            objHoja.SaveAs(archivo)
-            ObjLibro.close(False)
-            ObjExcel.Quit()
+            Try
+                objHoja.SaveAs(archivo)
+            Finally
+                ObjLibro.close(False)
+                ObjExcel.Quit()
+            End Try
         End Try
         Return archivo
     End Function
@@ -306,9 +312,12 @@ Public Class Garbetix
             ObjLibro.close(False)
             ObjExcel.Quit()
         Catch ex As Exception
-            objHoja.SaveAs(archivo)
-            ObjLibro.close(False)
-            ObjExcel.Quit()
+            Try
+                objHoja.SaveAs(archivo)
+            Finally
+                ObjLibro.close(False)
+                ObjExcel.Quit()
+            End Try
         End Try
         Return archivo
     End Function
@@ -389,9 +398,12 @@ Public Class Garbetix
             ObjLibro.close(False)
             ObjExcel.Quit()
         Catch ex As Exception
-            objHoja.SaveAs(archivo)
-            ObjLibro.close(False)
-            ObjExcel.Quit()
+            Try
+                objHoja.SaveAs(archivo)
+            Finally
+                ObjLibro.close(False)
+                ObjExcel.Quit()
+            End Try
         End Try
         Return archivo
     End Function
@@ -456,9 +468,12 @@ Public Class Garbetix
             ObjLibro.close(False)
             ObjExcel.Quit()
         Catch ex As Exception
-            objHoja.SaveAs(archivo)
-            ObjLibro.close(False)
-            ObjExcel.Quit()
+            Try
+                objHoja.SaveAs(archivo)
+            Finally
+                ObjLibro.close(False)
+                ObjExcel.Quit()
+            End Try
         End Try
         Return archivo
     End Function
@@ -536,7 +551,7 @@ Public Class Garbetix
         oRng.columns.autofit()
         objHoja.range(("B:B")).ColumnWidth = 0
 
-        AjustarHoja(objHoja, "A" & 1 & ":BA" & ar.Count + 4, "B:AP")
+        AjustarHoja(objHoja, "A" & 1 & ":BA" & ar.Count + 4, "D:AP")
 
         archivo = ruta & "\Partos.xls"
         i = 1
@@ -550,9 +565,12 @@ Public Class Garbetix
             ObjLibro.close(False)
             ObjExcel.Quit()
         Catch ex As Exception
-            objHoja.SaveAs(archivo)
-            ObjLibro.close(False)
-            ObjExcel.Quit()
+            Try
+                objHoja.SaveAs(archivo)
+            Finally
+                ObjLibro.close(False)
+                ObjExcel.Quit()
+            End Try
         End Try
         Return archivo
     End Function
@@ -613,9 +631,12 @@ Public Class Garbetix
             ObjLibro.close(False)
             ObjExcel.Quit()
         Catch ex As Exception
-            objHoja.SaveAs(archivo)
-            ObjLibro.close(False)
-            ObjExcel.Quit()
+            Try
+                objHoja.SaveAs(archivo)
+            Finally
+                ObjLibro.close(False)
+                ObjExcel.Quit()
+            End Try
         End Try
         Return archivo
     End Function
@@ -671,9 +692,12 @@ Public Class Garbetix
             ObjLibro.close(False)
             ObjExcel.Quit()
         Catch ex As Exception
-            objHoja.SaveAs(archivo)
-            ObjLibro.close(False)
-            ObjExcel.Quit()
+            Try
+                objHoja.SaveAs(archivo)
+            Finally
+                ObjLibro.close(False)
+                ObjExcel.Quit()
+            End Try
         End Try
         Return archivo
     End Function
@@ -711,13 +735,13 @@ Public Class Garbetix
             vDatos(f, 7) = s(8)
             vDatos(f, 9) = s(10)
             ' When field 9 equals field 10, the record stays on one row and the morning figure
-            ' s(8) is copied into the afternoon column. Otherwise, if field 10 is filled, a second
+            ' s(8) is copied into the afternoon column. Otherwise, if field 11 is filled, a second
             ' row for the same animal carries field 9 as afternoon production and field 11 as its
             ' date.
             If s(9) = s(10) Then
                 vDatos(f, 8) = s(8)
             Else
-                If s(10) <> "" Then
+                If s(11) <> "" Then
                     f += 1
                     vDatos(f, 0) = s(0)
                     vDatos(f, 8) = s(9)
@@ -756,9 +780,12 @@ Public Class Garbetix
             ObjLibro.close(False)
             ObjExcel.Quit()
         Catch ex As Exception
-            objHoja.SaveAs(archivo)
-            ObjLibro.close(False)
-            ObjExcel.Quit()
+            Try
+                objHoja.SaveAs(archivo)
+            Finally
+                ObjLibro.close(False)
+                ObjExcel.Quit()
+            End Try
         End Try
         Return archivo
     End Function
@@ -818,9 +845,12 @@ Public Class Garbetix
             ObjLibro.close(False)
             ObjExcel.Quit()
         Catch ex As Exception
-            objHoja.SaveAs(archivo)
-            ObjLibro.close(False)
-            ObjExcel.Quit()
+            Try
+                objHoja.SaveAs(archivo)
+            Finally
+                ObjLibro.close(False)
+                ObjExcel.Quit()
+            End Try
         End Try
         Return archivo
     End Function
@@ -889,9 +919,12 @@ Public Class Garbetix
             ObjLibro.close(False)
             ObjExcel.Quit()
         Catch ex As Exception
-            objHoja.SaveAs(archivo)
-            ObjLibro.close(False)
-            ObjExcel.Quit()
+            Try
+                objHoja.SaveAs(archivo)
+            Finally
+                ObjLibro.close(False)
+                ObjExcel.Quit()
+            End Try
         End Try
         Return archivo
     End Function
@@ -953,9 +986,12 @@ Public Class Garbetix
             ObjLibro.close(False)
             ObjExcel.Quit()
         Catch ex As Exception
-            objHoja.SaveAs(archivo)
-            ObjLibro.close(False)
-            ObjExcel.Quit()
+            Try
+                objHoja.SaveAs(archivo)
+            Finally
+                ObjLibro.close(False)
+                ObjExcel.Quit()
+            End Try
         End Try
         Return archivo
     End Function
