@@ -7,6 +7,7 @@ Imports universal.varios
 ''' <remarks></remarks>
 Public Class Garsanor
     Private padre As conversiones
+    Private destinoBajasCorderos As String = ""
     ''' <summary>
     ''' La clase necesita un conversor padre para poder mostrar mensajes en el label inferior
     ''' </summary>
@@ -74,6 +75,7 @@ Public Class Garsanor
         Dim errorCrias As String = ""
 
         Dim brOrigen As StreamReader = New StreamReader(origen)
+        Try
 
         While Not brOrigen.EndOfStream
             Dim cad As String = brOrigen.ReadLine()
@@ -118,6 +120,8 @@ Public Class Garsanor
                         paridera.Add(ultimaPosicion)
                     ElseIf ex.Message = "No puede haber 4 crías" Then
                         errorCrias = errorCrias & ";" & registro(0)
+                    Else
+                        Throw New Exception(ex.Message & vbCrLf & "Línea: " & contador)
                     End If
                 End Try
             End If
@@ -212,7 +216,9 @@ Public Class Garsanor
             'FIN DE LECTURA CONTINUA
 
         End While
-        brOrigen.Close()
+        Finally
+            brOrigen.Close()
+        End Try
         'Lanzar la exportación una vez obtenido todos los datos
         Dim niVeces As Integer = 0
         Dim tareas As Integer = 0
@@ -344,9 +350,13 @@ Public Class Garsanor
         ' BAJAS DE CORDEROS DEL LOG
         If File.Exists(origen.Replace(".txt", " log.txt")) Then
             tareas = tareas + 1
-            ' This writes to \GARSANOR\<today>\ regardless of radioCustom or any (n) suffix
-            ' chosen above.
-            FicheroBajasCorderos(origen.Replace(".txt", " log.txt"))
+            ' This writes to the same folder chosen above.
+            destinoBajasCorderos = destino
+            Try
+                FicheroBajasCorderos(origen.Replace(".txt", " log.txt"))
+            Finally
+                destinoBajasCorderos = ""
+            End Try
         End If
 
         '-------------------------------------------------------------------------------------------
@@ -385,6 +395,7 @@ Public Class Garsanor
         Dim carpetaDestinoNueva As String = "\GARSANOR\" & Now.ToString("dd_MM_yyyy") & "\"
         Dim destino As String = INIRead(My.Application.Info.DirectoryPath & "\settings.ini", _
                                             "GENERAL", "destino", My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\Unitransfer") & carpetaDestinoNueva
+        If destinoBajasCorderos <> "" Then destino = destinoBajasCorderos
         'comprobar la carpeta
         Try
 
@@ -399,6 +410,7 @@ Public Class Garsanor
         Dim swLog As StreamWriter = New StreamWriter(swFichero)
         swLog.WriteLine("CROTAL|SEXO|CAUSA|FECHA BAJA")
         Dim numRegistros As Integer = 0
+        Try
         While Not brLog.EndOfStream
             Dim cad() As String = brLog.ReadLine().Split(";")
             ' Only rows with a death date in field 6 are exported.
@@ -407,8 +419,10 @@ Public Class Garsanor
                 swLog.WriteLine(cad(3) & "|" & cad(4) & "|" & BajaCordero(cad(5)) & "|" & cad(6).Replace("/", ""))
             End If
         End While
-        brLog.Close()
-        swLog.Close()
+        Finally
+            brLog.Close()
+            swLog.Close()
+        End Try
         ' A header-only file is deleted rather than opened.
         If numRegistros > 0 Then
             Process.Start(swFichero)
@@ -440,6 +454,7 @@ Public Class Garsanor
         Dim swLog As StreamWriter = New StreamWriter(swFichero)
         swLog.WriteLine("CROTAL|SEXO|CAUSA|FECHA BAJA")
         Dim numRegistros As Integer = 0
+        Try
         While Not brLog.EndOfStream
             Dim cad() As String = brLog.ReadLine().Split(";")
             If cad(5) <> "" Then
@@ -447,8 +462,10 @@ Public Class Garsanor
                 swLog.WriteLine(cad(2) & "|" & cad(3) & "|" & BajaCordero(cad(4)) & "|" & cad(5).Replace("/", ""))
             End If
         End While
-        brLog.Close()
-        swLog.Close()
+        Finally
+            brLog.Close()
+            swLog.Close()
+        End Try
         If numRegistros > 0 Then
             padre.label1.Text = "Bajas encontradas: " & numRegistros
             Process.Start(swFichero)
@@ -578,6 +595,7 @@ Public Class Garsanor
             Throw New Exception("No hay log")
         End If
         Dim log As StreamReader = New StreamReader(nombreFichero)
+        Try
         While Not log.EndOfStream
             Dim cad As String = log.ReadLine
             Dim registro2() As String = cad.Split(";")
@@ -590,7 +608,9 @@ Public Class Garsanor
                 contador = contador + 1
             End If
         End While
-        log.Close()
+        Finally
+            log.Close()
+        End Try
         ' Una madre no puede tener más de 4 crías.
         If contador > 4 Then
             Throw New Exception("No puede haber 4 crías")
