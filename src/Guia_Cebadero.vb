@@ -57,7 +57,7 @@ Public Class Guia_Cebadero
         ' Existing files are kept: name.xls becomes name(1).xls, then name(2).xls and so on.
         Do While IO.File.Exists(FicheroDestino)
             numeroVersion += 1
-            FicheroDestino = FicheroBase.Replace(".xls", "(" & numeroVersion & ").xls")
+            FicheroDestino = IO.Path.Combine(IO.Path.GetDirectoryName(FicheroBase), IO.Path.GetFileNameWithoutExtension(FicheroBase) & "(" & numeroVersion & ")" & IO.Path.GetExtension(FicheroBase))
         Loop
 
 
@@ -82,17 +82,21 @@ Public Class Guia_Cebadero
             i += 1
         Next
         Dim Exc As Object = CreateObject("excel.Application")
-        Dim oWb As Object = Exc.WorkBooks.Add()
-        Dim oWs As Object = oWb.WorkSheets(1)
+        Try
+            Dim oWb As Object = Exc.WorkBooks.Add()
+            Dim oWs As Object = oWb.WorkSheets(1)
 
-        Dim longitud As Integer = filas.GetUpperBound(0)
-        Dim _range As Object = oWs.Range("A1:B" & longitud + 1)
-        _range.value = filas
-        oWs.Columns("A").Autofit()
-        ' 56 is the Excel 97-2003 format, matching the .xls extension.
-        oWb.saveas(FicheroDestino, 56)
-        oWb.close()
-        Exc.quit()
+            Dim longitud As Integer = filas.GetUpperBound(0)
+            Dim _range As Object = oWs.Range("A1:B" & longitud + 1)
+            _range.value = filas
+            oWs.Columns("A").Autofit()
+            ' 56 is the Excel 97-2003 format, matching the .xls extension.
+            oWb.saveas(FicheroDestino, 56)
+            oWb.close()
+        Finally
+            Exc.DisplayAlerts = False
+            Exc.quit()
+        End Try
 
         ' This count includes the empty lines that were skipped.
         mensaje = "Proceso finalizado con éxito." & vbNewLine & "Líneas procesadas = " & lineas.Length
