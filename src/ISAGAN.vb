@@ -17,12 +17,13 @@ Public Class ISAGAN
         Dim debug As Integer
         idioma = 0
         debug = 0
+        Dim sr As System.IO.StreamReader = Nothing
         Try
             Dim wb As Object
             Dim sh As Object
             Dim xl As Object
             Dim lin As String
-            Dim sr As New System.IO.StreamReader(origen)
+            sr = New System.IO.StreamReader(origen)
             Dim fila As Integer
             xl = CreateObject("Excel.Application")
             Dim wbs = xl.Workbooks()
@@ -130,6 +131,7 @@ Public Class ISAGAN
             padre.label1.Text = "Proceso finalizado con éxito." & "Líneas procesadas: " & debug
             Return True
         Catch er As Exception
+            If sr IsNot Nothing Then sr.Close()
             ' Each failure overwrites the previous error file.
             Dim sw As New System.IO.StreamWriter(My.Application.Info.DirectoryPath & "\XLSerror.txt")
             sw.WriteLine(er.Message)
