@@ -16,9 +16,11 @@ Partial Public Class IntermedioEnvio
 
     Friend Sub InversoMeldedor2(ByVal ruta As String)
         oExcel = CreateObject("Excel.Application")
+        oBook = Nothing
+        Dim coleccion As New ArrayList
+        Try
         oBook = oExcel.Workbooks.Open(ruta)
         Hoja = oBook.Worksheets(1)
-        Dim coleccion As New ArrayList
 
 
         'para borrar la primer fila columna, formatos etc
@@ -149,15 +151,17 @@ Partial Public Class IntermedioEnvio
             ' Appends an empty field, so the next value lands one position further along in the
             ' record.
             arch = arch & ";"
-            arch = arch & Hoja.Cells(I, 44).value & ";"
+            arch = arch & Hoja.Cells(I, 17).value & ";"
             ' Every field, including the last one, ends with ";".
             coleccion.Add(arch)
         Next
 
         ' Closing with False discards the deleted column and rows, so the source workbook on disk
         ' keeps them.
-        oBook.Close(False)
+        Finally
+        If oBook IsNot Nothing Then oBook.Close(False)
         oExcel.Quit()
+        End Try
 
         If coleccion.Count > 0 Then
             ' StreamWriter creates the file or overwrites an existing one, so earlier output at

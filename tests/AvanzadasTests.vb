@@ -124,9 +124,9 @@ Public Class AvanzadasTests
 
     <Fact>
     Public Sub HojaMeldedorPasaPorInversoMeldedor()
-        Dim animal(11) As Object
+        Dim animal(17) As Object
         animal(1) = "724000012345678" : animal(2) = "01/02/2020" : animal(3) = "2019" : animal(4) = "H"
-        animal(5) = "12" : animal(6) = "Azul/Amarillo" : animal(7) = "5" : animal(11) = "Azul"
+        animal(5) = "12" : animal(6) = "Azul/Amarillo" : animal(7) = "5" : animal(11) = "Azul" : animal(17) = "Q"
         Dim xls As String = Hoja("m.xls", {New Object() {}, New Object() {Nothing, "Alta de animales"},
                                   New Object() {Nothing, "Microchip", "Fecha", "Año nac.", "Sexo", "Número", "Crotal", "Nº. cabeza"}, animal})
         Using av = Abrir(False)
@@ -137,6 +137,7 @@ Public Class AvanzadasTests
             Assert.Single(lineas)
             ' Sheet order turned to the reader's: sex before birth year, short tag colour, sire colour code.
             Assert.StartsWith("724000012345678;01/02/20;H;2019;12;Azul/Am;;;3;;;5;", lineas(0))
+            Assert.EndsWith(";;Q;", lineas(0))
         End Using
     End Sub
 
