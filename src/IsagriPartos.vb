@@ -10,7 +10,7 @@ Public Class IsagriPartos
     Public Function Convertir(ByVal origen As String, Optional ByVal Ixvonor As Boolean = False) As String
         Dim mensaje As String
         Dim destino As String = iniaccess.INIRead(My.Application.Info.DirectoryPath & "\settings.ini", "GENERAL", "destino", My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\Unitransfer")
-        Dim lineasIxvonor As String()
+        Dim lineasIxvonor As String() = New String() {}
         Dim desti As String
         Dim cua As Integer = 0
         If Ixvonor Then
@@ -43,6 +43,7 @@ Public Class IsagriPartos
             sw.WriteLine("MADRE" & vbTab & "F.NAC" & vbTab & "COR1" & vbTab & "SEXO1" & vbTab & "F.BAJA" & vbTab & "CAUSA" & vbTab & "OBSERVACIONES")
         End If
         Dim m2 As Integer = 0
+        Try
         ' Companion path: " log.txt" becomes ".txt". For example, "C:\x\Datos log.txt" becomes
         ' "C:\x\Datos.txt".
         If System.IO.File.Exists(origen.Replace(" log.txt", ".txt")) Then
@@ -52,7 +53,7 @@ Public Class IsagriPartos
             m2 = m2 + 1
             Dim a As String = sr.ReadLine()
             Dim elementos As String() = a.Split(";")
-            Dim v1, v2, v3, v4, v5, v6, v7, vr1, vr2 As String
+            Dim v1, v2, v3, v4, v5, v6, v7 As String, vr1 As String = "", vr2 As String = ""
             ' In 9-field lines the lamb tag is split across fields 1 and 2. Other lines use the
             ' layout shifted by one and look up breed data.
             If elementos.Length = 9 Then
@@ -90,8 +91,10 @@ Public Class IsagriPartos
                 Application.DoEvents()
             End If
         End While
+        Finally
         sw.Close()
         sr.Close()
+        End Try
         Process.Start(desti)
         mensaje = "Proceso finalizado con éxito" & vbCrLf & "Líneas procesadas: " & m2
 
