@@ -119,6 +119,7 @@ Public Class JALDEVIO3
                 datos(cont) = "||"
                 cont += 1
             Loop
+            datos(3) = datos(3).Substring(0, datos(3).Length - 1)
             Return datos
         End Try
 
