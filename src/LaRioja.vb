@@ -205,10 +205,9 @@ Public Class LaRioja
                 miAlta &= bolo & "|"
                 miAlta &= fechaInscripcion & "|"
                 miAlta &= ues & "]"
-                ' This is a substring test on the whole text built so far, so a bolo contained in
-                ' any earlier value, including a longer bolo, is skipped. Duplicates within the
-                ' table itself are all kept, since Censos2 joins the text only after this loop.
-                If Not miCenso.Contains(bolo) Then
+                ' The bolo is matched as the first field of a record in the text built so far. Duplicates
+                ' within the table itself are all kept, since Censos2 joins the text only after this loop.
+                If Not miCenso.Contains("[" & bolo & "|") Then
                     Censos2.Add(miAlta)
                 End If
             Next
@@ -349,12 +348,12 @@ Public Class ErrorLaRioja
             Dim miLinea() As String = arreglo(fila).Split(";")
             miLinea(columna) = valorCorrecto
             Dim miString As String = ""
-            ' The rebuild drops the last split element and ends with ";", so a line keeps all its
-            ' fields only if it already ended with ";".
-            For x = 0 To miLinea.Length - 2
+            ' The rebuild keeps every split element, so a line keeps all its fields and any
+            ' trailing ";".
+            For x = 0 To miLinea.Length - 1
                 miString &= miLinea(x) & ";"
             Next
-            arreglo(fila) = miString
+            arreglo(fila) = miString.Substring(0, miString.Length - 1)
         Else
             For z = 0 To arreglo.Length - 1
                 If arreglo(z) = "" Then Continue For
@@ -363,10 +362,10 @@ Public Class ErrorLaRioja
                     miLinea(columna) = valorCorrecto
                 End If
                 Dim miString As String = ""
-                For x = 0 To miLinea.Length - 2
+                For x = 0 To miLinea.Length - 1
                     miString &= miLinea(x) & ";"
                 Next
-                arreglo(z) = miString
+                arreglo(z) = miString.Substring(0, miString.Length - 1)
             Next
         End If
 
