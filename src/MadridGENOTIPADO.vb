@@ -114,10 +114,10 @@ Public Class MadridGENOTIPADO
             End Try
         End If
         Dim i As Integer = 0
-        ' Existing names get a counter before ".txt", e.g. "datos(1).txt", then "datos(2).txt".
+        ' Existing names get a counter before the extension, e.g. "datos(1).txt", then "datos(2).txt".
         While File.Exists(Fdestino)
             i += 1
-            Fdestino = destino & "\" & origen.Substring(origen.LastIndexOf("\") + 1).Replace(".txt", "(" & i & ").txt")
+            Fdestino = destino & "\" & Path.GetFileNameWithoutExtension(origen) & "(" & i & ")" & Path.GetExtension(origen)
         End While
         Dim contador As Integer = 0
         Dim lector As New StreamReader(origen)
