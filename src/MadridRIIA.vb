@@ -145,7 +145,7 @@ Public Class MadridRIIA
         ' Existing output is never overwritten: datos.txt becomes datos(1).txt, then datos(2).txt.
         While IO.File.Exists(fich)
             num += 1
-            fich = dest + "\" + origen.Substring(origen.LastIndexOf("\") + 1).Replace(".txt", "(" + CStr(num) + ").txt")
+            fich = dest + "\" + IO.Path.GetFileNameWithoutExtension(origen.Substring(origen.LastIndexOf("\") + 1)) + "(" + CStr(num) + ")" + IO.Path.GetExtension(origen.Substring(origen.LastIndexOf("\") + 1))
         End While
 
         i = 0
