@@ -60,7 +60,7 @@ Public Class Meldedor2
             Try : aBuscar(26) = Date.Parse(partes(16)).ToString("dd/MM/yyyy") : Catch ex As Exception : aBuscar(26) = partes(16) : End Try 'fecha inicio  = 17
             aBuscar(27) = partes(17) 'nro traslado = 18
             If partes(17) <> "" Then 'pertenece a traslado
-                aBuscar(28) = Date.Parse(partes(17)).ToString("dd/MM/yyyy") 'fecha traslado = 18
+                Try : aBuscar(28) = Date.Parse(partes(17)).ToString("dd/MM/yyyy") : Catch ex As Exception : aBuscar(28) = partes(17) : End Try 'fecha traslado = 18
                 aBuscar(29) = partes(18) 'nro guía = 19
                 aBuscar(30) = partes(19) 'nro contenedor = 20
                 aBuscar(31) = partes(20) 'mareante = 21
@@ -92,8 +92,8 @@ Public Class Meldedor2
                     ' Stops at the first stored row whose bulletin is greater than the new one.
                     For i As Integer = 0 To num_vienede
                         Dim act = aEnviar_aux(i, 14)
-                        pos = i
-                        If aBuscar(14) < act Then Exit For
+                        pos = i + 1
+                        If aBuscar(14) < act Then pos = i : Exit For
                     Next
                 End If
                 'Hay que desplazar todo el contenido un posición completa, hasta la pos
@@ -213,7 +213,7 @@ Public Class Meldedor2
         Dim ficheroP As String() = System.IO.File.ReadAllLines(My.Application.Info.DirectoryPath & "\programas\global in.txt")
         For i As Integer = 0 To ficheroP.Length - 1
             Dim p() = ficheroP(i).Split(":"c)
-            If p(0) = valor Then
+            If p.Length > 1 AndAlso p(0) = valor Then
                 Return p(1)
             End If
         Next
