@@ -107,15 +107,15 @@ Public Class Meldedor3
                 Else
                     If fila_c = 0 Then
                         ultimoAnterior = aConfirmaciones(0, 13)
-                        If G_registro(14) < ultimoAnterior Then     'Si la gestación es menor que parto impuesto
+                        If G_registro(13) < ultimoAnterior Then     'Si el parto impuesto es menor que el de la fila existente
                             pos = 0
                         Else
                             pos = 1
                         End If
                     Else
                         ' The insertion point is the first row whose column 13 sorts after the new
-                        ' record as text. If none does, pos ends at fila_c.
-                        For i = 0 To fila_c
+                        ' record as text. If none does, pos ends at fila_c + 1, after the last row.
+                        For i = 0 To fila_c + 1
                             ultimoAnterior = aConfirmaciones(i, 13)
                             pos = i
                             If G_registro(13) < ultimoAnterior Then Exit For
@@ -273,7 +273,7 @@ Public Class Meldedor3
         Dim campo() As String
         For linea = 0 To datos.Length - 1
             campo = datos(linea).Split(":")
-            If campo(0) = valor Then Return campo(1)
+            If campo.Length > 1 AndAlso campo(0) = valor Then Return campo(1)
         Next
         Return Nothing
     End Function
