@@ -18,6 +18,8 @@ Class OrdenoGalnetiaSoloOrd
         OrdenPorHora(rutaOrigen)
         rutaOrigen = rutaOrigen + ".tmp"
         Dim lectura As New StreamReader(rutaOrigen)
+        Dim escritura As StreamWriter = Nothing
+        Try
 
         Dim rutaDestino As String = (INIAccess.INIRead(AppDomain.CurrentDomain.BaseDirectory + "\settings.ini", "general", "destino", My.Computer.FileSystem.SpecialDirectories.MyDocuments + "\Miveto\UniTransfer")) + "\Ordeño"
 
@@ -33,9 +35,12 @@ Class OrdenoGalnetiaSoloOrd
         While IO.File.Exists(rutaDestinoCompleta)
             contador = contador + 1
             rutaDestinoCompleta = rutaDestino + "\" + rutaOrigen.Substring(rutaOrigen.LastIndexOf("\")).Replace(".txt.tmp", "_Ordeño(" & contador & ").txt")
+            If rutaDestinoCompleta = rutaDestino + "\" + rutaOrigen.Substring(rutaOrigen.LastIndexOf("\")) Then
+                rutaDestinoCompleta = rutaDestinoCompleta.Substring(0, rutaDestinoCompleta.Length - 4) + "(" & contador & ").tmp"
+            End If
         End While
 
-        Dim escritura As New StreamWriter(rutaDestinoCompleta)
+        escritura = New StreamWriter(rutaDestinoCompleta)
 
         Dim campos() As String
         Dim registrosprocesados As Integer
@@ -109,23 +114,30 @@ Class OrdenoGalnetiaSoloOrd
         File.Delete(rutaOrigen)
 
         Return "El proceso ha finalizado con éxito." + vbCr + "Líneas procesadas: " & registrosprocesados
+        Finally
+            lectura.Close()
+            If escritura IsNot Nothing Then escritura.Close()
+            File.Delete(rutaOrigen)
+        End Try
     End Function
     Private Sub OrdenPorHora(ByVal ruta As String)
 
         Dim aOrdenar As New ArrayList
         Dim fechasHorasOrdenadas As New ArrayList
+        Dim fechasLineas As New ArrayList
 
         Dim lectura As StreamReader = New StreamReader(ruta)
         While Not lectura.EndOfStream
             Dim linea As String = lectura.ReadLine
-            aOrdenar.Add(linea)
-            Dim fecha As String = linea.Split(";")(2)
-            Dim hora As String = linea.Split(";")(3)
             Try
                 ' Date comes from field 2 and time from field 3. Lines that fail to parse are left
                 ' out of the sort, so they never reach the .tmp file.
+                Dim fecha As String = linea.Split(";")(2)
+                Dim hora As String = linea.Split(";")(3)
                 Dim fechaHora As New DateTime(Date.Parse(fecha).Year, Date.Parse(fecha).Month, Date.Parse(fecha).Day, Date.Parse(hora).Hour, Date.Parse(hora).Minute, Date.Parse(hora).Second)
                 fechasHorasOrdenadas.Add(fechaHora)
+                fechasLineas.Add(fechaHora)
+                aOrdenar.Add(linea)
             Catch ex As Exception
                 'En el primer envío de varias documentaciones fallaron una serie de fechas con el formato 22/12/2013 . Se corrige la línea defectuosa y ya se soluciona.
             End Try
@@ -141,15 +153,16 @@ Class OrdenoGalnetiaSoloOrd
             Dim h As Integer = 0
 
             For h = 0 To aOrdenar.Count - 1
-                ' Each sorted timestamp is matched back to its line by the text
-                ' "dd/MM/yyyy;HH:mm:ss".
-                If aOrdenar(h).ToString.Contains(Date.Parse(fechasHorasOrdenadas(a)).ToString("dd/MM/yyyy") + ";" + Date.Parse(fechasHorasOrdenadas(a)).ToString("HH:mm:ss")) Then
+                ' Each sorted timestamp is matched back to the first remaining line with the
+                ' same date and time, which is then removed.
+                If fechasLineas(h).Equals(fechasHorasOrdenadas(a)) Then
                     Exit For
                 End If
             Next
 
             escritura.WriteLine(aOrdenar(h))
             aOrdenar.RemoveAt(h)
+            fechasLineas.RemoveAt(h)
         Next
 
         escritura.Close()
