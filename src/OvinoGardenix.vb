@@ -199,14 +199,15 @@ Public Class OvinoGardenix
         Return True
     End Function
     ''' <summary>
-    ''' Lines are grouped by their first '|' field, compared case-insensitively. Each group's file
-    ''' is named after the first line's casing of that field.
+    ''' Lines are grouped by their holding '|' field (first for conversions, second for absences),
+    ''' compared case-insensitively. Each group's file is named after the first line's casing of that field.
     ''' </summary>
     Private Sub SepararExplotaciones(ByVal ruta As String, Optional ByVal sonFaltas As Boolean = False)
         Dim lineas() As String = File.ReadAllLines(ruta)
+        Dim campo As Integer = If(sonFaltas, 1, 0)
 
         For Each linea As String In lineas
-            Dim explota As String = linea.Split("|")(0)
+            Dim explota As String = linea.Split("|")(campo)
             If archivos.Count = 0 Then
                 Dim array As New ArrayList
                 array.Add(linea)
@@ -215,7 +216,7 @@ Public Class OvinoGardenix
                 Dim i As Integer
                 For i = 0 To archivos.Count - 1
                     Dim array As ArrayList = archivos(i)
-                    Dim s As String = array(0).ToString.Split("|")(0).ToUpper
+                    Dim s As String = array(0).ToString.Split("|")(campo).ToUpper
                     If s = explota.ToUpper Then
                         array.Add(linea)
                         Exit For
@@ -235,7 +236,7 @@ Public Class OvinoGardenix
             padre.label1.Text = "Separando explotaciones" & vbCrLf & (i + 1) & " de " & archivos.Count
             Application.DoEvents()
             Dim array As ArrayList = archivos(i)
-            Dim s As String = array(0).ToString.Split("|")(0)
+            Dim s As String = array(0).ToString.Split("|")(campo)
             Dim final As String = iniaccess.INIRead(My.Application.Info.DirectoryPath & "\settings.ini", "General", "destino", My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\Unitransfer\")
 
             If final.EndsWith("\") Then
