@@ -32,8 +32,11 @@ Public Class QuesosQuadavel
                 Application.DoEvents()
             End If
 
-            ' Each line needs at least 23 fields; a shorter line throws IndexOutOfRangeException.
+            ' Each line needs at least 23 fields; a shorter line, such as a blank one, is skipped.
             Dim linea_partida() As String = linea.Split(";"c)
+            If linea_partida.Length < 23 Then
+                Continue For
+            End If
 
             Dim linea_salida As String = "VN000000"
             ' Left-pad the ID with spaces to 15; a longer ID is kept whole and widens the record.
