@@ -132,9 +132,9 @@ Public Class SELBERIX
                 End If
             Catch ex As Exception
                 If ex.Message.ToUpper.Contains("EXPLOTACI") Then
-                    Me.miError = New ErrorSELBERIX(archivo, universal.ErrorSELBERIX.tipoError.Explotacion, cont, 6, linea.Split(";")(6))
+                    Me.miError = New ErrorSELBERIX(archivo, universal.ErrorSELBERIX.tipoError.Explotacion, cont - 1, 6, linea.Split(";")(6))
                 ElseIf ex.Message.ToUpper.Contains("NACIMIENTO") Then
-                    Me.miError = New ErrorSELBERIX(archivo, universal.ErrorSELBERIX.tipoError.FechaNacimiento, cont, 11, linea.Split(";")(11))
+                    Me.miError = New ErrorSELBERIX(archivo, universal.ErrorSELBERIX.tipoError.FechaNacimiento, cont - 1, 11, linea.Split(";")(11))
                 End If
 
                 ' Only the message is kept. The caller reads the details from getError.
@@ -542,9 +542,11 @@ Public Class SELBERIX
                 ' lookup does the same with "8" and "9".
                 If campos(1) = "15" Then Me.OvPuras = True
                 If campos(1) = "16" Then Me.OvMestiza = True
+                lector.Close()
                 Return campos(1)
             End If
         Loop
+        lector.Close()
         varios._RazaAntigua = _Raza
         Throw New Exception("La raza ovina " & _Raza.ToUpper & " no existe.")
 
@@ -655,6 +657,9 @@ Public Class SELBERIX
             Do While parte_variable.Length < 38
                 parte_variable = "0" & parte_variable
             Loop
+            If parte_variable.Length > 38 Then
+                Throw New Exception("Error en el número de microchip")
+            End If
             bin_string &= parte_variable
 
             var8 = Convert.ToUInt32(bin_string.Substring(0, 32), 2)
