@@ -55,9 +55,9 @@ Public Class ZenleRel
                 End With
                 fila = fila + 1
             End While
-            ' Format 56 is the Excel 97-2003 workbook format. The name is built by replacing every
-            ' ".txt" in the path.
-            xlLibro.SaveAs(RutaOrigen.Replace(".txt", ".xls"), 56)
+            ' Format 56 is the Excel 97-2003 workbook format. The name is built by changing the
+            ' extension of the path.
+            xlLibro.SaveAs(IO.Path.ChangeExtension(RutaOrigen, ".xls"), 56)
             ' Excel is shown rather than quit, so the user can see the workbook. Clearing the
             ' variables only drops these references.
             xlApp.Visible = True
@@ -66,8 +66,19 @@ Public Class ZenleRel
             xlApp = Nothing
             Return "Proceso finalizado con éxito." & vbCrLf & "Líneas procesadas: " & linea
         Catch ex As Exception
+            If xlApp IsNot Nothing Then
+                Try
+                    xlApp.DisplayAlerts = False
+                    xlApp.Quit()
+                Catch
+                End Try
+            End If
             Dim Texto As New MultiLenguaje("es-ES")
             Return Texto.GetString("ExcelNoCompletada")
+        Finally
+            If Lectura IsNot Nothing Then
+                Lectura.Close()
+            End If
         End Try
     End Function
 End Class
