@@ -47,13 +47,14 @@ Public Class convAragon
         ' "lote(2).txt". Each try is rebuilt from origen, so suffixes never stack.
         Do Until Not IO.File.Exists(fdestino)
             ndestino += 1
-            fdestino = destino & origen.Replace(".txt", "(" & ndestino & ").txt").Substring(origen.LastIndexOf("\"))
+            fdestino = destino & "\" & IO.Path.GetFileNameWithoutExtension(origen) & "(" & ndestino & ")" & IO.Path.GetExtension(origen)
         Loop
 
         Dim lector As New IO.StreamReader(origen)
         Dim writer As New IO.StreamWriter(fdestino)
         Dim nuevalinea As String
 
+        Try
         Do While Not lector.EndOfStream
             cont += 1
             linea = lector.ReadLine.Split(";")
@@ -95,6 +96,12 @@ Public Class convAragon
             End If
 
         Loop
+        Catch
+            lector.Close()
+            writer.Close()
+            IO.File.Delete(fdestino)
+            Throw
+        End Try
         lector.Close()
         writer.Close()
         ' An empty input returns Nothing and no file is opened.
@@ -196,11 +203,18 @@ Public Class convAragon
                 End Try
 
                 'Introducimos el número de la madre.
+                Try
                 If linea(8).Trim <> "" Then
                     ' Mother number: column 8 is padded to four digits and appended to column 7,
                     ' e.g. "X" and "7" give "X0007".
                     linea(7) = linea(7) & CInt(linea(8)).ToString("0000")
                 End If
+                Catch
+                    lector.Close()
+                    writer.Close()
+                    IO.File.Delete(ruta_destino)
+                    Throw
+                End Try
 
                 ' Column 8 has just been used, so it can now take the birth month and year. Column
                 ' 9 is read here before the sex overwrites it, so these three steps must keep this
@@ -254,9 +268,10 @@ Public Class convAragon
 
     Private mensaje As String
     Public Function TubosXLS(ByVal ruta As String) As Boolean
+        Dim xl As Object = Nothing
         Try
             ' Late-bound COM automation. A failure to create Excel is handled in the outer Catch.
-            Dim xl = CreateObject("Excel.Application") 'Objeto Excel
+            xl = CreateObject("Excel.Application") 'Objeto Excel
             Dim libro = xl.WorkBooks.Add() 'Objeto libro del nuevo archivo
             Dim hoja = libro.WorkSheets(1) 'Objeto hoja del nuevo archivo
             Dim contador As Integer = 0
@@ -328,12 +343,17 @@ Public Class convAragon
             Return True
 
         Catch ex As Exception
+            If xl IsNot Nothing Then
+                Try
+                    xl.DisplayAlerts = False
+                    xl.Quit()
+                Catch
+                End Try
+            End If
             ' Only the Spanish text of the COM creation error falls back to the text output. Any
             ' other error returns False with its message in mensaje.
             If ex.Message.ToUpper.Contains("NO SE PUEDE CREAR EL COMPONENTE ACTIVEX") Then
-                If TubosXLS_SinExcel(ruta) Then
-                    Return True
-                End If
+                Return TubosXLS_SinExcel(ruta)
             Else
                 mensaje = ex.Message
                 Return False
@@ -385,7 +405,7 @@ Public Class convAragon
         Loop
 
         IO.File.WriteAllLines(archivo, matriz)
-        mensaje = "El proceso ha finalizado con éxito." + vbNewLine + "Líneas procesadas: " & matriz.Length
+        mensaje = "El proceso ha finalizado con éxito." + vbNewLine + "Líneas procesadas: " & contador
         Try
             Process.Start(archivo)
         Catch ex As Exception
@@ -493,6 +513,7 @@ Public Class convAragon
         ' folder used for the breed file.
         Dim lector As New IO.StreamReader("data/munargn.und")
         Dim mun As String = lector.ReadToEnd
+        lector.Close()
         Municipios = mun
     End Sub
 
@@ -535,6 +556,7 @@ Public Class convAragon
         Dim lector As New IO.StreamReader(Ruta)
         Dim carpetadestino As String = INIRead(My.Application.Info.DirectoryPath & "\settings.ini", "GENERAL", "Destino", My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\Unitransfer")
         Dim array As New ArrayList
+        Try
         While Not lector.EndOfStream
             cont += 1
             If cont Mod 10 <> 0 Then
@@ -590,6 +612,10 @@ Public Class convAragon
                 End If
             End If
         End While
+        Catch
+            lector.Close()
+            Throw
+        End Try
         lector.Close()
 
         If carpetadestino.EndsWith("\") Then
