@@ -33,7 +33,12 @@ Public Class convAragonContinua
         Dim file As New StreamReader(Ruta)
         ' Only the first line's reading date is used to set up the dialog. An empty file makes
         ' ReadLine return Nothing, and Split then throws.
-        Dim FechaLec As Date = Date.Parse(file.ReadLine.Split(";")(1))
+        Dim FechaLec As Date
+        Try
+            FechaLec = Date.Parse(file.ReadLine.Split(";")(1))
+        Finally
+            file.Close()
+        End Try
 
         Dim contador As Integer = 0
 
@@ -51,7 +56,7 @@ Public Class convAragonContinua
             Dim vRaza As String = MiValores.raza
 
             Dim lecturaFichero As New StreamReader(Origen)
-            Dim escriturarFichero As New StreamWriter(Ruta.Replace(".txt", "_Aragón.txt"))
+            Dim escriturarFichero As New StreamWriter(RutaSalida(Ruta))
 
             Dim cont As Integer = 1
 
@@ -81,7 +86,7 @@ Public Class convAragonContinua
                         lecturaFichero.Close()
                         escriturarFichero.Close()
 
-                        System.IO.File.Delete(Ruta.Replace(".txt", "_Aragón.txt"))
+                        System.IO.File.Delete(RutaSalida(Ruta))
 
                         _FechaIde = registro(2)
                         _FechaNac = vFechaNac
@@ -98,7 +103,7 @@ Public Class convAragonContinua
                         lecturaFichero.Close()
                         escriturarFichero.Close()
 
-                        System.IO.File.Delete(Ruta.Replace(".txt", "_Aragón.txt"))
+                        System.IO.File.Delete(RutaSalida(Ruta))
 
                         Return "El usuario no puede estar en blanco." & vbCr & " (Línea: " & contador & ")"
                     End Try
@@ -110,7 +115,7 @@ Public Class convAragonContinua
                         escriturarFichero.Close()
                         _Explotacion = vExp
 
-                        System.IO.File.Delete(Ruta.Replace(".txt", "_Aragón.txt"))
+                        System.IO.File.Delete(RutaSalida(Ruta))
 
                         Return ex.Message & " (Línea: " & contador & ")"
                     End Try
@@ -122,7 +127,7 @@ Public Class convAragonContinua
                     Catch ex As Exception
                         lecturaFichero.Close()
                         escriturarFichero.Close()
-                        System.IO.File.Delete(Ruta.Replace(".txt", "_Aragón.txt"))
+                        System.IO.File.Delete(RutaSalida(Ruta))
 
                         Return ex.Message & " (Línea: " & contador & ")"
                     End Try
@@ -158,14 +163,14 @@ Public Class convAragonContinua
             lecturaFichero.Close()
             escriturarFichero.Close()
 
-            Explotaciones(Ruta.Replace(".txt", "_Aragón.txt"))
+            Explotaciones(RutaSalida(Ruta))
             espera(1)
 
             'Borra el origen del fichero
             System.IO.File.Delete(Origen)
             ' The combined file is removed only after Explotaciones has copied every line into the
             ' per-farm files.
-            System.IO.File.Delete(Ruta.Replace(".txt", "_Aragón.txt"))
+            System.IO.File.Delete(RutaSalida(Ruta))
 
             ' When no lines are read, neither branch returns and the function gives Nothing.
             If contador > 1 Then
@@ -176,6 +181,10 @@ Public Class convAragonContinua
         Else
             Return "Proceso cancelado por el usuario"
         End If
+    End Function
+
+    Private Function RutaSalida(ByVal Ruta As String) As String
+        Return Path.ChangeExtension(Ruta, Nothing) & "_Aragón" & Path.GetExtension(Ruta)
     End Function
 
     Private Sub Explotaciones(ByVal origen As String)
@@ -317,6 +326,7 @@ Public Class convAragonContinua
         Dim esc As New StreamReader("data/munargn.und")
 
         Dim Mun As String = esc.ReadToEnd
+        esc.Close()
 
         Municipios = Mun
     End Sub

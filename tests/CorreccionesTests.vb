@@ -128,8 +128,10 @@ Public Class CorreccionesTests
         Assert.StartsWith("[|A0000000724000012345678|ES000012345678|02032020|005|ES123456789012|02|" & Tabla("rzaries.und")(1) & "|", salida)
     End Sub
 
-    <Fact>
-    Public Sub ValoresContAragonDaLosDatosComunes()
+    <Theory>
+    <InlineData("continua.txt")>
+    <InlineData("CONTINUA.TXT")>
+    Public Sub ValoresContAragonDaLosDatosComunes(ByVal fichero As String)
         Dim raza = Tabla("rzargn.und")
         Dialogos.AlAbrirse(Of universal.ValoresContAragon)(Sub(f)
                                                                f.txtExplotacion.Text = "123456789012"
@@ -140,10 +142,11 @@ Public Class CorreccionesTests
                                                                Pulsar(f.cmdAceptar)
                                                            End Sub)
         Dim destino As String = Nothing
-        Dim c = Convertir("continua.txt", {"10000000724000012345678;02/03/2020;10:00:00;;;;"}, "Lectura continua(Formato Aragón)", destino)
+        Dim c = Convertir(fichero, {"10000000724000012345678;02/03/2020;10:00:00;;;;"}, "Lectura continua(Formato Aragón)", destino)
         Exito(c)
         Assert.Equal({"[|A0000000724000012345678|ES000012345678|02032020|24|123456789012|02|" & raza(1) & "|AAA0001|0119|02|]"},
                      File.ReadAllLines(Path.Combine(destino, Today.ToString("dd_MM_yyyy"), "123456789012.txt")))
+        Assert.True(File.Exists(Path.Combine(destino, fichero)))
     End Sub
 
     <Fact>
