@@ -37,7 +37,7 @@ Module conversion2
             Return salida
         Else
             Dim mensaje As String = ""
-            If chars(0) <> "1" Then
+            If chars(0) <> "A" Then
                 mensaje = "El microchip no es indicado para identificación animal"
             ElseIf cont <> 23 Then
                 mensaje = "El microchip no tiene el número de caracteres requerido"
@@ -256,10 +256,16 @@ Module conversion2
         ' File numbers 1 and 2 are fixed, so FileOpen fails if either is already open elsewhere in
         ' the program.
         FileOpen(1, rutaLectura, OpenMode.Input)
-        FileOpen(2, rutaEscritura, OpenMode.Output)
-        ' Creates or empties the output file before the StreamWriter opens it.
-        FileClose(2)
-        Dim sw As New IO.StreamWriter(rutaEscritura)
+        Dim sw As IO.StreamWriter
+        Try
+            FileOpen(2, rutaEscritura, OpenMode.Output)
+            ' Creates or empties the output file before the StreamWriter opens it.
+            FileClose(2)
+            sw = New IO.StreamWriter(rutaEscritura)
+        Catch
+            FileClose(1)
+            Throw
+        End Try
 
 
         Dim Linea As String = ""
@@ -445,7 +451,7 @@ Module conversion2
         equivalencias(8, 0) = "Berric"
         equivalencias(8, 1) = "016"
         equivalencias(9, 0) = "Fleich"
-        equivalencias(9, 1) = "17"
+        equivalencias(9, 1) = "017"
         equivalencias(10, 0) = "Ile de"
         equivalencias(10, 1) = "018"
         equivalencias(11, 0) = "Lansc"
