@@ -110,10 +110,10 @@ Module conversion_aa
             End While
             Inicio = indiceCaracter
 
-            ' And evaluates both operands, so when the target field is the last one with no ';'
-            ' after it, the index reaches caracteres.Length and the array read throws. Every field
-            ' function in this module needs a ';' after its target field.
-            While indiceCaracter < caracteres.Length And caracteres(indiceCaracter) <> ";"
+            ' AndAlso stops at caracteres.Length, so the target field may be the last one with no
+            ' ';' after it. The field functions below that use And still need a ';' after their
+            ' target field.
+            While indiceCaracter < caracteres.Length AndAlso caracteres(indiceCaracter) <> ";"
                 indiceCaracter = indiceCaracter + 1
             End While
 
@@ -247,12 +247,12 @@ Module conversion_aa
         Dim fs2 As New IO.StreamWriter(nombreEntrada)
         Dim linea_E As String = ""
 
+        Try
         While Not EOF(1)
             registro = registro + 1
 
-            ' Input reads one comma- or line-delimited item, not a whole line. A comma inside a
-            ' record splits it into two records, and surrounding quotes are stripped.
-            Input(1, linea_E)
+            ' LineInput reads the whole line, commas and quotes included.
+            linea_E = LineInput(1)
 
             ' Field numbers are zero-based: 0 is the holding, 1 the species, 3 the sex and 7 the
             ' tag type. Each of these functions needs a ';' after its field, so the last character
@@ -266,6 +266,11 @@ Module conversion_aa
 
             fs2.WriteLine(linea_E)
         End While
+        Catch
+            FileClose(1)
+            fs2.Close()
+            Throw
+        End Try
 
         FileClose(1)
         ' The footer "FIN;n" counts the records written above.
@@ -294,6 +299,7 @@ Module conversion_aa
         Dim fs2 As New IO.StreamWriter(nombreEntrada)
         Dim linea_E As String = ""
 
+        Try
         While Not EOF(1)
             Input(1, linea_E)
             ' Keeps only field 8, the ninth. These files carry no FIN footer.
@@ -302,6 +308,11 @@ Module conversion_aa
             fs2.WriteLine(linea_E)
 
         End While
+        Catch
+            fs2.Close()
+            FileClose(1)
+            Throw
+        End Try
         fs2.Close()
 
         FileClose(1)
@@ -335,7 +346,7 @@ Module conversion_aa
             End While
             Inicio = indiceCaracter
 
-            While indiceCaracter < caracteres.Length And caracteres(indiceCaracter) <> ";"
+            While indiceCaracter < caracteres.Length AndAlso caracteres(indiceCaracter) <> ";"
                 indiceCaracter = indiceCaracter + 1
             End While
 
@@ -392,6 +403,7 @@ Module conversion_aa
         Dim fs2 As New IO.StreamWriter(nombreEntrada)
 
 
+        Try
         While Not EOF(1)
 
             Input(1, linea_E)
@@ -432,6 +444,11 @@ Module conversion_aa
             End If
             anterior_expl = actual_expl
         End While
+        Catch
+            fs2.Close()
+            FileClose(1)
+            Throw
+        End Try
         ' An empty input still produces the first file, containing only "FIN;0".
         fs2.WriteLine("FIN;" & registros_fichero.ToString)
         fs2.Close()
@@ -492,13 +509,13 @@ Module conversion_aa
             i = 0
             ' And evaluates both sides, so when no name matches, i reaches 2 and
             ' diccionarioCodigos(2, 0) is read out of range. An unknown species ends in the
-            ' generic error. The match ignores case but the Replace below is case-sensitive, so
-            ' "ovino" is found yet written unchanged.
+            ' generic error. The match and the Replace below both ignore case, so "ovino" is
+            ' found and written as its code.
             While cadCambiado.ToUpper <> diccionarioCodigos(i, 0).ToUpper And i < 2
                 i = i + 1
             End While
 
-            cadCambiado = Microsoft.VisualBasic.Replace(cadCambiado, diccionarioCodigos(i, 0), diccionarioCodigos(i, 1), 1, -1, CompareMethod.Binary)
+            cadCambiado = Microsoft.VisualBasic.Replace(cadCambiado, diccionarioCodigos(i, 0), diccionarioCodigos(i, 1), 1, -1, CompareMethod.Text)
             cfinal = Microsoft.VisualBasic.Left(cadenaEntrada, Inicio) & cadCambiado & Mid(cadenaEntrada, Fin + 1)
 
 
@@ -697,12 +714,12 @@ Module conversion_aa
             i = 0
 
             ' The loop has no bound. An unknown value walks into rows 2 onward, which are Nothing,
-            ' and ToUpper throws. A lowercase "m" matches here, but the case-sensitive Replace
-            ' leaves it as "m".
+            ' and ToUpper throws. A lowercase "m" matches here, and the Replace also ignores
+            ' case, so it becomes the code.
             While cadCambiado.ToUpper <> ArraySexos(i, 0).ToUpper
                 i = i + 1
             End While
-            cadCambiado = Microsoft.VisualBasic.Replace(cadCambiado, ArraySexos(i, 0), ArraySexos(i, 1), 1, -1, CompareMethod.Binary)
+            cadCambiado = Microsoft.VisualBasic.Replace(cadCambiado, ArraySexos(i, 0), ArraySexos(i, 1), 1, -1, CompareMethod.Text)
             cfinal = Microsoft.VisualBasic.Left(cadenaEntrada, Inicio) & cadCambiado & Mid(cadenaEntrada, Fin + 1)
 
             Return cfinal
@@ -763,11 +780,11 @@ Module conversion_aa
             i = 0
 
             ' The loop has no bound, so only the four listed names are accepted and anything else
-            ' throws. The match ignores case; the Replace does not.
+            ' throws. The match and the Replace both ignore case.
             While cadCambiado.ToUpper <> ArrayTipos(i, 0).ToUpper
                 i = i + 1
             End While
-            cadCambiado = Microsoft.VisualBasic.Replace(cadCambiado, ArrayTipos(i, 0), ArrayTipos(i, 1), 1, -1, CompareMethod.Binary)
+            cadCambiado = Microsoft.VisualBasic.Replace(cadCambiado, ArrayTipos(i, 0), ArrayTipos(i, 1), 1, -1, CompareMethod.Text)
             cfinal = Microsoft.VisualBasic.Left(cadenaEntrada, Inicio) & cadCambiado & Mid(cadenaEntrada, Fin + 1)
 
             Return cfinal
@@ -849,7 +866,13 @@ Module conversion_aa
                 ' sharing. A read-only file, or one held open for writing elsewhere, fails to open
                 ' here.
                 Dim file1 As New FileStream(filePathOne, FileMode.Open)
-                Dim file2 As New FileStream(filePathTwo, FileMode.Open)
+                Dim file2 As FileStream = Nothing
+                Try
+                    file2 = New FileStream(filePathTwo, FileMode.Open)
+                Catch
+                    file1.Close()
+                    Throw
+                End Try
                 Dim Buffer1 As Integer
                 Dim Buffer2 As Integer
                 If file1.Length <> file2.Length Then
