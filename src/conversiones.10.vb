@@ -336,6 +336,7 @@ Partial Public Class conversiones
             Dim swAries As New StreamWriter(origen & ".tmp")
             Dim dataAries As New IO.FileInfo(origen & ".tmp")
             dataAries.Attributes = FileAttributes.Hidden
+            Try
             Do While Not srAries.EndOfStream
                 ' Split keeps every piece, and the loop below stops at Length - 2, so the piece
                 ' after the last ";" is dropped. "A;B;C;" comes back unchanged, while "A;B;C"
@@ -353,6 +354,12 @@ Partial Public Class conversiones
                 Next
                 swAries.WriteLine(auxUno)
             Loop
+            Catch
+                swAries.Close()
+                srAries.Close()
+                File.Delete(origen & ".tmp")
+                Throw
+            End Try
             swAries.Close()
             srAries.Close()
             File.Delete(origen)
@@ -368,6 +375,7 @@ Partial Public Class conversiones
             Dim swAries As New StreamWriter(origen & ".tmp")
             Dim dataAries As New IO.FileInfo(origen & ".tmp")
             dataAries.Attributes = FileAttributes.Hidden
+            Try
             Do While Not srAries.EndOfStream
                 Dim CAMPOS() As String = srAries.ReadLine.Split(";"c)
                 If varios._Explotacion.Replace("ES", "") = CAMPOS(4) Then
@@ -379,6 +387,12 @@ Partial Public Class conversiones
                 Next
                 swAries.WriteLine(auxUno)
             Loop
+            Catch
+                swAries.Close()
+                srAries.Close()
+                File.Delete(origen & ".tmp")
+                Throw
+            End Try
             swAries.Close()
             srAries.Close()
             File.Delete(origen)
@@ -481,7 +495,7 @@ Partial Public Class conversiones
             ElseIf tipoError.Contains("CLM") Then
                 tipoError = "Fechas_CLM"
             ElseIf tipoError.Contains("EXT") Then
-                tipoError = "Fechas_CLM"
+                tipoError = If(tipoError.EndsWith("Cebadero"), "Fechas_EXT_Cebadero", "Fechas_EXT")
             ElseIf tipoError.Contains("MR") Then
                 tipoError = "Fechas_MR"
             ElseIf tipoError.Contains("MG") Then
