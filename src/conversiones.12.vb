@@ -120,6 +120,7 @@ Partial Public Class conversiones
         Dim escritor As New StreamWriter(origen + ".tmp")
         Dim defecto As New FileInfo(origen + ".tmp")
         defecto.Attributes = FileAttributes.Hidden
+        Try
         While Not lector.EndOfStream
             Dim vector() As String = lector.ReadLine.Split(";")
             ' A row is rewritten only when both dates equal the reported wrong pair, so rows that
@@ -140,6 +141,12 @@ Partial Public Class conversiones
             Next
             escritor.WriteLine(cadena)
         End While
+        Catch
+            escritor.Close()
+            lector.Close()
+            File.Delete(origen + ".tmp")
+            Throw
+        End Try
 
         escritor.Close()
         lector.Close()
@@ -176,6 +183,7 @@ Partial Public Class conversiones
             FechaNac = 8
             FechaIde = 7
         End If
+        Try
         While Not lector.EndOfStream
             Dim cadena As String = ""
             cadena = lector.ReadLine
@@ -197,6 +205,12 @@ Partial Public Class conversiones
             End If
             escritor.WriteLine(cadena)
         End While
+        Catch
+            escritor.Close()
+            lector.Close()
+            File.Delete(origen + ".tmp")
+            Throw
+        End Try
 
         escritor.Close()
         lector.Close()
@@ -227,6 +241,7 @@ Partial Public Class conversiones
         Dim escritor As New StreamWriter(origen + ".tmp")
         Dim defecto As New FileInfo(origen + ".tmp")
         defecto.Attributes = FileAttributes.Hidden
+        Try
         While Not lector.EndOfStream
             Dim cadena As String = ""
             cadena = lector.ReadLine
@@ -244,6 +259,12 @@ Partial Public Class conversiones
             Next
             escritor.WriteLine(cadena)
         End While
+        Catch
+            escritor.Close()
+            lector.Close()
+            File.Delete(origen + ".tmp")
+            Throw
+        End Try
 
         escritor.Close()
         lector.Close()
@@ -270,6 +291,7 @@ Partial Public Class conversiones
         Dim escritor As New StreamWriter(origen + ".tmp")
         Dim defecto As New FileInfo(origen + ".tmp")
         defecto.Attributes = FileAttributes.Hidden
+        Try
         While Not lector.EndOfStream
             Dim vector() As String = lector.ReadLine.Split(";")
             If vector(2) = _FechaIde And vector(9) = _FechaNac Then
@@ -282,6 +304,12 @@ Partial Public Class conversiones
             Next
             escritor.WriteLine(cadena)
         End While
+        Catch
+            escritor.Close()
+            lector.Close()
+            File.Delete(origen + ".tmp")
+            Throw
+        End Try
 
         escritor.Close()
         lector.Close()
@@ -302,6 +330,7 @@ Partial Public Class conversiones
         Dim escritor As New StreamWriter(origen + ".tmp")
         Dim defecto As New FileInfo(origen + ".tmp")
         defecto.Attributes = FileAttributes.Hidden
+        Try
         While Not lector.EndOfStream
             Dim vector() As String = lector.ReadLine.Split(";")
             ' This layout keeps the identification date in column 6 and the birth date in column
@@ -316,6 +345,12 @@ Partial Public Class conversiones
             Next
             escritor.WriteLine(cadena)
         End While
+        Catch
+            escritor.Close()
+            lector.Close()
+            File.Delete(origen + ".tmp")
+            Throw
+        End Try
 
         escritor.Close()
         lector.Close()
@@ -337,6 +372,7 @@ Partial Public Class conversiones
         Dim escritor As New StreamWriter(origen + ".tmp")
         Dim defecto As New FileInfo(origen + ".tmp")
         defecto.Attributes = FileAttributes.Hidden
+        Try
         While Not lector.EndOfStream
             Dim vector() As String = lector.ReadLine.Split(";")
             ' This layout keeps the identification date in column 8 and the birth date in column
@@ -351,6 +387,12 @@ Partial Public Class conversiones
             Next
             escritor.WriteLine(cadena)
         End While
+        Catch
+            escritor.Close()
+            lector.Close()
+            File.Delete(origen + ".tmp")
+            Throw
+        End Try
 
         escritor.Close()
         lector.Close()
@@ -371,6 +413,7 @@ Partial Public Class conversiones
         Dim escritor As New StreamWriter(origen + ".tmp")
         Dim defecto As New FileInfo(origen + ".tmp")
         defecto.Attributes = FileAttributes.Hidden
+        Try
         While Not lector.EndOfStream
             Dim vector() As String = lector.ReadLine.Split(";")
             If vector(2) = _FechaIde And vector(9) = _FechaNac Then
@@ -383,6 +426,12 @@ Partial Public Class conversiones
             Next
             escritor.WriteLine(cadena)
         End While
+        Catch
+            escritor.Close()
+            lector.Close()
+            File.Delete(origen + ".tmp")
+            Throw
+        End Try
 
         escritor.Close()
         lector.Close()
@@ -406,6 +455,7 @@ Partial Public Class conversiones
         Dim objExcel, o_book, o_sheets
         Dim contador As Integer = 0
         Dim lector As New StreamReader(origen)
+        lector.Close()
         DlgAbrirFichero.FileName = ""
         DlgAbrirFichero.Multiselect = False
         DlgAbrirFichero.Filter = "Libro de Excel|*.xls"
@@ -417,6 +467,7 @@ Partial Public Class conversiones
                     o_book = objExcel.Workbooks.Open([lib])
                     o_sheets = o_book.Worksheets(1)
                 Catch
+                    If objExcel IsNot Nothing Then objExcel.Quit()
                     escribe_mensaje("Error al leer el fichero", System.Drawing.Color.Red)
                     objExcel = Nothing
                     o_book = Nothing
@@ -476,6 +527,7 @@ Partial Public Class conversiones
         Dim lector As New StreamReader(origen)
         Dim de As New StreamWriter(origen.Replace(".txt", "_AMG.txt"))
         Dim contador As Integer = 0
+        Try
         While Not lector.EndOfStream
             Dim vector() As String = lector.ReadLine.Split(";")
             ' Output lines look like "[|f0|f1|...|]", so "X12;a;b;c;10:30;" becomes
@@ -500,6 +552,11 @@ Partial Public Class conversiones
                 label1.Text = "Procesadas: " & contador & " líneas."
             End If
         End While
+        Catch
+            de.Close()
+            lector.Close()
+            Throw
+        End Try
 
         de.Close()
         lector.Close()
@@ -536,6 +593,7 @@ Partial Public Class conversiones
         Dim DNI, numTubo As String
         Dim i As Integer = 0
         Dim lineaOriginal As String = ""
+        Try
         While Not lector.EndOfStream
             lineaOriginal = ""
             Dim vector() As String = lector.ReadLine.Split(";")
@@ -553,6 +611,12 @@ Partial Public Class conversiones
             Next
             escritor.WriteLine(lineaOriginal)
         End While
+        Catch
+            lector.Close()
+            escritor.Close()
+            File.Delete(origen + ".tmp")
+            Throw
+        End Try
         lector.Close()
         escritor.Close()
         File.Delete(origen)
@@ -589,6 +653,7 @@ Partial Public Class conversiones
         Dim DNI, numTubo As String
         Dim i As Integer = 0
         Dim lineaOriginal As String = ""
+        Try
         While Not lector.EndOfStream
             lineaOriginal = ""
             Dim vector() As String = lector.ReadLine.Split(";")
@@ -604,6 +669,12 @@ Partial Public Class conversiones
             Next
             escritor.WriteLine(lineaOriginal)
         End While
+        Catch
+            lector.Close()
+            escritor.Close()
+            File.Delete(origen + ".tmp")
+            Throw
+        End Try
         lector.Close()
         escritor.Close()
         File.Delete(origen)
@@ -633,6 +704,7 @@ Partial Public Class conversiones
         fichero.Attributes = FileAttributes.Hidden
         Dim valor As Integer = 0
         Dim lineaOriginal As String = ""
+        Try
         While Not lector.EndOfStream
             lineaOriginal = ""
             Dim vector() As String = lector.ReadLine.Split(";")
@@ -646,6 +718,12 @@ Partial Public Class conversiones
             Next
             escritor.WriteLine(lineaOriginal)
         End While
+        Catch
+            lector.Close()
+            escritor.Close()
+            File.Delete(origen + ".tmp")
+            Throw
+        End Try
         lector.Close()
         escritor.Close()
         File.Delete(origen)
