@@ -25,15 +25,17 @@ Partial Public Class conversiones
         Me.Width = 226
         Me.Update()
         'Recorremos el archivo para corregirlo
-        Dim archivo As New System.IO.StreamReader(origen)
+        Dim archivo As New System.IO.StreamReader(origen, System.Text.Encoding.Default)
+        archivo.Peek()
         ' The copy is written next to the source with a ".tmp" suffix and only replaces it once
-        ' every line has been written. The writer uses the default StreamWriter encoding (UTF-8
-        ' without BOM), whatever encoding the source had.
-        Dim copia As New System.IO.StreamWriter(origen & ".tmp")
+        ' every line has been written. The writer uses the encoding that the reader found for
+        ' the source.
+        Dim copia As New System.IO.StreamWriter(origen & ".tmp", False, archivo.CurrentEncoding)
         ' The writer has already created the file, so its attributes can be set here. The hidden
         ' flag stays with the file through the rename, which is why it is reset further down.
         Dim atributos As New System.IO.FileInfo(origen & ".tmp")
         atributos.Attributes = System.IO.FileAttributes.Hidden
+        Try
         While archivo.EndOfStream = False
             Dim atributos_linea As String() = archivo.ReadLine.Split(";")
 
@@ -55,6 +57,12 @@ Partial Public Class conversiones
 
             copia.WriteLine(mensaje)
         End While
+        Catch
+            archivo.Close()
+            copia.Close()
+            System.IO.File.Delete(origen & ".tmp")
+            Throw
+        End Try
         'Cerramos los objetos utilizados
         archivo.Close()
         ' Both streams must be closed before the delete, or the files are still open when they are
@@ -218,8 +226,9 @@ Partial Public Class conversiones
         Dim col_a_contrastar As Integer
 
         'Recorremos el archivo para corregirlo
-        Dim archivo As New System.IO.StreamReader(origen)
-        Dim copia As New System.IO.StreamWriter(origen & ".tmp")
+        Dim archivo As New System.IO.StreamReader(origen, System.Text.Encoding.Default)
+        archivo.Peek()
+        Dim copia As New System.IO.StreamWriter(origen & ".tmp", False, archivo.CurrentEncoding)
 
         ' "Sexo_CLM2" does not end with "CLM", so the two suffixes do not overlap. A type with
         ' neither suffix keeps column 3 and leaves the check column at 0.
@@ -230,6 +239,7 @@ Partial Public Class conversiones
             col_sexo = 2
             col_a_contrastar = 8
         End If
+        Try
         While archivo.EndOfStream = False
             Dim nueva_linea As String = ""
             nueva_linea = archivo.ReadLine
@@ -249,6 +259,12 @@ Partial Public Class conversiones
             End If
             copia.WriteLine(nueva_linea)
         End While
+        Catch
+            archivo.Close()
+            copia.Close()
+            System.IO.File.Delete(origen & ".tmp")
+            Throw
+        End Try
         'Cerramos los objetos utilizados
         archivo.Close()
         copia.Close()
@@ -292,8 +308,10 @@ Partial Public Class conversiones
         Dim col_sexo As Integer = 7
 
         'Recorremos el archivo para corregirlo
-        Dim archivo As New System.IO.StreamReader(origen)
-        Dim copia As New System.IO.StreamWriter(origen & ".tmp")
+        Dim archivo As New System.IO.StreamReader(origen, System.Text.Encoding.Default)
+        archivo.Peek()
+        Dim copia As New System.IO.StreamWriter(origen & ".tmp", False, archivo.CurrentEncoding)
+        Try
         While archivo.EndOfStream = False
             Dim nueva_linea As String = ""
             nueva_linea = archivo.ReadLine
@@ -309,6 +327,12 @@ Partial Public Class conversiones
             Next
             copia.WriteLine(nueva_linea)
         End While
+        Catch
+            archivo.Close()
+            copia.Close()
+            System.IO.File.Delete(origen & ".tmp")
+            Throw
+        End Try
         'Cerramos los objetos utilizados
         archivo.Close()
         copia.Close()
@@ -343,8 +367,10 @@ Partial Public Class conversiones
         Dim col_sexo As Integer = 10
 
         'Recorremos el archivo para corregirlo
-        Dim archivo As New System.IO.StreamReader(origen)
-        Dim copia As New System.IO.StreamWriter(origen & ".tmp")
+        Dim archivo As New System.IO.StreamReader(origen, System.Text.Encoding.Default)
+        archivo.Peek()
+        Dim copia As New System.IO.StreamWriter(origen & ".tmp", False, archivo.CurrentEncoding)
+        Try
         While archivo.EndOfStream = False
             Dim nueva_linea As String = ""
             nueva_linea = archivo.ReadLine
@@ -359,6 +385,12 @@ Partial Public Class conversiones
             Next
             copia.WriteLine(nueva_linea)
         End While
+        Catch
+            archivo.Close()
+            copia.Close()
+            System.IO.File.Delete(origen & ".tmp")
+            Throw
+        End Try
         'Cerramos los objetos utilizados
         archivo.Close()
         copia.Close()
@@ -393,8 +425,10 @@ Partial Public Class conversiones
         Dim col_sexo As Integer = 5
 
         'Recorremos el archivo para corregirlo
-        Dim archivo As New System.IO.StreamReader(origen)
-        Dim copia As New System.IO.StreamWriter(origen & ".tmp")
+        Dim archivo As New System.IO.StreamReader(origen, System.Text.Encoding.Default)
+        archivo.Peek()
+        Dim copia As New System.IO.StreamWriter(origen & ".tmp", False, archivo.CurrentEncoding)
+        Try
         While archivo.EndOfStream = False
             Dim nueva_linea As String = ""
             nueva_linea = archivo.ReadLine
@@ -409,6 +443,12 @@ Partial Public Class conversiones
             Next
             copia.WriteLine(nueva_linea)
         End While
+        Catch
+            archivo.Close()
+            copia.Close()
+            System.IO.File.Delete(origen & ".tmp")
+            Throw
+        End Try
         'Cerramos los objetos utilizados
         archivo.Close()
         copia.Close()
@@ -447,8 +487,10 @@ Partial Public Class conversiones
         End If
 
         'Recorremos el archivo para corregirlo
-        Dim archivo As New System.IO.StreamReader(origen)
-        Dim copia As New System.IO.StreamWriter(origen & ".tmp")
+        Dim archivo As New System.IO.StreamReader(origen, System.Text.Encoding.Default)
+        archivo.Peek()
+        Dim copia As New System.IO.StreamWriter(origen & ".tmp", False, archivo.CurrentEncoding)
+        Try
         While archivo.EndOfStream = False
             Dim nueva_linea As String = ""
             nueva_linea = archivo.ReadLine
@@ -464,6 +506,12 @@ Partial Public Class conversiones
             Next
             copia.WriteLine(nueva_linea)
         End While
+        Catch
+            archivo.Close()
+            copia.Close()
+            System.IO.File.Delete(origen & ".tmp")
+            Throw
+        End Try
         'Cerramos los objetos utilizados
         archivo.Close()
         copia.Close()
@@ -491,8 +539,10 @@ Partial Public Class conversiones
         Dim col_raza As Integer = 6
 
         'Recorremos el archivo para corregirlo
-        Dim archivo As New System.IO.StreamReader(origen)
-        Dim copia As New System.IO.StreamWriter(origen & ".tmp")
+        Dim archivo As New System.IO.StreamReader(origen, System.Text.Encoding.Default)
+        archivo.Peek()
+        Dim copia As New System.IO.StreamWriter(origen & ".tmp", False, archivo.CurrentEncoding)
+        Try
         While archivo.EndOfStream = False
             Dim nueva_linea As String = ""
             nueva_linea = archivo.ReadLine
@@ -507,6 +557,12 @@ Partial Public Class conversiones
             Next
             copia.WriteLine(nueva_linea)
         End While
+        Catch
+            archivo.Close()
+            copia.Close()
+            System.IO.File.Delete(origen & ".tmp")
+            Throw
+        End Try
         'Cerramos los objetos utilizados
         archivo.Close()
         copia.Close()
@@ -556,6 +612,7 @@ Partial Public Class conversiones
         'Recorremos el archivo para corregirlo
         Dim archivo As New System.IO.StreamReader(origen)
         Dim copia As New System.IO.StreamWriter(origen & ".tmp")
+        Try
         While archivo.EndOfStream = False
             Dim nueva_linea As String = ""
             nueva_linea = archivo.ReadLine
@@ -573,6 +630,12 @@ Partial Public Class conversiones
             End If
             copia.WriteLine(nueva_linea)
         End While
+        Catch
+            archivo.Close()
+            copia.Close()
+            System.IO.File.Delete(origen & ".tmp")
+            Throw
+        End Try
         'Cerramos los objetos utilizados
         archivo.Close()
         copia.Close()
@@ -606,11 +669,13 @@ Partial Public Class conversiones
         GradientPanelXP1.Controls.Remove(aceptar)
         Me.Width = 226
         Me.Update()
-        Dim archivo As New System.IO.StreamReader(origen)
+        Dim archivo As New System.IO.StreamReader(origen, System.Text.Encoding.Default)
+        archivo.Peek()
         ' The temporary name replaces every ".txt" in the path. The rename below must build the
         ' name in the same way to find the file.
-        Dim copia As New System.IO.StreamWriter(origen.Replace(".txt", ".txt.tmp"))
+        Dim copia As New System.IO.StreamWriter(origen.Replace(".txt", ".txt.tmp"), False, archivo.CurrentEncoding)
 
+        Try
         While archivo.EndOfStream = False
 
             Dim linea As String = archivo.ReadLine
@@ -644,6 +709,12 @@ Partial Public Class conversiones
             End If
             copia.WriteLine(linea_nueva)
         End While
+        Catch
+            copia.Close()
+            archivo.Close()
+            System.IO.File.Delete(origen.Replace(".txt", ".txt.tmp"))
+            Throw
+        End Try
         copia.Close()
         archivo.Close()
 
@@ -669,9 +740,11 @@ Partial Public Class conversiones
         GradientPanelXP1.Controls.Remove(aceptar)
         Me.Width = 226
         Me.Update()
-        Dim archivo As New System.IO.StreamReader(origen)
-        Dim copia As New System.IO.StreamWriter(origen.Replace(".txt", ".txt.tmp"))
+        Dim archivo As New System.IO.StreamReader(origen, System.Text.Encoding.Default)
+        archivo.Peek()
+        Dim copia As New System.IO.StreamWriter(origen.Replace(".txt", ".txt.tmp"), False, archivo.CurrentEncoding)
 
+        Try
         While archivo.EndOfStream = False
             Dim linea As String = archivo.ReadLine
             Dim atributos_linea As String() = linea.Split(";")
@@ -695,6 +768,12 @@ Partial Public Class conversiones
             End If
             copia.WriteLine(linea_nueva)
         End While
+        Catch
+            copia.Close()
+            archivo.Close()
+            System.IO.File.Delete(origen.Replace(".txt", ".txt.tmp"))
+            Throw
+        End Try
         copia.Close()
         archivo.Close()
 
@@ -724,8 +803,10 @@ Partial Public Class conversiones
         GradientPanelXP1.Controls.Remove(aceptar)
         Me.Width = 226
         Me.Update()
-        Dim archivo As New System.IO.StreamReader(origen)
-        Dim copia As New System.IO.StreamWriter(origen.Replace(".txt", ".txt.tmp"))
+        Dim archivo As New System.IO.StreamReader(origen, System.Text.Encoding.Default)
+        archivo.Peek()
+        Dim copia As New System.IO.StreamWriter(origen.Replace(".txt", ".txt.tmp"), False, archivo.CurrentEncoding)
+        Try
         While archivo.EndOfStream = False
             Dim linea As String = archivo.ReadLine
             Dim atributos As String() = linea.Split(";")
@@ -740,6 +821,12 @@ Partial Public Class conversiones
             Next
             copia.WriteLine(mens_linea)
         End While
+        Catch
+            archivo.Close()
+            copia.Close()
+            System.IO.File.Delete(origen.Replace(".txt", ".txt.tmp"))
+            Throw
+        End Try
         archivo.Close()
         copia.Close()
         System.IO.File.Delete(origen)
