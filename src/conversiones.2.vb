@@ -10,7 +10,7 @@ Partial Public Class conversiones
     ''' from the selected item in padre.LDatos, and appends the user's .une programs.
     ''' </summary>
     Private Sub conversiones_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        ' Any exception jumps to the empty Catch and skips the remaining steps without a message.
+        ' Any exception jumps to the Catch, which shows its message and skips the remaining steps.
         ' Items already added to L_conversores stay in the list.
         Try
 
@@ -325,7 +325,7 @@ Partial Public Class conversiones
             ' CreateDirectory also creates any missing parent folders. If it fails, the .une
             ' programs are not added and origen is not set.
             If Not Directory.Exists(sDestino) Then Directory.CreateDirectory(sDestino)
-            ' Throws when nothing is selected in padre.LDatos. The empty Catch then swallows it,
+            ' Throws when nothing is selected in padre.LDatos. The Catch then shows the message,
             ' so origen stays unset and no .une programs are listed. Example: destination C:\Out
             ' and selected item Finca1 give C:\Out\Finca1. Only the destination folder is created
             ' here, not this subfolder.
@@ -347,7 +347,7 @@ Partial Public Class conversiones
                 Next
             End With
         Catch er As Exception
-
+            System.Windows.Forms.MessageBox.Show(er.Message)
         End Try
         ' This runs outside the Try, so the title is set even when an earlier step failed. An
         ' exception thrown here is not caught.
