@@ -212,13 +212,13 @@ Partial Public Class conversiones
             Dim Dorrator As New Dorrator(Me)
             Me.escribe_mensaje(Dorrator.FicheroSangrado(origen), Color.Blue)
         Catch ex As Exception
-            ' Only crotal errors are written to the message area, but every exception still sets
-            ' the crotal correction and opens its controls.
+            ' Every exception is written to the message area; only crotal errors set the crotal
+            ' correction and open its controls.
+            Me.escribe_mensaje(ex.Message, Color.Red)
             If ex.Message.StartsWith("Error de crotal") Then
-                Me.escribe_mensaje(ex.Message, Color.Red)
+                Me.tipoError = "Crotal_dorratorSangrado"
+                Me.genera_controles_andalucia(False)
             End If
-            Me.tipoError = "Crotal_dorratorSangrado"
-            Me.genera_controles_andalucia(False)
         End Try
     End Sub
 
@@ -313,6 +313,7 @@ Partial Public Class conversiones
 
             convGarsanor.SoloFicheroBajasCorderos(origen)
         Catch ex As Exception
+            Me.escribe_mensaje(ex.Message, Color.Red)
         End Try
     End Sub
     Private Sub Garsanor()
@@ -403,6 +404,7 @@ Partial Public Class conversiones
         fic.Attributes = FileAttributes.Hidden
         Dim sCadena As String
         Dim sArray() As String
+        Try
         Do Until sr.EndOfStream
             Dim StringNuevo As String
             sCadena = sr.ReadLine
@@ -421,6 +423,12 @@ Partial Public Class conversiones
             Next
             sw.WriteLine(StringNuevo)
         Loop
+        Catch
+            sw.Close()
+            sr.Close()
+            File.Delete(origen & ".tmp")
+            Throw
+        End Try
         sw.Close()
         sr.Close()
         sw.Dispose()
@@ -566,6 +574,7 @@ Partial Public Class conversiones
         Dim sw As New StreamWriter(origen & ".tmp")
         Dim fic As New FileInfo(origen & ".tmp")
         fic.Attributes = FileAttributes.Hidden
+        Try
         Do Until sr.EndOfStream
             Dim sArray() As String = sr.ReadLine.Split(";")
             Dim StringNuevo As String = ""
@@ -574,10 +583,9 @@ Partial Public Class conversiones
             ' dates is kept as it was. Here the fields are the second and seventh; the Genotipado
             ' file uses the third and tenth.
             If sArray(1) = varios._FechaIde And sArray(6) = varios._FechaNac Then
-                ' Assigning a Date to a String element stores the text VB gives that Date, not the
-                ' original field format.
-                sArray(1) = dtpIde.Value
-                sArray(6) = dtpNac.Value
+                ' Only the date part of each picker is written, as short date text.
+                sArray(1) = dtpIde.Value.ToShortDateString()
+                sArray(6) = dtpNac.Value.ToShortDateString()
             End If
             For i = 0 To sArray.Length - 2
                 StringNuevo = StringNuevo & sArray(i) & ";"
@@ -585,6 +593,12 @@ Partial Public Class conversiones
             Next
             sw.WriteLine(StringNuevo)
         Loop
+        Catch
+            sr.Close()
+            sw.Close()
+            File.Delete(origen & ".tmp")
+            Throw
+        End Try
         sr.Close()
         sw.Close()
         File.Delete(origen)
@@ -602,6 +616,7 @@ Partial Public Class conversiones
         Dim sw As New StreamWriter(origen & ".tmp")
         Dim fic As New FileInfo(origen & ".tmp")
         fic.Attributes = FileAttributes.Hidden
+        Try
         Do Until sr.EndOfStream
             Dim sArray() As String = sr.ReadLine.Split(";")
             Dim StringNuevo As String = ""
@@ -609,8 +624,8 @@ Partial Public Class conversiones
             ' Same rewrite as the RIIA correction, but in this layout the identification date is
             ' the third field and the birth date the tenth.
             If sArray(2) = varios._FechaIde And sArray(9) = varios._FechaNac Then
-                sArray(2) = dtpIde.Value
-                sArray(9) = dtpNac.Value
+                sArray(2) = dtpIde.Value.ToShortDateString()
+                sArray(9) = dtpNac.Value.ToShortDateString()
             End If
             For i = 0 To sArray.Length - 2
                 StringNuevo = StringNuevo & sArray(i) & ";"
@@ -618,6 +633,12 @@ Partial Public Class conversiones
             Next
             sw.WriteLine(StringNuevo)
         Loop
+        Catch
+            sr.Close()
+            sw.Close()
+            File.Delete(origen & ".tmp")
+            Throw
+        End Try
         sr.Close()
         sw.Close()
         File.Delete(origen)
