@@ -24,10 +24,9 @@ Partial Public Class conversiones
     End Sub
 
     Public Sub RecogeTxtNumTubo(ByVal sender As Object, ByVal e As KeyPressEventArgs)
-        ' Setting the key to Chr(0) drops it. Letters and all control keys, including Backspace
-        ' and Enter, never reach the tube number box.
-        If Char.IsControl(e.KeyChar) Or Char.IsLetter(e.KeyChar) Then
-            'si es una letra o un caracter de control
+        ' Setting the key to Chr(0) drops it. Letters never reach the tube number box.
+        If Char.IsLetter(e.KeyChar) Then
+            'si es una letra
             e.KeyChar = Chr(0)
         End If
 
@@ -260,6 +259,7 @@ Partial Public Class conversiones
         tmI.Attributes = IO.FileAttributes.Hidden
 
         Dim i As Integer
+        Try
         While Not Objet.EndOfStream 'Siempre que no haya llegado al final
             line = Objet.ReadLine()
             linea = line.Split(";")
@@ -278,8 +278,14 @@ Partial Public Class conversiones
             Next
             temp.WriteLine(nueva_line)
         End While
+        Catch
+            temp.Close()
+            System.IO.File.Delete(archivo + ".tmp")
+            Throw
+        Finally
         Objet.Close() 'cerramos el archivo de lectura
         temp.Close() 'cerramos el archivo de escritura
+        End Try
         tmI.Attributes = IO.FileAttributes.Normal
         System.IO.File.Delete(archivo)
         ' The original is deleted first because Rename does not overwrite an existing file.
@@ -327,6 +333,7 @@ Partial Public Class conversiones
         tmI.Attributes = IO.FileAttributes.Hidden
 
         Dim i As Integer
+        Try
         While Not Objet.EndOfStream 'Siempre que no haya llegado al final
             line = Objet.ReadLine()
             linea = line.Split(";")
@@ -340,8 +347,14 @@ Partial Public Class conversiones
             Next
             temp.WriteLine(nueva_line)
         End While
+        Catch
+            temp.Close()
+            System.IO.File.Delete(archivo + ".tmp")
+            Throw
+        Finally
         Objet.Close() 'cerramos el archivo de lectura
         temp.Close() 'cerramos el archivo de escritura
+        End Try
         tmI.Attributes = IO.FileAttributes.Normal
         System.IO.File.Delete(archivo)
         Rename(archivo + ".tmp", archivo)
@@ -380,6 +393,7 @@ Partial Public Class conversiones
         tmI.Attributes = IO.FileAttributes.Hidden
 
         Dim i As Integer
+        Try
         While Not Objet.EndOfStream 'Siempre que no haya llegado al final
             line = Objet.ReadLine()
             linea = line.Split(";")
@@ -394,8 +408,14 @@ Partial Public Class conversiones
             Next
             temp.WriteLine(nueva_line)
         End While
+        Catch
+            temp.Close()
+            System.IO.File.Delete(origen + ".tmp")
+            Throw
+        Finally
         Objet.Close() 'cerramos el archivo de lectura
         temp.Close() 'cerramos el archivo de escritura
+        End Try
         tmI.Attributes = IO.FileAttributes.Normal
         System.IO.File.Delete(origen)
         Rename(origen + ".tmp", origen)
