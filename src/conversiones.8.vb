@@ -38,7 +38,7 @@ Partial Public Class conversiones
         While Not sr.EndOfStream
             Dim reg As String = sr.ReadLine
             Dim array() As String = reg.Split(";")
-            If array(2) = _Explotacion Then array(2) = newDNI
+            If array.Length > 2 AndAlso array(2) = _Explotacion Then array(2) = newDNI
             Dim cadena As String = ""
             ' Lines are expected to end with ';', which leaves an empty last piece after Split.
             ' That piece is skipped and each rebuilt line keeps its trailing ';'. For "A;B;C;" the
@@ -86,7 +86,7 @@ Partial Public Class conversiones
         While Not sr.EndOfStream
             Dim reg As String = sr.ReadLine
             Dim array() As String = reg.Split(";")
-            If array(6) = _Explotacion Then array(6) = newDNI
+            If array.Length > 6 AndAlso array(6) = _Explotacion Then array(6) = newDNI
             Dim cadena As String = ""
             For i As Integer = 0 To array.Length - 2
                 cadena = cadena & array(i) & ";"
@@ -125,7 +125,7 @@ Partial Public Class conversiones
         While Not sr.EndOfStream
             Dim reg As String = sr.ReadLine
             Dim array() As String = reg.Split(";")
-            If array(9) = _Muestras Then array(9) = newDNI
+            If array.Length > 9 AndAlso array(9) = _Muestras Then array(9) = newDNI
             Dim cadena As String = ""
             For i As Integer = 0 To array.Length - 2
                 cadena = cadena & array(i) & ";"
@@ -164,7 +164,7 @@ Partial Public Class conversiones
         While Not sr.EndOfStream
             Dim reg As String = sr.ReadLine
             Dim array() As String = reg.Split(";")
-            If array(11) = _nslector Then array(11) = newDNI
+            If array.Length > 11 AndAlso array(11) = _nslector Then array(11) = newDNI
             Dim cadena As String = ""
             For i As Integer = 0 To array.Length - 2
                 cadena = cadena & array(i) & ";"
@@ -211,7 +211,7 @@ Partial Public Class conversiones
         While Not sr.EndOfStream
             Dim reg As String = sr.ReadLine
             Dim array() As String = reg.Split(";")
-            If array(5) = _Edad Then array(5) = newDNI
+            If array.Length > 5 AndAlso array(5) = _Edad Then array(5) = newDNI
             Dim cadena As String = ""
             For i As Integer = 0 To array.Length - 2
                 cadena = cadena & array(i) & ";"
@@ -263,7 +263,7 @@ Partial Public Class conversiones
             Dim array() As String = reg.Split(";")
             ' The match ignores case, so "merina" and "MERINA" are both replaced. The new value is
             ' written exactly as picked.
-            If array(contador).ToUpper = _RazaAntigua.ToUpper Then array(contador) = newRAZA
+            If array.Length > contador AndAlso array(contador).ToUpper = _RazaAntigua.ToUpper Then array(contador) = newRAZA
             Dim j As Integer = 0
             For j = 0 To array.Length - 2
                 cadena = cadena & array(j) & ";"
@@ -285,7 +285,7 @@ Partial Public Class conversiones
     ''' </summary>
     Public Sub CompruebaDNI()
         Dim NumeroNIF As Boolean = True
-        If Char.IsNumber(txtDNI.Text.Substring(0, 1)) Then
+        If txtDNI.Text.Length > 0 AndAlso Char.IsNumber(txtDNI.Text.Substring(0, 1)) Then
             NumeroNIF = True
         Else
             NumeroNIF = False
@@ -300,7 +300,7 @@ Partial Public Class conversiones
         Update()
         Dim compruebaNIF As Boolean = False
         If NumeroNIF = True Then compruebaNIF = Verificar_NIF(AuxDni, "")
-        If NumeroNIF = False Then compruebaNIF = Verificar_CIF(AuxDni, "")
+        If NumeroNIF = False Then compruebaNIF = Verificar_CIF(If(AuxDni, ""), "")
         If compruebaNIF = True Then CorregirDNIenFichero(_DNIAntiguo, AuxDni)
         If compruebaNIF = False Then
             escribe_mensaje("Ha escrito un DNI no válido", Color.Red)
@@ -357,7 +357,7 @@ Partial Public Class conversiones
             Loop
             ' A line with no ';' yields no fields and is not written to the new file.
             If arrElementos.Count > 0 Then
-                Dim DNI As String = arrElementos.Item(3).ToString
+                Dim DNI As String = If(arrElementos.Count > 3, arrElementos.Item(3).ToString, "")
 
                 cadena = ""
                 If tipoError = "DNI_and" Then
@@ -368,7 +368,7 @@ Partial Public Class conversiones
 
                 ' Matched lines are rebuilt from the fields with a trailing ';'. Other lines are
                 ' copied as read.
-                If arrElementos.Item(posDNI).ToString = DniAntiguo Then
+                If arrElementos.Count > posDNI AndAlso arrElementos.Item(posDNI).ToString = DniAntiguo Then
                     For s As Integer = 0 To arrElementos.Count - 1
                         If s = posDNI Then
                             cadena &= nuevoDNI & ";"
@@ -405,7 +405,7 @@ Partial Public Class conversiones
     ''' changed. Otherwise only line lineaError changes, which is 1-based.
     ''' </summary>
     Private Sub CorregirExplotacionCLMS()
-        Dim newDNI As String = txtDNI.Text.ToUpper
+        Dim newDNI As String = txtDNI.Text.Trim.ToUpper
         Controls.Remove(txtDNI)
         Controls.Remove(Etiqueta)
         Controls.Remove(aceptar)
@@ -470,7 +470,7 @@ Partial Public Class conversiones
     ''' Same as CorregirExplotacionCLMS, but on column 7 of the error's file, with no column offset.
     ''' </summary>
     Private Sub CorregirExplotacionCLMS2()
-        Dim newDNI As String = txtDNI.Text.ToUpper
+        Dim newDNI As String = txtDNI.Text.Trim.ToUpper
         Controls.Remove(txtDNI)
         Controls.Remove(Etiqueta)
         Controls.Remove(aceptar)
