@@ -123,7 +123,7 @@ Partial Public Class conversiones
     End Sub
 
     Private Sub CorregirExplotacionEXT()
-        Dim explotacion As String = txtDNI.Text.ToUpper()
+        Dim explotacion As String = txtDNI.Text.Trim.ToUpper()
 
         Me.Controls.Remove(txtDNI)
         Me.Controls.Remove(Etiqueta)
@@ -145,21 +145,24 @@ Partial Public Class conversiones
         Dim SR As New StreamReader(origen)
         Dim SW As New StreamWriter(origen & ".tmp")
 
-        Do While Not SR.EndOfStream
-            Dim strs() As String
-            strs = SR.ReadLine.Split(";")
-            Dim linea As String = ""
-            If strs(1) = _Explotacion Then strs(1) = explotacion
-            For i As Integer = 0 To strs.Length - 2
-                linea &= strs(i) & ";"
-            Next
-            SW.WriteLine(linea)
-        Loop
+        Try
+            Do While Not SR.EndOfStream
+                Dim strs() As String
+                strs = SR.ReadLine.Split(";")
+                Dim linea As String = ""
+                If strs(1) = _Explotacion Then strs(1) = explotacion
+                For i As Integer = 0 To strs.Length - 2
+                    linea &= strs(i) & ";"
+                Next
+                SW.WriteLine(linea)
+            Loop
 
-        ' Both streams must be closed before the original is deleted and the temp file renamed
-        ' over it.
-        SR.Close()
-        SW.Close()
+            ' Both streams must be closed before the original is deleted and the temp file renamed
+            ' over it.
+        Finally
+            SR.Close()
+            SW.Close()
+        End Try
 
         File.Delete(origen)
         ' Writing to a ".tmp" copy first leaves the original intact if reading fails partway.
@@ -175,7 +178,7 @@ Partial Public Class conversiones
 #Region "Corrige error en Madrid"
 
     Private Sub CorregirExplotacionRIIA()
-        Dim explotacion As String = txtDNI.Text.ToUpper()
+        Dim explotacion As String = txtDNI.Text.Trim.ToUpper()
 
         Me.Controls.Remove(txtDNI)
         Me.Controls.Remove(Etiqueta)
@@ -196,21 +199,23 @@ Partial Public Class conversiones
         Dim SR As New StreamReader(origen)
         Dim SW As New StreamWriter(origen & ".tmp")
 
-        Do While Not SR.EndOfStream
-            Dim strs() As String
-            strs = SR.ReadLine.Split(";")
-            Dim linea As String = ""
-            ' The holding code sits in field 3 (index 2) for RIIA, field 5 (index 4) for
-            ' genotyping and field 2 (index 1) for Extremadura.
-            If strs(2) = _Explotacion Then strs(2) = explotacion
-            For i As Integer = 0 To strs.Length - 2
-                linea &= strs(i) & ";"
-            Next
-            SW.WriteLine(linea)
-        Loop
-
-        SR.Close()
-        SW.Close()
+        Try
+            Do While Not SR.EndOfStream
+                Dim strs() As String
+                strs = SR.ReadLine.Split(";")
+                Dim linea As String = ""
+                ' The holding code sits in field 3 (index 2) for RIIA, field 5 (index 4) for
+                ' genotyping and field 2 (index 1) for Extremadura.
+                If strs(2) = _Explotacion Then strs(2) = explotacion
+                For i As Integer = 0 To strs.Length - 2
+                    linea &= strs(i) & ";"
+                Next
+                SW.WriteLine(linea)
+            Loop
+        Finally
+            SR.Close()
+            SW.Close()
+        End Try
 
         File.Delete(origen)
         Rename(origen & ".tmp", origen)
@@ -221,7 +226,7 @@ Partial Public Class conversiones
 
     End Sub
     Private Sub CorregirExplotaciongenotiapdo()
-        Dim explotacion As String = txtDNI.Text.ToUpper()
+        Dim explotacion As String = txtDNI.Text.Trim.ToUpper()
 
         Me.Controls.Remove(txtDNI)
         Me.Controls.Remove(Etiqueta)
@@ -241,19 +246,21 @@ Partial Public Class conversiones
         Dim SR As New StreamReader(origen)
         Dim SW As New StreamWriter(origen & ".tmp")
 
-        Do While Not SR.EndOfStream
-            Dim strs() As String
-            strs = SR.ReadLine.Split(";")
-            Dim linea As String = ""
-            If strs(4) = _Explotacion Then strs(4) = explotacion
-            For i As Integer = 0 To strs.Length - 2
-                linea &= strs(i) & ";"
-            Next
-            SW.WriteLine(linea)
-        Loop
-
-        SR.Close()
-        SW.Close()
+        Try
+            Do While Not SR.EndOfStream
+                Dim strs() As String
+                strs = SR.ReadLine.Split(";")
+                Dim linea As String = ""
+                If strs(4) = _Explotacion Then strs(4) = explotacion
+                For i As Integer = 0 To strs.Length - 2
+                    linea &= strs(i) & ";"
+                Next
+                SW.WriteLine(linea)
+            Loop
+        Finally
+            SR.Close()
+            SW.Close()
+        End Try
 
         File.Delete(origen)
         Rename(origen & ".tmp", origen)
