@@ -87,7 +87,7 @@ Public Class JALDEVIO
     ''' Each slot holds one offspring as two fields ending in "|", matching the header's sex and
     ''' transitory tag pairs. Slots are padded with "A||" up to the birth type count, then with
     ''' "||". For example, type 2 with one log match gives "S|T|", "A||", "||", "|". Any exception
-    ''' returns Nothing.
+    ''' is passed on to the caller.
     ''' </summary>
     Private Function buscaPartos(madre As String, tipoParto As Integer) As String()
 
@@ -115,7 +115,7 @@ Public Class JALDEVIO
             abortos(3) = abortos(3).Substring(0, abortos(3).Length - 1)
             Return abortos
         Catch ex As Exception
-            Return Nothing
+            Throw
         End Try
 
 
