@@ -46,12 +46,13 @@ Public Class VALVILIA
         Catch ex As Exception
             Dim fileerror As New MsgBoxError("No se puede crear la carpeta de destino")
             fileerror.ShowDialog()
+            Return "No se puede crear la carpeta de destino"
         End Try
 
         Dim lineas() As String = System.IO.File.ReadAllLines(origen)
         ' The lamb log sits beside the source with " log" before ".txt", for example "partos.txt"
         ' and "partos log.txt". It must exist.
-        Dim lineasLog() As String = System.IO.File.ReadAllLines(origen.Replace(".txt", " log.txt"))
+        Dim lineasLog() As String = System.IO.File.ReadAllLines(Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text))
 
         Dim RegistrosPartos As New ArrayList
         Dim RegistrosBajas As New ArrayList
@@ -233,10 +234,11 @@ Public Class VALVILIA
         Catch ex As Exception
             Dim fileerror As New MsgBoxError("No se puede crear la carpeta de destino")
             fileerror.ShowDialog()
+            Return "No se puede crear la carpeta de destino"
         End Try
 
         Dim lineas() As String = System.IO.File.ReadAllLines(origen)
-        Dim lineasLog() As String = System.IO.File.ReadAllLines(origen.Replace(".txt", " log.txt"))
+        Dim lineasLog() As String = System.IO.File.ReadAllLines(Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text))
 
         Dim RegistrosPartos As New ArrayList
         Dim RegistrosBajas As New ArrayList
