@@ -64,16 +64,18 @@ Module varios
     Public Function TieneCabeceras(ByVal fichero As String) As Boolean
 
         Dim rw As New StreamReader(fichero)
-        ' ReadLine returns Nothing for an empty file, and indexing it then throws
-        ' NullReferenceException.
+        ' ReadLine returns Nothing for an empty file, which is reported as having no headers.
         Dim linea As String = rw.ReadLine
         ' The reader is closed before the check, so the file is not held open after this function
         ' returns.
         rw.Close()
 
         ' And does not short-circuit, so linea(1) is read even when the first character is not a
-        ' letter. Any first line shorter than two characters throws. A data row whose first two
-        ' characters are letters is also reported as having headers.
+        ' letter. A first line shorter than two characters is reported as having no headers. A
+        ' data row whose first two characters are letters is also reported as having headers.
+        If linea Is Nothing OrElse linea.Length < 2 Then
+            Return False
+        End If
         If (Char.IsLetter(linea(0)) And Char.IsLetter(linea(1))) Then
             Return True
         End If
@@ -111,12 +113,10 @@ Module varios
         ' Random.Next(1, 100) yields 1 to 99, padded to three digits. On 17 November with 42
         ' drawn, the file is "1711042" in the application folder, with no extension.
         Dim ruta As String = My.Application.Info.DirectoryPath & "\" & Now.ToString("ddMM") & newRandom.Next(1, 100).ToString("000") 'Se crea un fichero de nombre ddMMxxx(xxx = random de 1 a 99).
-        ' StreamWriter(path) overwrites an existing file. A second call on the same day that draws
-        ' the same number replaces the earlier output.
-        writer = New StreamWriter(ruta)
 
         Dim i As Integer = 0
         Dim unaId As String = ""
+        Dim idsVistas As New List(Of String)
 
         ' The first occurrence of each ID is kept and the original order is preserved. A header
         ' row is not skipped, so it is handled like any other row.
@@ -133,12 +133,10 @@ Module varios
             PaisCodigo = vectorLinea(1)
             PaisNombre = vectorLinea(2)
 
-            ' The test is a substring search over all the text kept so far, not an exact match on
-            ' earlier IDs. A row is dropped if its ID appears anywhere in an earlier kept row,
-            ' even inside a longer ID or another field. For example, ID "123" is skipped after
-            ' "41234;ES;Spain" has been kept. An empty ID is always contained, so rows with an
-            ' empty first field are never written.
-            If Not unaId.Contains(id) Then 'Si la ID aún no está en la variable, se concatena la linea completa para escribir después.
+            ' The test is an exact match on the IDs of earlier kept rows. Rows with an empty
+            ' first field are never written.
+            If id <> "" AndAlso Not idsVistas.Contains(id) Then 'Si la ID aún no está en la variable, se concatena la linea completa para escribir después.
+                idsVistas.Add(id)
                 unaId = unaId & linea & vbNewLine
             End If
 
@@ -147,6 +145,9 @@ Module varios
 
         ' Each kept line ends in vbNewLine, including the last one. If every row was dropped, the
         ' file is created empty.
+        ' StreamWriter(path) overwrites an existing file. A second call on the same day that draws
+        ' the same number replaces the earlier output.
+        writer = New StreamWriter(ruta)
         writer.Write(unaId) 'Se escribe todo de una vez para asegurarse de que no repite líneas.
 
         writer.Close()
