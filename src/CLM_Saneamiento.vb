@@ -941,13 +941,14 @@ My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\Unitransfer") &
         Dim aHoja As Object = aExcel.Worksheets(1)
         Dim datos(49, 2) As String
         Dim contador As Integer = 0
-        Dim Fila As Integer = 2, Hasta As Integer = 50
+        Dim Fila As Integer = 2, Hasta As Integer = 51
         Dim lineaactual As String
         Dim vacia As Boolean = True, hayperdidas As Boolean = False
         Dim pcounter As Integer = 0
         While sStream.EndOfStream = False
             ls += 1
             lineaactual = sStream.ReadLine
+            If lineaactual.Trim = "" Then Continue While
             If lineaactual.Split(";")(3) <> "No" And lineaactual.Split(";")(3) <> "" Then
                 pcounter += 1
                 datos(contador, 0) = lineaactual.Split(";")(0)
@@ -965,8 +966,8 @@ My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\Unitransfer") &
                     Dim xHoja As Object
                     xHoja = aHoja.Range("A" & Fila & ":B" & Hasta)
                     xHoja.Value = datos
-                    Fila += 50
-                    Hasta += 50
+                    Fila += 51
+                    Hasta += 51
                     Array.Clear(datos, 0, datos.Length)
                     vacia = True
                 End If
@@ -1029,7 +1030,7 @@ My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\Unitransfer") &
             Linea_aux &= iExplotacion(lin(6)) & ";"
             Linea_aux &= iEspecie(lin(0)) & ";"
             Linea_aux &= iRazaOvino(lin(4)) & ";"
-            Linea_aux &= iRazaOvino(lin(3)) & ";"
+            Linea_aux &= iRazaCaprino(lin(3)) & ";"
             Linea_aux &= iFnac(lin(7)) & ";"
             Linea_aux &= ";;;;"
             Array_Salida(i) = Linea_aux
