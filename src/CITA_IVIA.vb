@@ -103,6 +103,9 @@ Public Class CITA_IVIA
             While aux.Length < 38
                 aux = "0" & aux
             End While
+            If aux.Length > 38 Then
+                Throw New Exception("Error en el número de microchip")
+            End If
             salida &= aux
             ' The 64 bits are split into two 32-bit halves, each written as 8 upper-case hex
             ' digits, low half first; e.g. 26 becomes "0000001A".
