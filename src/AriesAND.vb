@@ -35,7 +35,7 @@ Public Class AriesAND
         ' overwritten.
         While IO.File.Exists(ficheroSalida)
             numFichero += 1
-            ficheroSalida = micanal + Ruta.Replace(".txt", "_Aries(" + numFichero.ToString + ").txt").Substring(Ruta.LastIndexOf("\"))
+            ficheroSalida = micanal + "\" + IO.Path.GetFileNameWithoutExtension(Ruta) + "_Aries(" + numFichero.ToString + ")" + IO.Path.GetExtension(Ruta)
         End While
         Dim miwriter As IO.StreamWriter = New IO.StreamWriter(ficheroSalida)
         While Not mireader.EndOfStream

@@ -366,7 +366,7 @@ Partial Public Class conversiones
                         Dim nombreAL As String = formatoseperado(0).ToString & valorFechaNoche2
                         Dim file As String
                         ' The name is built from origen, not RutaOrigen.
-                        file = origen.Replace(".txt", "_" & nombreAL & ".txt")
+                        file = IO.Path.ChangeExtension(origen, Nothing) & "_" & nombreAL & IO.Path.GetExtension(origen)
                         If System.IO.File.Exists(file) Then
                             Dim i2 As Integer = 1
                             Dim file2 As String = file
@@ -377,7 +377,7 @@ Partial Public Class conversiones
                             ' appending to that file.
                             Do While New FileInfo(file).CreationTime < HoraInicio And System.IO.File.Exists(file)
 
-                                file = file2.Replace(".txt", "(" & i2 & ")" & ".txt")
+                                file = IO.Path.ChangeExtension(file2, Nothing) & "(" & i2 & ")" & IO.Path.GetExtension(file2)
                                 i2 += 1
                             Loop
                         End If
@@ -407,12 +407,12 @@ Partial Public Class conversiones
                     Dim valorUnico As String = arrayDatos.Item(Val(formatoseperado(2).ToString) - 1)
                     Dim valorUnicoModificado As String = Replace(Replace(valorUnico, "/", "_"), ":", "")
                     Dim file As String
-                    file = origen.Replace(".txt", "_" & formatoseperado(0).ToString & "_" & valorUnicoModificado & ".txt")
+                    file = IO.Path.ChangeExtension(origen, Nothing) & "_" & formatoseperado(0).ToString & "_" & valorUnicoModificado & IO.Path.GetExtension(origen)
                     If System.IO.File.Exists(file) Then
                         Dim i2 As Integer = 1
                         Dim file2 As String = file
                         Do While New FileInfo(file).CreationTime < HoraInicio And System.IO.File.Exists(file)
-                            file = file2.Replace(".txt", "(" & i2 & ")" & ".txt")
+                            file = IO.Path.ChangeExtension(file2, Nothing) & "(" & i2 & ")" & IO.Path.GetExtension(file2)
                             i2 += 1
                         Loop
                     End If

@@ -16,7 +16,7 @@ Public Class Dorrator
         ' then (2), and so on.
         While File.Exists(nomFich)
             Version += 1
-            nomFich = origen.Replace(".txt", "_Sangrado(" & Version & ").txt")
+            nomFich = IO.Path.ChangeExtension(origen, Nothing) & "_Sangrado(" & Version & ")" & IO.Path.GetExtension(origen)
         End While
         Dim sw As New StreamWriter(nomFich)
         Dim sr As New StreamReader(origen)

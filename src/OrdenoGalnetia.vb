@@ -25,7 +25,7 @@ Class OrdenoGalnetia
         ' Existing outputs are never overwritten: (1), (2)... rises until a free name is found.
         While IO.File.Exists(rutaDestinoCompleta)
             contador = contador + 1
-            rutaDestinoCompleta = rutaDestino + "\" + nombre.Replace(".txt", "_OrdeñoCompleto(" & contador & ").txt")
+            rutaDestinoCompleta = rutaDestino + "\" + IO.Path.GetFileNameWithoutExtension(nombre) + "_OrdeñoCompleto(" & contador & ")" + IO.Path.GetExtension(nombre)
         End While
 
         Dim escritura As New StreamWriter(rutaDestinoCompleta)

@@ -157,7 +157,7 @@ Public Class Extremadura2
             cont += 1
             ' On a name clash ".txt" becomes "(n).txt", so "altas.txt" is followed by
             ' "altas(1).txt", "altas(2).txt" and so on until a free name is found.
-            nombrefichero = ruta & _origen.Substring(_origen.LastIndexOf("\")).Replace(".txt", "(" & cont & ").txt")
+            nombrefichero = ruta & "\" & IO.Path.GetFileNameWithoutExtension(_origen) & "(" & cont & ")" & IO.Path.GetExtension(_origen)
         Loop
 
         'Abrimos la corriente al nuevo archivo
@@ -264,7 +264,7 @@ Public Class Extremadura2
         'Creamos el nombre del archivo
         Do While System.IO.File.Exists(nombrefichero)
             cont += 1
-            nombrefichero = ruta & _origen.Substring(_origen.LastIndexOf("\")).Replace(".txt", "(" & cont & ").txt")
+            nombrefichero = ruta & "\" & IO.Path.GetFileNameWithoutExtension(_origen) & "(" & cont & ")" & IO.Path.GetExtension(_origen)
         Loop
 
         'Abrimos la corriente al nuevo archivo
