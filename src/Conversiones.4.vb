@@ -24,7 +24,7 @@ Partial Public Class conversiones
         If esLog Then
             ' String.Replace is case-sensitive: only a lowercase ".txt" is rewritten, e.g. "a.txt"
             ' becomes "a log.txt".
-            origenCLM = origen.Replace(".txt", " log.txt")
+            origenCLM = Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text)
         End If
 
         miCLM = New CLM_Saneamiento4(Me, origenCLM)
@@ -60,7 +60,7 @@ Partial Public Class conversiones
     Dim Ruta As String = origen
 
         If log Then
-            Ruta = origen.Replace(".txt", " log.txt")
+            Ruta = Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text)
         End If
 
         miExtremadura = New Extremadura(Me)
@@ -562,7 +562,7 @@ Partial Public Class conversiones
     Private Sub ExplotacionCValencianaLOG()
     Dim miIiaoc As New RIIAOC(Me)
 
-        If miIiaoc.LibroExplotacion(origen.Replace(".txt", " log.txt")) Then
+        If miIiaoc.LibroExplotacion(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text)) Then
             escribe_mensaje(miIiaoc.getResultado, Color.Blue)
         Else
             escribe_mensaje(miIiaoc.getResultado, Color.Red)
@@ -582,7 +582,7 @@ Partial Public Class conversiones
     Private Sub SaneamientoCValencianaLOG()
     Dim miIiaoc As New RIIAOC(Me)
 
-        If miIiaoc.Saneamiento(origen.Replace(".txt", " log.txt")) Then
+        If miIiaoc.Saneamiento(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text)) Then
             escribe_mensaje(miIiaoc.getResultado, Color.Blue)
         Else
             escribe_mensaje(miIiaoc.getResultado, Color.Red)
@@ -629,13 +629,13 @@ Partial Public Class conversiones
     Dim miIiaoc As New RIIAOC(Me)
 
         If Not nuevo Then
-            If miIiaoc.Lectura(origen.Replace(".txt", " log.txt")) Then
+            If miIiaoc.Lectura(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text)) Then
                 escribe_mensaje(miIiaoc.getResultado, Color.Blue)
             Else
                 escribe_mensaje(miIiaoc.getResultado, Color.Red)
             End If
         Else
-            If miIiaoc.LecturaNuevo(origen.Replace(".txt", " log.txt")) Then
+            If miIiaoc.LecturaNuevo(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text)) Then
                 escribe_mensaje(miIiaoc.getResultado, Color.Blue)
             Else
                 escribe_mensaje(miIiaoc.getResultado, Color.Red)
@@ -657,7 +657,7 @@ Partial Public Class conversiones
     Private Sub EcografiasDramerix(ByVal esLog As Boolean)
     Dim miIiaoc As New RIIAOC(Me)
         If Not esLog Then
-            If miIiaoc.EcografiasDramerix(origen.Replace(".txt", " log.txt")) Then
+            If miIiaoc.EcografiasDramerix(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text)) Then
                 escribe_mensaje(miIiaoc.getResultado, Color.Blue)
             Else
                 escribe_mensaje(miIiaoc.getResultado, Color.Red)
@@ -696,8 +696,8 @@ Partial Public Class conversiones
         Next
 
         ' The log is the same path with ".txt" replaced by " log.txt", as detection names it.
-        If IO.File.Exists(origen.Replace(".txt", " log.txt")) Then
-            Dim contenidoLog() As String = File.ReadAllLines(origen.Replace(".txt", " log.txt"))
+        If IO.File.Exists(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text)) Then
+            Dim contenidoLog() As String = File.ReadAllLines(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text))
             ' Length + 1 slots exactly: header at 0, records at 1 to Length.
             Array.Resize(log, contenidoLog.Length + 1)
             log(0) = "LEID;TIPO_NACIMIENTO;CROTAL;SEXO;FECHA_PARTO;HORA_PARTO;"

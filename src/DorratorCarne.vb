@@ -202,7 +202,7 @@ Public Class DorratorCarne
 
         ' "datos.txt" becomes "datos log.txt". Every ".txt" in the path is replaced, not just the
         ' extension.
-        Dim lineas() As String = File.ReadAllLines(origen.Replace(".txt", " log.txt"))
+        Dim lineas() As String = File.ReadAllLines(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text))
         Dim lineasCorreras(0) As String
         lineasCorreras(0) = "CROTAL;SEXO;CAUSA;FECHA"
 
@@ -227,7 +227,7 @@ Public Class DorratorCarne
 
     Private Function BuscaManejoCorderos()
 
-        Dim lineas() As String = File.ReadAllLines(origen.Replace(".txt", " log.txt"))
+        Dim lineas() As String = File.ReadAllLines(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text))
         Dim lineasManejo(0) As String
         lineasManejo(0) = "CROTAL;MOTIVO;OBSERVACIONES;FECHA"
 
@@ -253,7 +253,7 @@ Public Class DorratorCarne
 
         ' Rereads the log for every birth row. Matches on the raw EID in field 0, not on the
         ' prefixed code.
-        Dim lineas() As String = File.ReadAllLines(origen.Replace(".txt", " log.txt"))
+        Dim lineas() As String = File.ReadAllLines(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text))
         Dim hijos As String = ""
         Dim contador As Integer = 0
 

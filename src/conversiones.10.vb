@@ -269,8 +269,8 @@ Partial Public Class conversiones
                 Dim NumExplo As String = numExplotacin
                 ' This branch edits the sibling log file, so "data.txt" becomes "data log.txt".
                 ' Replace changes every ".txt" in the path, not only the extension.
-                Dim sr As New StreamReader(origen.Replace(".txt", " log.txt"))
-                Dim sw As New StreamWriter(origen.Replace(".txt", " log.txt") & "_")
+                Dim sr As New StreamReader(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text))
+                Dim sw As New StreamWriter(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text) & "_")
                 Dim linea As String
                 Dim ItemListado As Integer = Nothing
                 Dim ItemLetra As Integer = Nothing
@@ -315,8 +315,8 @@ Partial Public Class conversiones
                 End While
                 sr.Close()
                 sw.Close()
-                Kill(origen.Replace(".txt", " log.txt"))
-                Rename(origen.Replace(".txt", " log.txt") & "_", origen.Replace(".txt", " log.txt"))
+                Kill(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text))
+                Rename(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text) & "_", Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text))
                 tipoError = ""
                 escribe_mensaje("Se ha corregido el número de explotación. Se iniciará de nuevo el proceso...", Color.Blue)
                 tipoError = ""

@@ -177,12 +177,14 @@ Public Class ConversionesTests
     End Sub
 
     ' The lambs come from the companion "<name> log.txt", found beside the file in a destino with capitals.
-    <Fact>
-    Public Sub CydaRenPartosLeeLosCorderosDeSuLog()
+    <Theory>
+    <InlineData("partos.txt", "partos log.txt")>
+    <InlineData("PARTOS.TXT", "PARTOS log.txt")>
+    Public Sub CydaRenPartosLeeLosCorderosDeSuLog(ByVal fichero As String, ByVal log As String)
         Dim destino As String = NuevaCarpeta()
-        File.WriteAllLines(Path.Combine(destino, "partos.txt"), {"724000012345678;ABC;01/03/2024;;1;"})
-        File.WriteAllLines(Path.Combine(destino, "partos log.txt"), {"724000012345678;S;ES0123;H;N;"})
-        Dim c = AbrirConversiones(AbrirPrincipal(destino), "partos.txt")
+        File.WriteAllLines(Path.Combine(destino, fichero), {"724000012345678;ABC;01/03/2024;;1;"})
+        File.WriteAllLines(Path.Combine(destino, log), {"724000012345678;S;ES0123;H;N;"})
+        Dim c = AbrirConversiones(AbrirPrincipal(destino), fichero)
         Ejecutar(c, "CydaRen (Partos)")
         Assert.Equal(Color.Blue, c.label1.ForeColor)
         Assert.Equal("ES0123", Rejilla().Rows(1).Cells(4).Value)
