@@ -174,19 +174,19 @@ Partial Public Class conversiones
         NuevoFormato += "\w{0,10};" '+ de 11 caracteres no mas de 10
 
         Dim isagrip As New IsagriPartos(Me)
-        Dim formatoEscogido As String
+        Dim ficheroEscogido As String
         ' The pattern has no end anchor, so extra columns after the last one still match. A
         ' matching line sends the converter to the sibling log file, e.g. "partos.txt" becomes
         ' "partos log.txt". Every ".txt" in the path is replaced, not only the extension.
         If MiRegExp.MatchRegex(LineaRef, formato) Then
-            formatoEscogido = Microsoft.VisualBasic.Strings.Replace(origen, ".txt", " log.txt", 1, -1, Microsoft.VisualBasic.CompareMethod.Text)
+            ficheroEscogido = Microsoft.VisualBasic.Strings.Replace(origen, ".txt", " log.txt", 1, -1, Microsoft.VisualBasic.CompareMethod.Text)
         Else
-            formatoEscogido = origen
+            ficheroEscogido = origen
         End If
 
         ' The converter's returned text is always shown in blue, whether or not it describes a
         ' failure.
-        escribe_mensaje(isagrip.Convertir(formatoEscogido, Ixvonor), Blue)
+        escribe_mensaje(isagrip.Convertir(ficheroEscogido, Ixvonor), Blue)
 
     End Sub
 
