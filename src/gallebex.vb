@@ -27,7 +27,7 @@ Public Class Gallebex
         Dim lsan As Integer = 0
 
         'Cargar BBDD
-        Dim era(log.Length, 9) As String
+        Dim tablaGestion(log.Length, 9) As String
 
         For i As Integer = 0 To log.Length - 1
             l = l + 1
@@ -36,7 +36,7 @@ Public Class Gallebex
             ' The field after the last semicolon is never copied. A line may give at most ten
             ' fields; more raise an exception.
             For j As Integer = 0 To row.Length - 2
-                era(i, j) = row(j)
+                tablaGestion(i, j) = row(j)
             Next
             ' Updates the form every tenth line. DoEvents keeps it repainting during long reads.
             If l Mod 10 = 0 Then
@@ -55,7 +55,7 @@ Public Class Gallebex
         ' Data starts below the template's two header rows. The addition runs before
         ' concatenation, so 100 lines give "A3:J102".
         rango = sheet.range("A3:J" & log.Length + 2)
-        rango.Value = era
+        rango.Value = tablaGestion
         ' Autofit starts at row 1 so the header widths count too.
         rango = sheet.range("A1:J" & log.Length + 2)
         rango.COlumns.Autofit()
@@ -147,7 +147,7 @@ Public Class Gallebex
         Dim lsan As Integer = 0
 
         'Cargar BBDD
-        Dim era(log.Length, 17) As String
+        Dim tablaGestion(log.Length, 17) As String
 
         For i As Integer = 0 To log.Length - 1
             l = l + 1
@@ -155,7 +155,7 @@ Public Class Gallebex
 
             ' At most eighteen fields per line; more raise an exception.
             For j As Integer = 0 To row.Length - 2
-                era(i, j) = row(j)
+                tablaGestion(i, j) = row(j)
             Next
             If l Mod 10 = 0 Then
                 padre.label1.Text = "Proceso en curso." & ControlChars.NewLine & _
@@ -171,7 +171,7 @@ Public Class Gallebex
         workb = oExcel.Workbooks.Open(My.Application.Info.DirectoryPath & "\data\pnrj_2.xls")
         sheet = workb.Worksheets(1)
         rango = sheet.range("A3:R" & log.Length + 2)
-        rango.Value = era
+        rango.Value = tablaGestion
         rango = sheet.range("A1:R" & log.Length + 2)
         rango.COlumns.Autofit()
 
