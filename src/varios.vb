@@ -88,7 +88,7 @@ Module varios
     Public Function QuitaDuplicados(ByVal origen As String) As String
         Dim reader As StreamReader    'Lector para leer el fichero de origen
         Dim writer As StreamWriter   'Escritor para crear el fichero ajustado
-        Dim primera As ArrayList = New ArrayList
+        Dim lineasOrigen As ArrayList = New ArrayList
         Dim linea As String
         Dim id As String
         Dim PaisCodigo As String
@@ -100,7 +100,7 @@ Module varios
         reader = New StreamReader(origen)
 
         Do While Not reader.EndOfStream()
-            primera.Add(reader.ReadLine())
+            lineasOrigen.Add(reader.ReadLine())
         Loop
 
         reader.Close()
@@ -115,13 +115,13 @@ Module varios
         Dim ruta As String = My.Application.Info.DirectoryPath & "\" & Now.ToString("ddMM") & newRandom.Next(1, 100).ToString("000") 'Se crea un fichero de nombre ddMMxxx(xxx = random de 1 a 99).
 
         Dim i As Integer = 0
-        Dim unaId As String = ""
+        Dim textoSinDuplicados As String = ""
         Dim idsVistas As New List(Of String)
 
         ' The first occurrence of each ID is kept and the original order is preserved. A header
         ' row is not skipped, so it is handled like any other row.
-        Do While i < primera.Count
-            linea = primera(i)
+        Do While i < lineasOrigen.Count
+            linea = lineasOrigen(i)
 
             Dim vectorLinea() As String
             ' Every row must have at least three semicolon-separated fields, or reading field 2
@@ -137,7 +137,7 @@ Module varios
             ' first field are never written.
             If id <> "" AndAlso Not idsVistas.Contains(id) Then 'Si la ID aún no está en la variable, se concatena la linea completa para escribir después.
                 idsVistas.Add(id)
-                unaId = unaId & linea & vbNewLine
+                textoSinDuplicados = textoSinDuplicados & linea & vbNewLine
             End If
 
             i = i + 1
@@ -148,7 +148,7 @@ Module varios
         ' StreamWriter(path) overwrites an existing file. A second call on the same day that draws
         ' the same number replaces the earlier output.
         writer = New StreamWriter(ruta)
-        writer.Write(unaId) 'Se escribe todo de una vez para asegurarse de que no repite líneas.
+        writer.Write(textoSinDuplicados) 'Se escribe todo de una vez para asegurarse de que no repite líneas.
 
         writer.Close()
 
