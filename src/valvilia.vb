@@ -182,9 +182,9 @@ Public Class VALVILIA
     End Function
 
     Private Function Sexo(ByVal valor As String) As String
-        If valor.ToString.ToUpper = "H" Then
+        If valor.ToUpper = "H" Then
             Return "2"
-        ElseIf valor.ToString.ToUpper = "M" Then
+        ElseIf valor.ToUpper = "M" Then
             Return "1"
         ElseIf valor = "" Or valor Is Nothing Then
             Return ""
