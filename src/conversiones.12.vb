@@ -170,33 +170,31 @@ Partial Public Class conversiones
         Dim escritor As New StreamWriter(origen + ".tmp")
         Dim defecto As New FileInfo(origen + ".tmp")
         defecto.Attributes = FileAttributes.Hidden
-        Dim FechaNac, FechaIde As Integer
+        Dim colFechaIde, colFechaNac As Integer
         ' "CLM2" does not end with "CLM", so these checks do not overlap. When none of them
         ' matches, both indices stay 0.
         If tipoError.ToUpper.EndsWith("CLM") Then
-            FechaNac = 9
-            FechaIde = 8
+            colFechaIde = 9
+            colFechaNac = 8
         ElseIf tipoError.ToUpper.EndsWith("CLM2") Then
-            FechaNac = 8
-            FechaIde = 7
+            colFechaIde = 8
+            colFechaNac = 7
         ElseIf tipoError.ToUpper.EndsWith("CEBADERO") Then
-            FechaNac = 8
-            FechaIde = 7
+            colFechaIde = 8
+            colFechaNac = 7
         End If
         Try
         While Not lector.EndOfStream
             Dim cadena As String = ""
             cadena = lector.ReadLine
             Dim vector() As String = cadena.Split(";")
-            ' Rows whose column FechaNac is empty are written back exactly as read, without being
+            ' Rows whose column colFechaIde is empty are written back exactly as read, without being
             ' rebuilt.
-            If Not vector(FechaNac) = "" Then
-                ' Despite the names, column FechaNac is matched against _FechaIde and receives the
-                ' identification date, while column FechaIde receives the birth date.
-                If vector(FechaNac) = _FechaIde And vector(FechaIde) = _FechaNac Then
+            If Not vector(colFechaIde) = "" Then
+                If vector(colFechaIde) = _FechaIde And vector(colFechaNac) = _FechaNac Then
                     'Puede que la clave al sacrificio sea igual a la fecha de ide 25-06-2010 y la de nacimiento sea 20/12/2009
-                    vector(FechaNac) = dtpIde.Value
-                    vector(FechaIde) = dtpNac.Value
+                    vector(colFechaIde) = dtpIde.Value
+                    vector(colFechaNac) = dtpNac.Value
                 End If
                 cadena = ""
                 For i As Integer = 0 To vector.Length - 2
