@@ -567,14 +567,14 @@ Public Class convAragon
             linea = lector.ReadLine.Split(";")
 
             Dim num_explotacion As String = compruebaExplotacion(linea(4))
-            Dim crotal As String = "A" & linea(0).Substring(1)
+            Dim codBolo As String = "A" & linea(0).Substring(1)
 
-            Dim bolo
-            Dim num_bolo As String
+            Dim registro
+            Dim num_crotal As String
             If linea(1) = "" And linea(0).Substring(8).StartsWith("724") Then
-                num_bolo = "ES" & linea(0).Substring(11)
+                num_crotal = "ES" & linea(0).Substring(11)
             Else
-                num_bolo = linea(1)
+                num_crotal = linea(1)
             End If
 
             Dim fec_nacimiento As String = linea(9)
@@ -584,14 +584,14 @@ Public Class convAragon
             Dim sexo As String = linea(10)
 
             ' The fields are in sheet order for columns A to G.
-            bolo = crotal & ";" & num_bolo & ";" & fec_nacimiento & ";" & fec_ide & ";" & sexo & ";" & especie & ";" & _raza
+            registro = codBolo & ";" & num_crotal & ";" & fec_nacimiento & ";" & fec_ide & ";" & sexo & ";" & especie & ";" & _raza
 
             ' Each group is an ArrayList whose item 0 is the holding number; the other items are
             ' records.
             If array.Count = 0 Then
                 Dim Licopia As New ArrayList
                 Licopia.Add(num_explotacion)
-                Licopia.Add(bolo)
+                Licopia.Add(registro)
                 array.Add(Licopia)
             Else
                 Dim repetido As Boolean = False
@@ -600,14 +600,14 @@ Public Class convAragon
                 For i As Integer = 0 To array.Count - 1 Step 1
                     Dim miarray As ArrayList = CType(array.Item(i), ArrayList)
                     If miarray.Item(0) = num_explotacion Then
-                        miarray.Add(bolo)
+                        miarray.Add(registro)
                         repetido = True
                     End If
                 Next
                 If repetido = False Then
                     Dim Licopia As New ArrayList
                     Licopia.Add(num_explotacion)
-                    Licopia.Add(bolo)
+                    Licopia.Add(registro)
                     array.Add(Licopia)
                 End If
             End If
