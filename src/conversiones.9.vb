@@ -70,7 +70,7 @@ Partial Public Class conversiones
     End Sub
     Private Sub CorregirSexoCLMS2()
 
-        Dim especie As String = cmbRazas.Text.ToUpper
+        Dim sexo As String = cmbRazas.Text.ToUpper
         GradientPanelXP1.Controls.Remove(cmbRazas)
         GradientPanelXP1.Controls.Remove(chkTodos)
         GradientPanelXP1.Controls.Remove(txtDNI)
@@ -89,7 +89,7 @@ Partial Public Class conversiones
                     strs = strLista(i).Split(";")
                     ' Field 7 (index 6) is compared with _Especie, not field 9 as in the species
                     ' fix.
-                    If strs(6) = _Especie Then strs(6) = especie.Chars(0)
+                    If strs(6) = _Especie Then strs(6) = sexo.Chars(0)
                     strLista(i) = ""
                     For j As Integer = 0 To strs.Length - 2
                         strLista(i) &= strs(j) & ";"
@@ -98,7 +98,7 @@ Partial Public Class conversiones
             Else
                 Dim strs() As String
                 strs = strLista(lineaError - 1).Split(";")
-                strs(6) = especie.Chars(0)
+                strs(6) = sexo.Chars(0)
                 Dim linea As String = ""
                 For Each elemento In strs
                     linea &= elemento & ";"
@@ -108,7 +108,7 @@ Partial Public Class conversiones
         Else
             Dim strs() As String
             strs = strLista(lineaError - 1).Split(";")
-            strs(6) = especie.Chars(0)
+            strs(6) = sexo.Chars(0)
             Dim linea As String = ""
             For Each elemento In strs
                 linea &= elemento & ";"
