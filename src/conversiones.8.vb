@@ -17,7 +17,7 @@ Partial Public Class conversiones
     ''' restarts DorratorSangrado.
     ''' </summary>
     Private Sub CorregirCrotalDorratorSangrado()
-        Dim newDNI As String = txtDNI.Text
+        Dim nuevoValor As String = txtDNI.Text
         ' The input controls may sit on the form or on the panel, so they are removed from both.
         Controls.Remove(txtDNI)
         Controls.Remove(Etiqueta)
@@ -38,7 +38,7 @@ Partial Public Class conversiones
         While Not sr.EndOfStream
             Dim reg As String = sr.ReadLine
             Dim array() As String = reg.Split(";")
-            If array.Length > 2 AndAlso array(2) = _Explotacion Then array(2) = newDNI
+            If array.Length > 2 AndAlso array(2) = _Explotacion Then array(2) = nuevoValor
             Dim cadena As String = ""
             ' Lines are expected to end with ';', which leaves an empty last piece after Split.
             ' That piece is skipped and each rebuilt line keeps its trailing ';'. For "A;B;C;" the
@@ -70,7 +70,7 @@ Partial Public Class conversiones
     ''' Same rewrite as CorregirCrotalDorratorSangrado on column 6, restarting ItaliaPrionics.
     ''' </summary>
     Private Sub CorregirExploItalia()
-        Dim newDNI As String = txtDNI.Text
+        Dim nuevoValor As String = txtDNI.Text
         Controls.Remove(txtDNI)
         Controls.Remove(Etiqueta)
         Controls.Remove(aceptar)
@@ -86,7 +86,7 @@ Partial Public Class conversiones
         While Not sr.EndOfStream
             Dim reg As String = sr.ReadLine
             Dim array() As String = reg.Split(";")
-            If array.Length > 6 AndAlso array(6) = _Explotacion Then array(6) = newDNI
+            If array.Length > 6 AndAlso array(6) = _Explotacion Then array(6) = nuevoValor
             Dim cadena As String = ""
             For i As Integer = 0 To array.Length - 2
                 cadena = cadena & array(i) & ";"
@@ -109,7 +109,7 @@ Partial Public Class conversiones
     ''' Same rewrite on column 9, matched against _Muestras.
     ''' </summary>
     Private Sub CorregirEquipoMuestrasItalia()
-        Dim newDNI As String = txtDNI.Text
+        Dim nuevoValor As String = txtDNI.Text
         Controls.Remove(txtDNI)
         Controls.Remove(Etiqueta)
         Controls.Remove(aceptar)
@@ -125,7 +125,7 @@ Partial Public Class conversiones
         While Not sr.EndOfStream
             Dim reg As String = sr.ReadLine
             Dim array() As String = reg.Split(";")
-            If array.Length > 9 AndAlso array(9) = _Muestras Then array(9) = newDNI
+            If array.Length > 9 AndAlso array(9) = _Muestras Then array(9) = nuevoValor
             Dim cadena As String = ""
             For i As Integer = 0 To array.Length - 2
                 cadena = cadena & array(i) & ";"
@@ -148,7 +148,7 @@ Partial Public Class conversiones
     ''' Same rewrite on column 11, matched against _nslector.
     ''' </summary>
     Private Sub CorregirNSLectorItalia()
-        Dim newDNI As String = txtDNI.Text
+        Dim nuevoValor As String = txtDNI.Text
         Controls.Remove(txtDNI)
         Controls.Remove(Etiqueta)
         Controls.Remove(aceptar)
@@ -164,7 +164,7 @@ Partial Public Class conversiones
         While Not sr.EndOfStream
             Dim reg As String = sr.ReadLine
             Dim array() As String = reg.Split(";")
-            If array.Length > 11 AndAlso array(11) = _nslector Then array(11) = newDNI
+            If array.Length > 11 AndAlso array(11) = _nslector Then array(11) = nuevoValor
             Dim cadena As String = ""
             For i As Integer = 0 To array.Length - 2
                 cadena = cadena & array(i) & ";"
@@ -187,7 +187,7 @@ Partial Public Class conversiones
     ''' Same rewrite on column 5, matched against _Edad.
     ''' </summary>
     Private Sub CorregirEdadItalia()
-        Dim newDNI As String = txtDNI.Text
+        Dim nuevoValor As String = txtDNI.Text
         Controls.Remove(txtDNI)
         Controls.Remove(Etiqueta)
         Controls.Remove(aceptar)
@@ -199,7 +199,7 @@ Partial Public Class conversiones
         ' Only whole numbers are accepted. On a parse failure the method returns before any file
         ' is opened, so the file is unchanged.
         Try
-            Dim prueba As Integer = Integer.Parse(newDNI)
+            Dim prueba As Integer = Integer.Parse(nuevoValor)
         Catch ex As Exception
             genera_controles_andalucia(False)
             Exit Sub
@@ -211,7 +211,7 @@ Partial Public Class conversiones
         While Not sr.EndOfStream
             Dim reg As String = sr.ReadLine
             Dim array() As String = reg.Split(";")
-            If array.Length > 5 AndAlso array(5) = _Edad Then array(5) = newDNI
+            If array.Length > 5 AndAlso array(5) = _Edad Then array(5) = nuevoValor
             Dim cadena As String = ""
             For i As Integer = 0 To array.Length - 2
                 cadena = cadena & array(i) & ";"
@@ -250,11 +250,11 @@ Partial Public Class conversiones
         If tipoError = "Raza_EXTO" Then Explotaciones = True
         Dim sr As New StreamReader(origen)
         Dim sw As New StreamWriter(origen + ".tmp")
-        Dim contador As Int16
+        Dim colRaza As Int16
         If Explotaciones = True Then
-            contador = 3 'Explotaciones
+            colRaza = 3 'Explotaciones
         Else
-            contador = 4 'Muestras
+            colRaza = 4 'Muestras
         End If
 
         While Not sr.EndOfStream
@@ -263,7 +263,7 @@ Partial Public Class conversiones
             Dim array() As String = reg.Split(";")
             ' The match ignores case, so "merina" and "MERINA" are both replaced. The new value is
             ' written exactly as picked.
-            If array.Length > contador AndAlso array(contador).ToUpper = _RazaAntigua.ToUpper Then array(contador) = newRAZA
+            If array.Length > colRaza AndAlso array(colRaza).ToUpper = _RazaAntigua.ToUpper Then array(colRaza) = newRAZA
             Dim j As Integer = 0
             For j = 0 To array.Length - 2
                 cadena = cadena & array(j) & ";"
@@ -405,7 +405,7 @@ Partial Public Class conversiones
     ''' changed. Otherwise only line lineaError changes, which is 1-based.
     ''' </summary>
     Private Sub CorregirExplotacionCLMS()
-        Dim newDNI As String = txtDNI.Text.Trim.ToUpper
+        Dim nuevoValor As String = txtDNI.Text.Trim.ToUpper
         Controls.Remove(txtDNI)
         Controls.Remove(Etiqueta)
         Controls.Remove(aceptar)
@@ -434,7 +434,7 @@ Partial Public Class conversiones
             If chkTodos.Checked Then
                 For fila As Integer = 0 To ArchivoCorregido.Length - 1
                     Dim linea() As String = ArchivoCorregido(fila).Split(";")
-                    If linea(5 + ClmConBusquedas) = _Explotacion Then linea(5 + ClmConBusquedas) = newDNI
+                    If linea(5 + ClmConBusquedas) = _Explotacion Then linea(5 + ClmConBusquedas) = nuevoValor
                     ArchivoCorregido(fila) = ""
                     For i As Integer = 0 To linea.Length - 2
                         ArchivoCorregido(fila) &= linea(i) & ";"
@@ -445,7 +445,7 @@ Partial Public Class conversiones
                 ' original ending. The all-lines branch instead drops the last piece and ends
                 ' every line with ';'.
                 Dim linea() As String = ArchivoCorregido(lineaError - 1).Split(";")
-                linea(ClmConBusquedas + 5) = newDNI
+                linea(ClmConBusquedas + 5) = nuevoValor
                 Dim nuevaLinea As String = ""
                 For Each campo As String In linea
                     nuevaLinea &= campo & ";"
@@ -454,7 +454,7 @@ Partial Public Class conversiones
             End If
         Else
             Dim linea() As String = ArchivoCorregido(lineaError - 1).Split(";")
-            linea(ClmConBusquedas + 5) = newDNI
+            linea(ClmConBusquedas + 5) = nuevoValor
             Dim nuevaLinea As String = ""
             For Each campo As String In linea
                 nuevaLinea &= campo & ";"
@@ -470,7 +470,7 @@ Partial Public Class conversiones
     ''' Same as CorregirExplotacionCLMS, but on column 7 of the error's file, with no column offset.
     ''' </summary>
     Private Sub CorregirExplotacionCLMS2()
-        Dim newDNI As String = txtDNI.Text.Trim.ToUpper
+        Dim nuevoValor As String = txtDNI.Text.Trim.ToUpper
         Controls.Remove(txtDNI)
         Controls.Remove(Etiqueta)
         Controls.Remove(aceptar)
@@ -493,7 +493,7 @@ Partial Public Class conversiones
             If chkTodos.Checked Then
                 For fila As Integer = 0 To ArchivoCorregido.Length - 1
                     Dim linea() As String = ArchivoCorregido(fila).Split(";")
-                    If linea(7) = _Explotacion Then linea(7) = newDNI
+                    If linea(7) = _Explotacion Then linea(7) = nuevoValor
                     ArchivoCorregido(fila) = ""
                     For i As Integer = 0 To linea.Length - 2
                         ArchivoCorregido(fila) &= linea(i) & ";"
@@ -501,7 +501,7 @@ Partial Public Class conversiones
                 Next
             Else
                 Dim linea() As String = ArchivoCorregido(lineaError - 1).Split(";")
-                linea(7) = newDNI
+                linea(7) = nuevoValor
                 Dim nuevaLinea As String = ""
                 For Each campo As String In linea
                     nuevaLinea &= campo & ";"
@@ -510,7 +510,7 @@ Partial Public Class conversiones
             End If
         Else
             Dim linea() As String = ArchivoCorregido(lineaError - 1).Split(";")
-            linea(7) = newDNI
+            linea(7) = nuevoValor
             Dim nuevaLinea As String = ""
             For Each campo As String In linea
                 nuevaLinea &= campo & ";"
