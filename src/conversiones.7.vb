@@ -201,12 +201,12 @@ Partial Public Class conversiones
     End Sub
 
     Private Sub IslasCanarias()
-        Dim i As Canarias
-        i = New Canarias(Me)
-        If i.Convertir(origen) Then
-            escribe_mensaje(i.getResultado, Color.Blue)
+        Dim convCanarias As Canarias
+        convCanarias = New Canarias(Me)
+        If convCanarias.Convertir(origen) Then
+            escribe_mensaje(convCanarias.getResultado, Color.Blue)
         Else
-            Dim err As String = i.getResultado
+            Dim err As String = convCanarias.getResultado
             escribe_mensaje(err, Color.Red)
             ' The error type is taken from the start of the message, so these prefixes must match
             ' the messages from Canarias exactly. With any other message tipoError keeps its
