@@ -27,7 +27,7 @@ Public Class RIIAOC
                 resultado = "Error en la explotación."
                 Return False
             Else
-                Dim _explotacion, _especie, _raza, _sexo, _nacimiento, _tipoId, _identificador, _codigo As String
+                Dim _explotacion, _especie, _raza, _sexo, _nacimiento, _tipoId, _identificador, _fechaId As String
                 Try
                     _explotacion = "ES" & campos(5) & ";"
                     ' getEspecie must run before getRaza. It throws for anything but ovino or
@@ -38,10 +38,10 @@ Public Class RIIAOC
                     _nacimiento = getFechaNacimiento(campos(4))
                     _tipoId = getTipoId(campos(7)) & ";"
                     _identificador = getBolo23(campos(1)) & ";"
-                    _codigo = campos(6)
+                    _fechaId = campos(6)
                     ' Inside the Try, so a date error, like a parse or lookup error from the
                     ' helpers above, ends up in resultado with False returned.
-                    CompruebaFechas(campos(4), _codigo)
+                    CompruebaFechas(campos(4), _fechaId)
                 Catch ex As Exception
                     resultado = ex.Message
                     Return False
@@ -49,7 +49,7 @@ Public Class RIIAOC
                 ' Record layout: ES+holding;species;breed;sex;day;month;year;id
                 ' type;identifier;campos(6). The last field is the value checked as identification
                 ' date and has no trailing separator.
-                _lineas(contador) = _explotacion & _especie & _raza & _sexo & _nacimiento & _tipoId & _identificador & _codigo
+                _lineas(contador) = _explotacion & _especie & _raza & _sexo & _nacimiento & _tipoId & _identificador & _fechaId
                 Explotaciones(_lineas(contador))
                 contador += 1
                 ' Updates the label every 100 lines and pumps the message loop so the form
@@ -112,7 +112,7 @@ Public Class RIIAOC
                 resultado = "Error en la explotación."
                 Return False
             Else
-                Dim _explotacion, _especie, _raza, _sexo, _nacimiento, _nac, _tipoId, _identificador, _codigo As String
+                Dim _explotacion, _especie, _raza, _sexo, _nacimiento, _nac, _tipoId, _identificador, _fechaId As String
                 Try
                     _explotacion = "ES" & campos(5) & ";"
                     _especie = getEspecie(campos(0)) & ";"
@@ -122,15 +122,15 @@ Public Class RIIAOC
                     _nac = "ES" & campos(8) & ";"
                     _tipoId = getTipoId(campos(7)) & ";"
                     _identificador = getBolo23(campos(1)) & ";"
-                    _codigo = campos(6)
-                    CompruebaFechas(campos(4), _codigo)
+                    _fechaId = campos(6)
+                    CompruebaFechas(campos(4), _fechaId)
                 Catch ex As Exception
                     resultado = ex.Message
                     Return False
                 End Try
                 ' Same layout as Convertir, with "ES" & campos(8) inserted between the year and
                 ' the id type.
-                _lineas(contador) = _explotacion & _especie & _raza & _sexo & _nacimiento & _nac & _tipoId & _identificador & _codigo
+                _lineas(contador) = _explotacion & _especie & _raza & _sexo & _nacimiento & _nac & _tipoId & _identificador & _fechaId
                 Explotaciones(_lineas(contador))
                 contador += 1
                 If contador Mod 100 = 0 Then
@@ -822,10 +822,10 @@ Public Class RIIAOC
     Public Function Guias(ByVal origen As String) As Boolean
         Dim contador As Integer = 0
         Dim reader As New StreamReader(origen)
-        Dim woo = CreateObject("Word.Application")
-        woo.Documents.Add()
+        Dim objWord = CreateObject("Word.Application")
+        objWord.Documents.Add()
         ' 1 is Word's landscape orientation.
-        woo.Selection.PageSetup.Orientation = 1
+        objWord.Selection.PageSetup.Orientation = 1
         padre.label1.ForeColor = Color.Blue
         Do While Not reader.EndOfStream
             Dim linea As String = reader.ReadLine()
@@ -834,11 +834,11 @@ Public Class RIIAOC
             ' and the reader not closed.
             linea = "ES" & linea.Substring(3, 12)
             ' "#" separates the codes in one run of text. No line breaks are inserted.
-            woo.Selection.TypeText(linea & "#")
+            objWord.Selection.TypeText(linea & "#")
 
             contador += 1
         Loop
-        woo.visible = True
+        objWord.visible = True
         reader.Close()
         resultado = "Proceso finalizado." & vbNewLine & "Líneas procesadas = " & contador
         Return True
