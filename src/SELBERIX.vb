@@ -183,7 +183,7 @@ Public Class SELBERIX
 
     Private Function getRazaAries(ByVal _raza As String) As String
         For cont = 0 To Me.listaRazas.Count - 1
-            Dim lineaActual As String() = listaRazas(cont).ToString().Split(";")
+            Dim lineaActual As String() = listaRazas(cont).Split(";")
             If lineaActual(0).ToUpper() = _raza.ToUpper() Then
                 Return lineaActual(1)
             End If
@@ -634,8 +634,8 @@ Public Class SELBERIX
 
         'Esta funcion convierte identificadores electrónicos de ovinos/caprinos SIGGAN a HEXADECIMAL
         Dim bin_string As String = ""
-        Dim var8 As UInt32 = 0
-        Dim var7 As UInt32 = 0
+        Dim parteAlta As UInt32 = 0
+        Dim parteBaja As UInt32 = 0
         Dim identificador_hex As String = ""
 
         Try
@@ -662,13 +662,13 @@ Public Class SELBERIX
             End If
             bin_string &= parte_variable
 
-            var8 = Convert.ToUInt32(bin_string.Substring(0, 32), 2)
-            var7 = Convert.ToUInt32(bin_string.Substring(32, 32), 2)
-            identificador_hex = Convert.ToString(var8, 16).ToString()
+            parteAlta = Convert.ToUInt32(bin_string.Substring(0, 32), 2)
+            parteBaja = Convert.ToUInt32(bin_string.Substring(32, 32), 2)
+            identificador_hex = Convert.ToString(parteAlta, 16)
             Do While identificador_hex.Length < 8
                 identificador_hex = "0" & identificador_hex
             Loop
-            Dim identificador_hex2 As String = Convert.ToString(var7, 16).ToString()
+            Dim identificador_hex2 As String = Convert.ToString(parteBaja, 16)
             Do While identificador_hex2.Length < 8
                 identificador_hex2 = "0" & identificador_hex2
             Loop
