@@ -323,10 +323,10 @@ Public Class convAragonContinua
     Public Sub CargaMunicipios()
         ' This path is relative to the working directory, while cargarRazas uses the application
         ' base directory.
-        Dim esc As New StreamReader("data/munargn.und")
+        Dim lector As New StreamReader("data/munargn.und")
 
-        Dim Mun As String = esc.ReadToEnd
-        esc.Close()
+        Dim Mun As String = lector.ReadToEnd
+        lector.Close()
 
         Municipios = Mun
     End Sub
