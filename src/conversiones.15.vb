@@ -143,7 +143,7 @@ Partial Public Class conversiones
 
     ''' <summary>
     ''' The correction screen of genera_controles_SELBERIX for the value ErrorLaRioja points at;
-    ''' Aceptar mends the file and runs variant tipo again.
+    ''' Aceptar corrects the file and runs variant tipo again.
     ''' </summary>
     Private Sub genera_controles_LaRioja(ByVal tipo As Integer)
         Dim lbl As New Label With {.AutoSize = False, .BackColor = Color.Transparent, .ForeColor = Color.Blue, .TextAlign = ContentAlignment.TopCenter, .Text = "Introduce el valor correcto.", .Location = New Point(225, 70), .Width = 150, .Height = 40}
@@ -155,7 +155,7 @@ Partial Public Class conversiones
         Me.Width = 400
     End Sub
 
-    ' Clears the controls right of x 220, as aceptar_SELBERIX_click does, then mends and reruns.
+    ' Clears the controls right of x 220, as aceptar_SELBERIX_click does, then corrects and reruns.
     Private Sub aceptar_LaRioja_click(ByVal tipo As Integer, ByVal nuevoValor As String, ByVal todos As Boolean)
         For i As Integer = Me.GradientPanelXP1.Controls.Count - 1 To 0 Step -1
             If Me.GradientPanelXP1.Controls.Item(i).Location.X > 220 Then Me.GradientPanelXP1.Controls.RemoveAt(i)
