@@ -58,9 +58,9 @@ Public Class AgrupacionWELRATO
             Dim numeroParto As String = os(2)
             Dim nVivos As String = os(3)
             Dim fechaparto As String = os(4)
-            Dim numeroEJB As String = os(5)
-            Dim numeroParto2 As String = os(6)
-            Dim nVivos2 As String = os(7)
+            Dim numeroParto2 As String = os(5)
+            Dim nVivos2 As String = os(6)
+            Dim fechaparto2 As String = os(7)
 
             Dim peso As String = ""
             Dim obs As String = ""
@@ -122,27 +122,27 @@ Public Class AgrupacionWELRATO
             End If
             ' The second block runs when field 7 is not empty. It takes its count from field 5 and
             ' puts fields 6 and 7 under "Vivos" and the date column.
-            If Not nVivos2 = "" Then
+            If Not fechaparto2 = "" Then
                 Dim int2 As Integer
                 Try
-                    int2 = Integer.Parse(numeroEJB)
+                    int2 = Integer.Parse(numeroParto2)
                 Catch ex As Exception
                     int2 = 2
                 End Try
                 If int2 > 0 Then
                     matriz(m, 0) = numEJ
-                    matriz(m, 1) = numeroEJB
-                    matriz(m, 2) = numeroParto2
-                    matriz(m, 3) = nVivos2
+                    matriz(m, 1) = numeroParto2
+                    matriz(m, 2) = nVivos2
+                    matriz(m, 3) = fechaparto2
                     matriz(m, 4) = peso3
                     matriz(m, 5) = obs3
                     lcor += 1
                     m += 1
                     If int2 = 2 Then
                         matriz(m, 0) = numEJ
-                        matriz(m, 1) = numeroEJB
-                        matriz(m, 2) = numeroParto2
-                        matriz(m, 3) = nVivos2
+                        matriz(m, 1) = numeroParto2
+                        matriz(m, 2) = nVivos2
+                        matriz(m, 3) = fechaparto2
                         matriz(m, 4) = peso4
                         matriz(m, 5) = obs4
                         lcor += 1
