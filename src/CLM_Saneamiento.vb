@@ -20,14 +20,14 @@ Public Class CLM_Saneamiento
     End Sub
     ''' <summary>
     ''' Builds one census text file per farm from a semicolon-separated export, with column
-    ''' positions shifted right by conBusquedas. Each kept line becomes "[sex|tag|ES+farm|year]".
+    ''' positions shifted right by conBusquedas. Each kept line becomes "[species|tag|ES+farm|year]".
     ''' The files are opened once written, and the returned text gives their count.
     ''' </summary>
     Public Function Recenso(ByVal origen As String, ByVal conBusquedas As Integer, Optional ByVal conSaneamiento As Boolean = False, Optional ByVal conIdentificacion As Boolean = False) As String
         Dim archivos2 As New ArrayList
         Dim linea As String
         Dim lineas() As String
-        Dim Sexo As String
+        Dim especie As String
         Dim lineasArray() As String
         Dim numlineas As Integer
         Dim cBarridas As Integer = 0
@@ -67,9 +67,9 @@ Public Class CLM_Saneamiento
                 ' O maps to 1 and C to 2. Any other value aborts the whole run after storing the
                 ' value, tag and line in varios.
                 If linea.Split(";")(6 + conBusquedas) = "O" Then
-                    Sexo = "1"
+                    especie = "1"
                 ElseIf linea.Split(";")(6 + conBusquedas) = "C" Then
-                    Sexo = "2"
+                    especie = "2"
                 Else
                     varios._Especie = linea.Split(";")(6 + conBusquedas)
                     varios._Bolo = New_Bolo
@@ -81,7 +81,7 @@ Public Class CLM_Saneamiento
                 ' year.
                 If New_Bolo Is Nothing Then Continue For
                 If ano <> "" Then
-                    linea = "[" & Sexo & "|" & New_Bolo & "|" & ExplotacionProcedente & "|" & ano & "]" & vbCrLf
+                    linea = "[" & especie & "|" & New_Bolo & "|" & ExplotacionProcedente & "|" & ano & "]" & vbCrLf
                     arch += linea
                 End If
             Next i
@@ -93,7 +93,7 @@ Public Class CLM_Saneamiento
             Dim identificadas As String = origen.Replace(" log.txt", ".txt")
             If File.Exists(identificadas) Then
                 Dim Lineas_Identificadas() As String = File.ReadAllLines(identificadas)
-                Dim esexo As String
+                Dim especieIdent As String
                 Dim NewBolo As String
                 Dim NewExplo As String
                 Dim NewAnio As String
@@ -105,12 +105,12 @@ Public Class CLM_Saneamiento
                     ' export lines take precedence over the companion file.
                     If arch.Contains(NewBolo) Then Continue For
                     ' In this file "0" maps to 1 and "1" to 2.
-                    If linea_.Split(";")(1 + conBusquedas) = "0" Then esexo = 1 Else If linea_.Split(";")(1 + conBusquedas) = "1" Then esexo = 2
+                    If linea_.Split(";")(1 + conBusquedas) = "0" Then especieIdent = 1 Else If linea_.Split(";")(1 + conBusquedas) = "1" Then especieIdent = 2
                     NewExplo = "ES" & linea_.Split(";")(6 + conBusquedas)
                     NewAnio = linea_.Split(";")(8 + conBusquedas).Replace("/", "")
                     If NewAnio <> "" Then
                         Dim linea_identi As String = ""
-                        linea_identi = "[" & esexo & "|" & NewBolo & "|" & NewExplo & "|" & NewAnio & "]" & vbCrLf
+                        linea_identi = "[" & especieIdent & "|" & NewBolo & "|" & NewExplo & "|" & NewAnio & "]" & vbCrLf
                         arch += linea_identi
                     End If
                 Next
@@ -268,7 +268,7 @@ My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\Unitransfer") &
                 Throw New Exception("TUBO: " & ex.Message)
             End Try
             Console.WriteLine(Now.ToString)
-            Dim machos As Integer = 0, hembras As Integer = 0
+            Dim ovinos As Integer = 0, caprinos As Integer = 0
             Dim np_actual As Integer = 0
             Dim pagina As Integer = 0
             Application.DoEvents()
@@ -308,22 +308,22 @@ My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\Unitransfer") &
             For j As Integer = 0 To ArrayOrdenado.Count - 1
                 Try
                     lineasProcesadas += 1
-                    Dim Bolo As String, cc As String
+                    Dim tubo As String, cc As String
                     padre.label1.Text = "Generando listados" & vbCrLf & "(" & i + 1 & " de " & Archivos.Count & ")" & vbCrLf & "Línea: " & lineasProcesadas
                     If lineasProcesadas Mod 10 = 0 Then Application.DoEvents()
                     np_actual += 1
                     pasa += 1
 
                     Dim array As String() = ArrayOrdenado(j).ToString.Split(";")
-                    Bolo = array(1 + conBusquedas)
+                    tubo = array(1 + conBusquedas)
                     cc = array(0)
 
 
                     If array(6 + conBusquedas) = "O" Then
-                        machos += 1
+                        ovinos += 1
                     Else
                         If array(6 + conBusquedas) = "C" Then
-                            hembras += 1
+                            caprinos += 1
                         End If
                     End If
                     Dim ES_Correcta As String
@@ -346,7 +346,7 @@ My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\Unitransfer") &
                     ' 30th, pagina becomes 1 and np_actual restarts at 0, so later animals fall
                     ' into datosImprimir blocks.
                     If np_actual <= 30 And pagina = 0 Then
-                        datosHojas(registros, 0) = Bolo
+                        datosHojas(registros, 0) = tubo
                         ' "Ø" in tags is printed as the digit 0.
                         datosHojas(registros, 2) = ES_Correcta.Replace("Ø", "0")
                         datosHojas(registros, 4) = CrotalSustituido.Replace("Ø", "0")
@@ -457,7 +457,7 @@ My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\Unitransfer") &
                             datosImprimir(registros_aux, 15) = "NIF y Firma del Representante"
 
                         End If
-                        datosImprimir(registros, 0) = Bolo
+                        datosImprimir(registros, 0) = tubo
                         datosImprimir(registros, 2) = ES_Correcta.Replace("Ø", "0")
                         datosImprimir(registros, 4) = CrotalSustituido.Replace("Ø", "0")
                         datosImprimir(registros, 9) = array(4 + conBusquedas)
@@ -533,8 +533,8 @@ My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\Unitransfer") &
                 End If
                 ' Q19 and Q20 receive the O and C counts. Animals with any other value are counted
                 ' in neither.
-                .Cells(19, "Q").Value = machos
-                .Cells(20, "Q").Value = hembras
+                .Cells(19, "Q").Value = ovinos
+                .Cells(20, "Q").Value = caprinos
                 .Range("A1:A1").select()
             End With
             Dim sFinal As String = "ES" & ArrayEntrada(0).ToString.Split(";")(5 + conBusquedas) & ".xls"
@@ -586,7 +586,7 @@ My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\Unitransfer") &
         Dim desde As Integer = 6551
         For i As Integer = 0 To Hojas - 1
             padre.label1.Text = "Preparando páginas" & vbCrLf & "(" & 104 + i & " de " & Hojas + 104 & ")"
-            If Integer.Parse(i Mod 5) = 0 Then Application.DoEvents()
+            If i Mod 5 = 0 Then Application.DoEvents()
             oPagina.Range("A692:U754").Select()
             oExcel.Selection.Copy()
             oPagina.Range("A" & desde).Select()
