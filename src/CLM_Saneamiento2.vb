@@ -54,7 +54,7 @@ Public Class CLM_Saneamiento2
                 If Not regs(reg).ToString = "" Then
                     Dim campos As String() = regs(reg).ToString.Split(";")
                     Dim rBolo As String = campos(0)
-                    Dim rDecubito As String
+                    Dim rEspecie As String
                     Dim rExplo As String = "ES" & campos(7)
                     ' Field 7 must be 12 characters, giving 14 with the ES prefix;
                     ' SepararExplotaciones applies the same rule.
@@ -79,9 +79,9 @@ Public Class CLM_Saneamiento2
                     End If
                     ' Only O and C are accepted, coded 1 and 2.
                     If campos(8) = "O" Then
-                        rDecubito = "1"
+                        rEspecie = "1"
                     ElseIf campos(8) = "C" Then
-                        rDecubito = "2"
+                        rEspecie = "2"
                     Else
                         varios._Especie = campos(8)
                         varios._Bolo = rBolo
@@ -96,7 +96,7 @@ Public Class CLM_Saneamiento2
                     End If
                     ' Records still without a date are not written.
                     If Not Fecha = "" Then
-                        linea = "[" & rDecubito & "|" & rBolo & "|" & rExplo & "|" & Fecha & "]♥"
+                        linea = "[" & rEspecie & "|" & rBolo & "|" & rExplo & "|" & Fecha & "]♥"
                         codigo.Append(linea)
                     End If
                 End If
@@ -120,13 +120,13 @@ Public Class CLM_Saneamiento2
                             Continue For
                         End If
                     End If
-                    Dim rDecu As String
+                    Dim rEspecie As String
                     ' Table field 1 uses 0 and 1 for the species, mapped to the same 1 and 2 codes
                     ' as the log.
                     If registro.Split(";")(1) = "0" Then
-                        rDecu = 1
+                        rEspecie = 1
                     ElseIf registro.Split(";")(1) = "1" Then
-                        rDecu = 2
+                        rEspecie = 2
                     End If
                     Dim rExplo As String = "ES" & registro.Split(";")(6)
                     Dim rFecha As String = registro.Split(";")(8).Replace("/", "")
@@ -137,7 +137,7 @@ Public Class CLM_Saneamiento2
                     End If
                     If Not rFecha = "" Then
                         Dim linea_registro As String = ""
-                        linea_registro = "[" & rDecu & "|" & rBolo & "|" & rExplo & "|" & rFecha & "]♥"
+                        linea_registro = "[" & rEspecie & "|" & rBolo & "|" & rExplo & "|" & rFecha & "]♥"
                         codigo.Append(linea_registro)
                     End If
                 Next
@@ -265,8 +265,8 @@ Public Class CLM_Saneamiento2
         If Not Directory.Exists(ruta) Then
             Directory.CreateDirectory(ruta)
         End If
-        ' num_hoja counts records across all groups and is reported in the return message.
-        Dim num_hoja As String = 0
+        ' lineasProcesadas counts records across all groups and is reported in the return message.
+        Dim lineasProcesadas As String = 0
         Try
             SepararExplotaciones(origen, True)
         Catch ex As Exception
@@ -330,7 +330,7 @@ Public Class CLM_Saneamiento2
             Dim total_hoja As Integer = 0 'Nº de página
             Dim explo As String = "ES" + Archiv.Item(0).ToString.Split(";")(7)
             Dim especie As String = Archiv.Item(0).ToString.Split(";")(8)
-            Dim decubito As String = Archiv.Item(0).ToString.Split(";")(12)
+            Dim fecha As String = Archiv.Item(0).ToString.Split(";")(12)
             oHoja.Cells(5, "K").Value = explo
             Dim tot_reg As Integer = 0
             Dim reg_base_ini As Integer = 26
@@ -338,13 +338,13 @@ Public Class CLM_Saneamiento2
             Dim listado(51, 21) As String
             ' Sized (total_hojas − 1) × 64 + 1 rows, enough for 63 rows per continuation page;
             ' e.g. 3 pages give 129 rows while the pages use offsets 0–125.
-            Dim listado2(CInt(total_hojas - 1) * 64, 21) As String
+            Dim listado2((total_hojas - 1) * 64, 21) As String
             Dim vacia As Boolean = True
             For registro = 0 To Arch.Count - 1
                 Try
-                    num_hoja += 1
-                    padre.label1.Text = "Generando listados" & vbCrLf & "(" & contador + 1 & " de " & Archivos.Count & ")" & vbCrLf & "Línea: " & num_hoja
-                    If num_hoja Mod 10 = 0 Then
+                    lineasProcesadas += 1
+                    padre.label1.Text = "Generando listados" & vbCrLf & "(" & contador + 1 & " de " & Archivos.Count & ")" & vbCrLf & "Línea: " & lineasProcesadas
+                    If lineasProcesadas Mod 10 = 0 Then
                         DoEvents()
                     End If
                     total_pagina += 1
@@ -459,8 +459,8 @@ Public Class CLM_Saneamiento2
                             listado2(tot_reg, 17) = "Fecha"
                             ' Date.Parse uses the current culture; the page header shows the date
                             ' as dd/MM/yy.
-                            If Not decubito = "" Then
-                                listado2(tot_reg, 19) = Date.Parse(decubito).ToString("dd/MM/yy")
+                            If Not fecha = "" Then
+                                listado2(tot_reg, 19) = Date.Parse(fecha).ToString("dd/MM/yy")
                             End If
                             tot_reg += 3
                             listado2(tot_reg, 0) = "TUBO"
@@ -531,7 +531,7 @@ Public Class CLM_Saneamiento2
                         tot_reg += 1
                     End If
                 Catch ex As Exception
-                    MsgBox(ex.Message & vbCrLf & num_hoja)
+                    MsgBox(ex.Message & vbCrLf & lineasProcesadas)
                 End Try
             Next
             ' The range is 30 rows by 21 columns (A–U); Excel takes only that top-left part of the
@@ -541,8 +541,8 @@ Public Class CLM_Saneamiento2
             total_pagina = 0
             oHoja.Cells(1, "R").value = 1
             oHoja.Cells(1, "T").value = total_hojas
-            If Not decubito = "" Then
-                oHoja.Cells(2, "T").value = Date.Parse(decubito).ToString("dd/MM/yy")
+            If Not fecha = "" Then
+                oHoja.Cells(2, "T").value = Date.Parse(fecha).ToString("dd/MM/yy")
             End If
             oHoja.Cells(1, "R").value = 1
             oHoja.Cells(1, "T").value = total_hojas
@@ -609,7 +609,7 @@ Public Class CLM_Saneamiento2
         For a = 0 To fileFinal.Count - 1
             Process.Start(fileFinal.Item(a))
         Next
-        Return "Proceso finalizado con éxito." & vbCrLf & "Líneas procesadas: " & num_hoja & vbCrLf & "Total archivos : " & Archivos.Count
+        Return "Proceso finalizado con éxito." & vbCrLf & "Líneas procesadas: " & lineasProcesadas & vbCrLf & "Total archivos : " & Archivos.Count
     End Function
 
     Private Sub HojaNueva(ByVal oExcel As Object, ByVal oLibro As Object, ByRef oHoja As Object, ByVal Hojas As Integer)
@@ -620,7 +620,7 @@ Public Class CLM_Saneamiento2
         With oHoja
             For cont = 0 To Hojas - 1
                 padre.label1.Text = "Preparando páginas" & vbCrLf & "(" & 104 + cont & " de " & Hojas + 104 & ")"
-                If Integer.Parse((cont Mod 5)) = 0 Then
+                If cont Mod 5 = 0 Then
                     DoEvents()
                 End If
                 ' A692:U754 is one 63-row continuation page of the template (62 + 10 × 63 = 692).
@@ -1046,8 +1046,8 @@ Public Class CLM_Saneamiento2
             Dim oHoja As Object = oExcel.Worksheets(1)
             Dim rango(49, 3) As String
             Dim fila = 0
-            Dim columna = 2
-            Dim columnafinal = 51
+            Dim filaInicio = 2
+            Dim filaFin = 51
             Dim noinif As Boolean = True
             Dim sw As Boolean = False
             Dim perdidos As Integer = 0
@@ -1067,22 +1067,22 @@ Public Class CLM_Saneamiento2
                     ' buffer is cleared. Any remainder is written after the loop.
                     If fila = 50 Then
                         fila = 0
-                        oHoja.Cells(columna - 1, "A").Value = "Explotación"
-                        oHoja.Cells(columna - 1, "B").Value = "EID"
-                        oHoja.cells(columna - 1, "C").value = "Elemento perdido"
-                        oHoja.Range("A" & columna & ":" & "C" & columnafinal).Value = rango
-                        columna += 51
-                        columnafinal += 51
+                        oHoja.Cells(filaInicio - 1, "A").Value = "Explotación"
+                        oHoja.Cells(filaInicio - 1, "B").Value = "EID"
+                        oHoja.cells(filaInicio - 1, "C").value = "Elemento perdido"
+                        oHoja.Range("A" & filaInicio & ":" & "C" & filaFin).Value = rango
+                        filaInicio += 51
+                        filaFin += 51
                         Array.Clear(rango, 0, rango.Length)
                         noinif = True
                     End If
                 End If
             Next
             If Not noinif Then
-                oHoja.Cells(columna - 1, "A").Value = "Explotación"
-                oHoja.Cells(columna - 1, "B").Value = "EID"
-                oHoja.cells(columna - 1, "C").value = "Elemento perdido"
-                oHoja.Range("A" & columna & ":" & "C" & columnafinal).Value = rango
+                oHoja.Cells(filaInicio - 1, "A").Value = "Explotación"
+                oHoja.Cells(filaInicio - 1, "B").Value = "EID"
+                oHoja.cells(filaInicio - 1, "C").value = "Elemento perdido"
+                oHoja.Range("A" & filaInicio & ":" & "C" & filaFin).Value = rango
             End If
             oHoja.Columns("A").ColumnWidth = 15
             oHoja.Columns("B").ColumnWidth = 15
