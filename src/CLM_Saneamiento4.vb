@@ -138,7 +138,7 @@ Public Class CLM_Saneamiento4
         If IO.File.Exists(origen) Then
             Dim lineas As String() = IO.File.ReadAllLines(origen)
             Dim totalLineas As Integer = lineas.Length
-            'filtramos los que tienen cena
+            'filtramos los que tienen fecha
             For j = 0 To lineas.Length - 1
                 Dim linea As String = ""
                 total = total + 1
@@ -154,7 +154,7 @@ Public Class CLM_Saneamiento4
                 Dim partes() As String = lineas(j).ToString.Split(";")
 
                 Dim bolo As String = partes(0)
-                Dim cena As String = ""
+                Dim fecha As String = ""
                 Dim expl As String = "ES" & partes(7)
 
                 ' The holding must be 12 characters so that "ES" plus it makes 14. Otherwise the
@@ -171,13 +171,13 @@ Public Class CLM_Saneamiento4
                 ' Lines with fewer than 17 fields throw here. Without conSaneamiento they are
                 ' skipped. With it, the date falls back to column 11.
                 Try
-                    cena = partes(16).Replace("/", "")
+                    fecha = partes(16).Replace("/", "")
                 Catch ex As Exception
                     If Not conSaneamiento Then Continue For
                 End Try
 
-                If cena = "" And conSaneamiento Then
-                    cena = partes(11).Replace("/", "")
+                If fecha = "" And conSaneamiento Then
+                    fecha = partes(11).Replace("/", "")
                 End If
 
                 Dim especie As String
@@ -197,8 +197,8 @@ Public Class CLM_Saneamiento4
                 bolo = ConvierteBolo(bolo)
                 If bolo Is Nothing Then Continue For
 
-                If Not cena = "" Then
-                    linea = "[" & especie & "|" & bolo & "|" & expl & "|" & cena & "]♥"
+                If Not fecha = "" Then
+                    linea = "[" & especie & "|" & bolo & "|" & expl & "|" & fecha & "]♥"
                     texto = texto & linea
                 End If
             Next
@@ -234,16 +234,16 @@ Public Class CLM_Saneamiento4
                     End If
 
                     Dim expl As String = "ES" & lineaArray(6)
-                    Dim cena As String = lineaArray(8).Replace("/", "")
+                    Dim fecha As String = lineaArray(8).Replace("/", "")
                     If Not expl.Length = 14 Then
                         varios._Explotacion = lineaArray(6)
                         miError = New ErrorCLM(txtIdentificacion, j, 6, ErrorCLM.TipoErrorCLM.Explotacion, lineaArray(6), ErrorCLM.TipoArchivoCLM.Table)
                         Throw New Exception("Error de explotación")
                     End If
 
-                    If Not cena = "" Then
+                    If Not fecha = "" Then
                         Dim linea As String = ""
-                        linea = "[" & especie & "|" & bolo & "|" & expl & "|" & cena & "]♥"
+                        linea = "[" & especie & "|" & bolo & "|" & expl & "|" & fecha & "]♥"
                         texto = texto & linea
                     End If
                 Next
@@ -657,7 +657,7 @@ Public Class CLM_Saneamiento4
             Dim rowTitleX = 2
             Dim rowMax = 51
 
-            Dim noEstaVacio As Boolean = True
+            Dim estaVacio As Boolean = True
             Dim esta As Boolean = False
 
             Dim contadorPerdidos As Integer = 0
@@ -676,9 +676,9 @@ Public Class CLM_Saneamiento4
                     temporalArray(temporalX, 1) = lineaPerdido.Split(";")(0)
                     temporalArray(temporalX, 2) = lineaPerdido.Split(";")(5)
                     temporalX += 1
-                    ' noEstaVacio is False while entries in temporalArray are still waiting to be
+                    ' estaVacio is False while entries in temporalArray are still waiting to be
                     ' written.
-                    noEstaVacio = False
+                    estaVacio = False
                     esta = True
 
                     'si llega a 50
@@ -699,13 +699,13 @@ Public Class CLM_Saneamiento4
                         ' in a shorter last block.
                         Array.Clear(temporalArray, 0, temporalArray.Length)
 
-                        noEstaVacio = True
+                        estaVacio = True
                     End If
                 End If
             Next
 
             'si llega acavar la explotación, y no estaba vacio
-            If Not noEstaVacio Then
+            If Not estaVacio Then
                 'pedimos de la celda x hasta la y
                 excelworksheet1st.Cells(rowTitleX - 1, "A").Value = "Explotación"
                 excelworksheet1st.Cells(rowTitleX - 1, "B").Value = "EID"
