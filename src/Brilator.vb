@@ -15,9 +15,9 @@ Public Class Brilator
         Dim t As Thread = Thread.CurrentThread
         ' The culture is set on the calling thread and stays es-ES after this method returns.
         t.CurrentCulture = New CultureInfo("es-ES")
-        Dim utf7 As Text.Encoding = Text.Encoding.Default
+        Dim ansi As Text.Encoding = Text.Encoding.Default
         ' The file is decoded with the system ANSI code page.
-        Dim lineas() As String = File.ReadAllLines(origen, utf7)
+        Dim lineas() As String = File.ReadAllLines(origen, ansi)
         Dim cult As CultureInfo = CultureInfo.CurrentCulture
         ' The array has rows 0 to Length+1 and columns 0 to 43. Only 39 header columns are filled,
         ' and the extra row and column lie outside the written range.
