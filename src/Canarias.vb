@@ -128,10 +128,10 @@ Public Class Canarias
             Throw New Exception("Error en la especie")
         End If
     End Function
-    Private Function Sexo(ByVal _especie As String) As String
-        If _especie.ToUpper = "M" Then
+    Private Function Sexo(ByVal _sexo As String) As String
+        If _sexo.ToUpper = "M" Then
             Return "Macho"
-        ElseIf _especie.ToUpper = "H" Then
+        ElseIf _sexo.ToUpper = "H" Then
             Return "Hembra"
         Else
             Throw New Exception("Error en el sexo")
