@@ -511,11 +511,9 @@ Partial Public Class conversiones
                     Else
                         longitud = Array(cont).Length = 23
 
-                        Dim aaa As String = Array(cont)
-
                         ' Values of exactly 23 characters, or anything that parses as a date, get
                         ' a leading apostrophe so Excel keeps the text as written.
-                        If longitud = True Or Date.TryParse(aaa, dato) Then
+                        If longitud = True Or Date.TryParse(Array(cont), dato) Then
                             hoja.Cells(fila, cont + 1) = "'" & Array(cont)
 
                         Else
@@ -550,9 +548,9 @@ Partial Public Class conversiones
 
             ' The exception text overwrites XLSerror.tmp in the application folder, while the user
             ' sees only a generic message.
-            Dim lectura As New StreamWriter(My.Application.Info.DirectoryPath & "\XLSerror.tmp")
-            lectura.WriteLine(ex.Message)
-            lectura.Close()
+            Dim escritura As New StreamWriter(My.Application.Info.DirectoryPath & "\XLSerror.tmp")
+            escritura.WriteLine(ex.Message)
+            escritura.Close()
             escribe_mensaje(m.GetString("ExcelNoCompletada"), Color.Red)
         End Try
 
