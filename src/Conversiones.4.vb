@@ -122,10 +122,10 @@ Partial Public Class conversiones
 
         ' "All" and each crew box share chkAllin_CheckedChanged.
         AddHandler Cuadrilla.CheckedChanged, AddressOf chkAllin_CheckedChanged
-        For Each linea As Integer In listaCuadrillas
+        For Each numCuadrilla As Integer In listaCuadrillas
             ' Two-digit label, e.g. 7 shows as "07".
             Dim chkCuadrilla As New CheckBox With {
-                                                .Text = linea.ToString("00"),
+                                                .Text = numCuadrilla.ToString("00"),
                                                 .Visible = True,
                                                 .AutoSize = True
                                          }
@@ -322,8 +322,8 @@ Partial Public Class conversiones
                     .Width = 150
                     .Height = 40
                 End With
-                Dim Bolo As New TextBox
-                With Bolo
+                Dim txtValor As New TextBox
+                With txtValor
                     .Name = "txtSELBERIX"
                     .Location = New Point(255, 110)
                     .Width = 80
@@ -332,7 +332,7 @@ Partial Public Class conversiones
                     .MaxLength = 10
                     .TextAlign = HorizontalAlignment.Left
                     .Text = _Explotacion
-                    Me.GradientPanelXP1.Controls.Add(Bolo)
+                    Me.GradientPanelXP1.Controls.Add(txtValor)
                 End With
                 chkTodos.Location = New Point(225, 135)
                 OK.Location = New Point(245, 165)
@@ -344,15 +344,15 @@ Partial Public Class conversiones
                     .Width = 150
                     .Height = 40
                 End With
-                Dim Bolo As New TextBox
-                With Bolo
+                Dim txtValor As New TextBox
+                With txtValor
                     .Name = "txtSELBERIX"
                     .Location = New Point(255, 110)
                     .Width = 80
                     .MaxLength = 12
                     .TextAlign = HorizontalAlignment.Left
                     .Text = _Explotacion
-                    Me.GradientPanelXP1.Controls.Add(Bolo)
+                    Me.GradientPanelXP1.Controls.Add(txtValor)
                 End With
                 chkTodos.Location = New Point(225, 135)
                 OK.Location = New Point(245, 165)
