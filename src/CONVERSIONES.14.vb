@@ -29,11 +29,11 @@ Partial Public Class conversiones
                 Exit Sub
             End If
 
-            Dim YYY As New FiveStars(Me, origen)
-            If YYY.CrearArchivo(listado) Then
-                escribe_mensaje(YYY.ToString, Color.Blue)
+            Dim miFiveStars As New FiveStars(Me, origen)
+            If miFiveStars.CrearArchivo(listado) Then
+                escribe_mensaje(miFiveStars.ToString, Color.Blue)
             Else
-                escribe_mensaje(YYY.ToString, Color.Red)
+                escribe_mensaje(miFiveStars.ToString, Color.Red)
             End If
 
         End If
