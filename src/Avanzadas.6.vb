@@ -21,16 +21,16 @@ Partial Public Class Avanzadas
     End Function
 
     Private Function xls_txt_completo(ByVal RutaDeFichero As String, ByVal filaInicio As Integer) As String
-        Dim objFSO As Object
+        Dim objExcel As Object
         Dim objWorkbook As Object
         Dim objWorksheet As Object
         'Creamos la referencia a la aplicación de Excel
-        objFSO = CreateObject("Excel.Application")
+        objExcel = CreateObject("Excel.Application")
 
         'Buscamos el libro con el que vamos a trabajar
         'El libro lo identificamos por su ruta completa
 
-        objWorkbook = objFSO.Workbooks.Open(RutaDeFichero)
+        objWorkbook = objExcel.Workbooks.Open(RutaDeFichero)
 
         'Asignamos la hoja con la que trabajaremos
         objWorksheet = objWorkbook.Worksheets(1)
@@ -58,7 +58,7 @@ Partial Public Class Avanzadas
             Catch ex As Exception
                 MsgBox(m.GetString("E_adaptacion"), MsgBoxStyle.Critical, "ERROR")
                 objWorkbook.close(False)
-                objFSO.Quit
+                objExcel.Quit
                 Return Nothing
             End Try
         End If
@@ -73,7 +73,7 @@ Partial Public Class Avanzadas
         ' removed below, so the cleaned copy is lote.tmp.
         Dim tmpRuta As String = RutaDeFichero.Substring(0, RutaDeFichero.LastIndexOf(".")) & ".txt" & ".tmp"
 
-        Dim rutaTmp As String = AppDomain.CurrentDomain.BaseDirectory.ToString & "Temp\"
+        Dim rutaTmp As String = AppDomain.CurrentDomain.BaseDirectory & "Temp\"
         If Directory.Exists(rutaTmp) = False Then
 
             Try
@@ -89,7 +89,7 @@ Partial Public Class Avanzadas
 
         ' The workbook and Excel are closed before the saved file is opened for reading.
         objWorkbook.close(False)
-        objFSO.Quit
+        objExcel.Quit
 
         Dim sr As New StreamReader(tmpRuta)
         tmpRuta = tmpRuta.Replace(".txt", "")
@@ -122,7 +122,7 @@ Partial Public Class Avanzadas
         Me.Close()
     End Sub
 
-    Private Sub TextBox1_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtCampos.KeyPress
+    Private Sub txtCampos_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtCampos.KeyPress
         If Char.IsDigit(e.KeyChar) = False And e.KeyChar <> "," And e.KeyChar <> vbBack Then
             If Not Char.IsControl(e.KeyChar) Then e.Handled = True
             Exit Sub
@@ -208,7 +208,7 @@ Partial Public Class Avanzadas
         End If
 
 
-        Dim rutaTmp As String = AppDomain.CurrentDomain.BaseDirectory.ToString & "\Temp\"
+        Dim rutaTmp As String = AppDomain.CurrentDomain.BaseDirectory & "\Temp\"
         If Directory.Exists(rutaTmp) = False Then
 
             Try
@@ -315,8 +315,7 @@ Partial Public Class Avanzadas
     End Function
 
     Private Function PrepararFicheroLOG() As String
-        Dim newRuta As String
-        Dim rutaTmp As String = AppDomain.CurrentDomain.BaseDirectory.ToString & "Temp\"
+        Dim rutaTmp As String = AppDomain.CurrentDomain.BaseDirectory & "Temp\"
         If Directory.Exists(rutaTmp) = False Then
 
             Try
@@ -329,8 +328,7 @@ Partial Public Class Avanzadas
         End If
 
 
-        newRuta = txtRutaLog.Text
-        Dim ArchivoOriginal As String = newRuta
+        Dim ArchivoOriginal As String = txtRutaLog.Text
         Dim ArchivoTemporal As String = rutaTmp & ArchivoOriginal.Substring(ArchivoOriginal.LastIndexOfAny("\/") + 1) & ".tmp"
 
         'Chequeamos la columnas escogidas en la principal.
@@ -763,8 +761,8 @@ Partial Public Class Avanzadas
 
     Private Function PrepararMeldedor(ByVal ruta As String) As String
 
-        Dim objFSO As Object = CreateObject("Excel.Application")
-        Dim objWorkbook = objFSO.Workbooks.Open(ruta)
+        Dim objExcel As Object = CreateObject("Excel.Application")
+        Dim objWorkbook = objExcel.Workbooks.Open(ruta)
         Dim objWorksheet = objWorkbook.Worksheets(1)
         objWorksheet.Columns("A:A").Delete
         objWorksheet.Rows("1:3").Delete
@@ -772,7 +770,7 @@ Partial Public Class Avanzadas
         ' C:\IN\lote_.xls. Closing without saving leaves the source file unchanged.
         objWorkbook.SaveAs(ruta.Insert(ruta.LastIndexOf("."), "_"))
         objWorkbook.Close(False)
-        objFSO.Quit()
+        objExcel.Quit()
         Dim traducido As String = InversoMeldedor(ruta.Insert(ruta.LastIndexOf("."), "_"))
         Dim preparado As String = PrepararFichero(traducido)
         ' The intermediate copy is deleted only after PrepararFichero has produced its output.
