@@ -2,7 +2,7 @@ Imports System.IO
 Partial Public Class Avanzadas
     Inherits System.Windows.Forms.Form
 
-    Private Sub Form2_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub Avanzadas_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         ' With a secondary table both panels sit side by side, so the form is twice one panel's
         ' width.
