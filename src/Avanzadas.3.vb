@@ -198,12 +198,12 @@ Partial Public Class Avanzadas
     ''' </summary>
     Private Function esMeldedor(ByVal xls As String) As Boolean
 
-        Dim op1 As Object
+        Dim xlApp As Object
         Dim book As Object
         Dim sheet As Object
 
-        op1 = CreateObject("Excel.Application")
-        book = op1.Workbooks.Open(xls)
+        xlApp = CreateObject("Excel.Application")
+        book = xlApp.Workbooks.Open(xls)
         sheet = book.Worksheets(1)
 
         Try
@@ -219,18 +219,18 @@ Partial Public Class Avanzadas
             sheet.Cells(3, "G").Value.ToString.ToUpper = "CROTAL" And _
             sheet.Cells(3, "H").Value.ToString.ToUpper = "Nº. CABEZA" Then
 
-                Call op1.QUit()
+                Call xlApp.QUit()
                 Return True
 
             Else
                 book.Close(False)
-                op1.QUit(False)
+                xlApp.QUit(False)
                 Return False
 
             End If
         Catch ex As Exception
             book.Close(False)
-            op1.QUit()
+            xlApp.QUit()
             Return False
         End Try
 
