@@ -23,19 +23,19 @@ Public Class AriesAND
         Dim linea() As String
         Dim cont As Integer = 0
         Dim mireader As New IO.StreamReader(Ruta)
-        Dim micanal As String = iniaccess.INIRead(AppDomain.CurrentDomain.BaseDirectory + "\settings.ini", "GENERAL", "Destino", My.Computer.FileSystem.SpecialDirectories.MyDocuments + "\Miveto\UniTransfer") + "\Aries"
-        If Not IO.Directory.Exists(micanal) Then
-            IO.Directory.CreateDirectory(micanal)
+        Dim carpetaDestino As String = iniaccess.INIRead(AppDomain.CurrentDomain.BaseDirectory + "\settings.ini", "GENERAL", "Destino", My.Computer.FileSystem.SpecialDirectories.MyDocuments + "\Miveto\UniTransfer") + "\Aries"
+        If Not IO.Directory.Exists(carpetaDestino) Then
+            IO.Directory.CreateDirectory(carpetaDestino)
         End If
         ' The output name is the input file name with ".txt" changed to "_Aries.txt", e.g.
-        ' "C:\in\lote.txt" gives micanal + "\lote_Aries.txt".
-        Dim ficheroSalida As String = micanal + Ruta.Replace(".txt", "_Aries.txt").Substring(Ruta.LastIndexOf("\"))
+        ' "C:\in\lote.txt" gives carpetaDestino + "\lote_Aries.txt".
+        Dim ficheroSalida As String = carpetaDestino + Ruta.Replace(".txt", "_Aries.txt").Substring(Ruta.LastIndexOf("\"))
         Dim numFichero As Integer = 0
         ' Adds "(1)", "(2)", ... until the name is free, so an earlier output file is never
         ' overwritten.
         While IO.File.Exists(ficheroSalida)
             numFichero += 1
-            ficheroSalida = micanal + "\" + IO.Path.GetFileNameWithoutExtension(Ruta) + "_Aries(" + numFichero.ToString + ")" + IO.Path.GetExtension(Ruta)
+            ficheroSalida = carpetaDestino + "\" + IO.Path.GetFileNameWithoutExtension(Ruta) + "_Aries(" + numFichero.ToString + ")" + IO.Path.GetExtension(Ruta)
         End While
         Dim miwriter As IO.StreamWriter = New IO.StreamWriter(ficheroSalida)
         While Not mireader.EndOfStream
