@@ -111,11 +111,11 @@ Public Class CITA_IVIA
             ' digits, low half first; e.g. 26 becomes "0000001A".
             lo = Convert.ToUInt32(salida.Substring(0, 32), 2)
             hi = Convert.ToUInt32(salida.Substring(32, 32), 2)
-            Dim loa As String = Convert.ToString(lo, 16).ToString
+            Dim loa As String = Convert.ToString(lo, 16)
             While loa.Length < 8
                 loa = "0" & loa
             End While
-            Dim hia As String = Convert.ToString(hi, 16).ToString
+            Dim hia As String = Convert.ToString(hi, 16)
             While hia.Length < 8
                 hia = "0" & hia
             End While
