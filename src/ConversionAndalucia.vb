@@ -82,11 +82,11 @@ Public Class ConversionAndalucia
             binario += bin
             microchip1 = Convert.ToUInt32(binario.Substring(0, 32), 2)
             microchip2 = Convert.ToUInt32(binario.Substring(32, 32), 2)
-            _hexA = Convert.ToString(microchip1, 16).ToString
+            _hexA = Convert.ToString(microchip1, 16)
             Do While _hexA.Length < 8
                 _hexA = "0" & _hexA
             Loop
-            _hexb = Convert.ToString(microchip2, 16).ToString
+            _hexb = Convert.ToString(microchip2, 16)
             Do While _hexb.Length < 8
                 _hexb = "0" & _hexb
             Loop
