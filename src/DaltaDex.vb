@@ -31,7 +31,7 @@ Public Class DaltaDex
                 Try
                     ' An unparseable date leaves the field empty, so the record still has the same
                     ' number of fields.
-                    linea &= Date.Parse(lineas(9).ToString).ToString("ddMMyyyy") & "|"
+                    linea &= Date.Parse(lineas(9)).ToString("ddMMyyyy") & "|"
                 Catch ex As Exception
                     linea &= "|"
                 End Try
@@ -107,7 +107,7 @@ Public Class DaltaDex
             If lineas.Length > 8 AndAlso lineas(8) <> "" Then
                 Dim linea As String = lineas(4) & "|"
                 Try
-                    linea &= Date.Parse(lineas(8).ToString).ToString("ddMMyyyy") & "|"
+                    linea &= Date.Parse(lineas(8)).ToString("ddMMyyyy") & "|"
                 Catch ex As Exception
                     linea &= "|"
                 End Try
