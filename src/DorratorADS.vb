@@ -101,9 +101,9 @@ Public Class DorratorADS
             End If
             index += 1
         End While
-        Dim arrayControles = New StreamWriter(destino)
-        arrayControles.Write(cadenaEscritura)
-        arrayControles.Close()
+        Dim escritor = New StreamWriter(destino)
+        escritor.Write(cadenaEscritura)
+        escritor.Close()
         Return destino
     End Function
 
@@ -350,7 +350,7 @@ Public Class DorratorADS
     End Sub
 
     Private Sub Perdidas()
-        Dim hoja As String
+        Dim bolo As String
         Dim tipoPerdida, fecha As String
         For i = 0 To arrayGeneral.Count - 1
             Dim _Tabla As ArrayList = arrayGeneral(i)
@@ -383,10 +383,10 @@ Public Class DorratorADS
                 If campos(8) <> "" Then
                     Dim linea As String
                     If campos(0) <> "" Then
-                        hoja = "A" & campos(0).Substring(1)
+                        bolo = "A" & campos(0).Substring(1)
                     Else
                         If campos(2).Length = 12 Then
-                            hoja = "A0040000724" & campos(2)
+                            bolo = "A0040000724" & campos(2)
                         Else
                             cuentaErrores += 1
                             borrarLinea = True
@@ -394,7 +394,7 @@ Public Class DorratorADS
                     End If
                     tipoPerdida = campos(8)
                     fecha = campos(9)
-                    linea = hoja & ";" & tipoPerdida & ";" & fecha
+                    linea = bolo & ";" & tipoPerdida & ";" & fecha
                     markFile = True
                     If Not borrarLinea Then
                         destino.WriteLine(linea)
