@@ -203,8 +203,8 @@ Public Class DorratorCarne
         ' "datos.txt" becomes "datos log.txt". Every ".txt" in the path is replaced, not just the
         ' extension.
         Dim lineas() As String = File.ReadAllLines(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text))
-        Dim lineasCorreras(0) As String
-        lineasCorreras(0) = "CROTAL;SEXO;CAUSA;FECHA"
+        Dim lineasBajasCorderos(0) As String
+        lineasBajasCorderos(0) = "CROTAL;SEXO;CAUSA;FECHA"
 
         For Each linea In lineas
 
@@ -213,15 +213,14 @@ Public Class DorratorCarne
             ' Log lines need at least 10 fields, because the lamb handling search reads lc(9).
             If lc(6) <> "" Then
 
-                Array.Resize(lineasCorreras, lineasCorreras.Length + 1)
-                Dim lineabajaCorreras As String = lc(2) & ";" & lc(3) & ";" & lc(5) & ";" & lc(6)
-                lineasCorreras(lineasCorreras.Length - 1) = lineabajaCorreras
+                Array.Resize(lineasBajasCorderos, lineasBajasCorderos.Length + 1)
+                lineasBajasCorderos(lineasBajasCorderos.Length - 1) = lc(2) & ";" & lc(3) & ";" & lc(5) & ";" & lc(6)
 
             End If
 
         Next
 
-        Return lineasCorreras
+        Return lineasBajasCorderos
 
     End Function
 
@@ -238,8 +237,7 @@ Public Class DorratorCarne
             If lc(9) <> "" Then
 
                 Array.Resize(lineasManejo, lineasManejo.Length + 1)
-                Dim lineaCorreraMami As String = lc(2) & ";" & lc(7) & ";" & lc(8) & ";" & lc(9)
-                lineasManejo(lineasManejo.Length - 1) = lineaCorreraMami
+                lineasManejo(lineasManejo.Length - 1) = lc(2) & ";" & lc(7) & ";" & lc(8) & ";" & lc(9)
 
             End If
 
@@ -320,18 +318,18 @@ Public Class DorratorCarne
         excelLibro = excelApp.Workbooks.Add  'crea un nuevo libro dentro de la aplicacion 
         excelHoja = excelLibro.Worksheets(1)    'primera hoja del libro 
 
-        Dim columnas As Integer = lineas.GetUpperBound(0) + 1
-        Dim filas As Integer = lineas.GetUpperBound(1) + 1
+        Dim numFilas As Integer = lineas.GetUpperBound(0) + 1
+        Dim numCampos As Integer = lineas.GetUpperBound(1) + 1
 
-        Dim settings As String
+        Dim rango As String
 
-        ' columnas holds the row count and filas the field count, so 12 rows of 5 fields give the
+        ' numFilas holds the row count and numCampos the field count, so 12 rows of 5 fields give the
         ' range A1:E12. The range must match the array size exactly for the assignment below.
-        Dim ultimaColumna As String = calculoLetraXLS(filas).ToUpper
+        Dim ultimaColumna As String = calculoLetraXLS(numCampos).ToUpper
 
-        settings = "A1:" & ultimaColumna & columnas
+        rango = "A1:" & ultimaColumna & numFilas
 
-        excelHoja.Range(settings).Value = lineas 'Inserta el bideciminal
+        excelHoja.Range(rango).Value = lineas 'Inserta el bideciminal
 
         Dim directorioCarne As String = iniaccess.INIRead(My.Application.Info.DirectoryPath & "\settings.ini", "General", "Destino", My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto")
 
