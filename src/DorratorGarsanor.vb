@@ -222,8 +222,7 @@ Public Class DorratorGarsanor
                 Dim arrLinea() As String = l.Split(";")
                 If arrLinea.Length > 7 AndAlso arrLinea(7) <> "" Then
                     ReDim Preserve arrayRetorno(arrayRetorno.Length)
-                    Dim cadena As String = arrLinea(3) & ";" & arrLinea(4) & ";" & arrLinea(6) & ";" & arrLinea(7)
-                    arrayRetorno(arrayRetorno.Length - 1) = cadena
+                    arrayRetorno(arrayRetorno.Length - 1) = arrLinea(3) & ";" & arrLinea(4) & ";" & arrLinea(6) & ";" & arrLinea(7)
                 End If
             Next
             Return arrayRetorno
@@ -246,8 +245,7 @@ Public Class DorratorGarsanor
                 Dim arrLinea() As String = l.Split(";")
                 If arrLinea.Length > 10 AndAlso arrLinea(10) <> "" Then
                     ReDim Preserve arrayRetorno(arrayRetorno.Length)
-                    Dim cadena As String = arrLinea(3) & ";" & arrLinea(8) & ";" & arrLinea(9) & ";" & arrLinea(10)
-                    arrayRetorno(arrayRetorno.Length - 1) = cadena
+                    arrayRetorno(arrayRetorno.Length - 1) = arrLinea(3) & ";" & arrLinea(8) & ";" & arrLinea(9) & ";" & arrLinea(10)
                 End If
             Next
             Return arrayRetorno
@@ -421,7 +419,7 @@ Public Class DorratorGarsanor
 
                 ' One slot more than the rows written; the last slot stays Nothing.
                 Dim lineasTXT(lineas.GetUpperBound(0)) As String
-                Dim lineaInsertadas As Integer
+                Dim ctdDuplicadoSalvar As Integer
 
                 For linea As Integer = 0 To lineas.GetUpperBound(0) - 1
 
@@ -471,8 +469,8 @@ Public Class DorratorGarsanor
                 'Salvamos fichero
                 Dim resultado As String = enlace & tarea & ".txt"
                 While IO.File.Exists(resultado)
-                    lineaInsertadas += 1
-                    resultado = enlace & tarea & "(" & CStr(lineaInsertadas) & ").txt"
+                    ctdDuplicadoSalvar += 1
+                    resultado = enlace & tarea & "(" & CStr(ctdDuplicadoSalvar) & ").txt"
                 End While
 
                 Try
