@@ -25,8 +25,8 @@ Public Class EliminarDuplicados
 
         'ahora recorrer toda la lista, comprobando si existe en el otro
         Dim orden As ArrayList = New ArrayList
-        Dim nombre_Antiguo As String
-        Dim nombre_Actual As String = ""
+        Dim nombre_Linea As String
+        Dim nombre_Anterior As String = ""
         Dim destino As String = Path.Combine(Path.GetDirectoryName(origen), Path.GetFileNameWithoutExtension(origen) & "_sin_dup" & Path.GetExtension(origen))
         sw = New StreamWriter(destino)
         Try
@@ -39,7 +39,7 @@ Public Class EliminarDuplicados
 
             line = listado_animales(x)
             Dim lineas() As String = line.Split(";")
-            nombre_Antiguo = lineas(0)
+            nombre_Linea = lineas(0)
             clave1 = lineas(1)
             ' Every line needs at least three ';'-separated fields, or this throws and no output
             ' is finished.
@@ -48,10 +48,10 @@ Public Class EliminarDuplicados
 
             ' Only neighbouring lines are compared, so duplicates are caught because the sort has
             ' grouped them.
-            If nombre_Antiguo <> nombre_Actual Then
+            If nombre_Linea <> nombre_Anterior Then
                 'guardar la línea
                 sw.WriteLine(line)
-                nombre_Actual = nombre_Antiguo
+                nombre_Anterior = nombre_Linea
             End If
 
         Next
