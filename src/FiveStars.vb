@@ -24,7 +24,7 @@ Public Class FiveStars
             Dim oWB As Object = Exc.Workbooks.add()
             Dim oWSNew As Object
             Dim varrayIdentificaciones As Object
-            Dim participDelContador As Boolean = True
+            Dim primeraPasada As Boolean = True
             ' Worksheets.Add inserts before the active sheet, so walking the list backwards leaves
             ' the first index leftmost.
             For i As Integer = indices.Count - 1 To 0 Step -1
@@ -63,8 +63,8 @@ Public Class FiveStars
                 oWSNew.Name = "Shop " & indiceActual
                 ' Only on the first pass are the default sheets removed. Deleting from the last
                 ' down keeps positions valid.
-                If participDelContador Then
-                    participDelContador = False
+                If primeraPasada Then
+                    primeraPasada = False
                     For j As Integer = oWB.worksheets.COunt To 1 Step -1
                         If Not oWB.Worksheets(j).Name = oWSNew.name Then
                             oWB.Worksheets(j).Delete
