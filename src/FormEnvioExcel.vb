@@ -96,7 +96,7 @@ Public Class FormEnvioExcel
 
         ' Declaramos las variables objeto necesarias para la apertura del libro.
         Dim objAppc As Object
-        Dim objApp As Object
+        Dim objLibros As Object
         Dim objBook As Object
         Dim objSheet As Object
         Dim objBooktemp As Object
@@ -111,8 +111,8 @@ Public Class FormEnvioExcel
 
         ' Creamos el objeto application Excel y lo iniciamos
         objAppc = CreateObject("Excel.Application")
-        objApp = objAppc.Workbooks
-        objBook = objApp.Open(varios.RutaXls)
+        objLibros = objAppc.Workbooks
+        objBook = objLibros.Open(varios.RutaXls)
 
         objSheet = objBook.Worksheets(1)
         objBooktemp = objAppc.Workbooks.Add()
@@ -330,7 +330,7 @@ Public Class FormEnvioExcel
         ' ******************************************************************
 
         Dim objAppc As Object
-        Dim objApp As Object
+        Dim objLibros As Object
         Dim objBook As Object
         Dim objSheet As Object
         Dim FilaInicio As Integer
@@ -339,8 +339,8 @@ Public Class FormEnvioExcel
 
         ' Creamos el objeto application Excel y lo iniciamos
         objAppc = CreateObject("Excel.Application")
-        objApp = objAppc.Workbooks
-        objBook = objApp.Open(varios.RutaXls)
+        objLibros = objAppc.Workbooks
+        objBook = objLibros.Open(varios.RutaXls)
         objSheet = objBook.Worksheets(1)
 
         ' Analizamos si se han especificado fila de inicio en las cabeceras(suele ser la 1ª)
@@ -493,15 +493,15 @@ Public Class FormEnvioExcel
         Dim valor As Object = New Object
         Dim i As Integer
         Dim objAppc As Object
-        Dim objApp As Object
+        Dim objLibros As Object
         Dim objBook As Object
         Dim objSheet As Object
 
         ' Abrimos el fichero y creamos el objeto activesheet
 
         objAppc = CreateObject("Excel.Application")
-        objApp = objAppc.Workbooks
-        objBook = objApp.Open(varios.RutaXls)
+        objLibros = objAppc.Workbooks
+        objBook = objLibros.Open(varios.RutaXls)
         objSheet = objBook.Worksheets(1)
 
         ' Localizamos cuál es la última columna con datos
