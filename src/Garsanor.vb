@@ -93,13 +93,13 @@ Public Class Garsanor
             ' are read as flags. A shorter line raises IndexOutOfRangeException and ends the
             ' conversion.
             Dim registro() As String = cad.Split(";")
-            Dim ultimaPosicion As String = ""
+            Dim lineaSalida As String = ""
 
             'INICIO DE PARO BIOLÓGICO
             '-------------------------------------------------------------------------------------------
             If registro(26) = "S" Then
-                ultimaPosicion = ultimaPosicion & Bolo(registro(0)) & "|"
-                ultimaPosicion = ultimaPosicion & registro(1) & "|"
+                lineaSalida = lineaSalida & Bolo(registro(0)) & "|"
+                lineaSalida = lineaSalida & registro(1) & "|"
 
                 Try
                     Dim datosCrias() As String
@@ -107,8 +107,8 @@ Public Class Garsanor
                     ' lambings times log lines.
                     datosCrias = BuscarCrias(registro(0), origen)
                     ' Field 16 "dd/mm/yy" becomes "ddmmyy".
-                    ultimaPosicion = ultimaPosicion & datosCrias(0) & "|" & registro(16).Replace("/", "") & "|" & datosCrias(1)
-                    paridera.Add(ultimaPosicion)
+                    lineaSalida = lineaSalida & datosCrias(0) & "|" & registro(16).Replace("/", "") & "|" & datosCrias(1)
+                    paridera.Add(lineaSalida)
                 Catch ex As Exception
                     ' Exception messages are matched by text, so these strings must stay
                     ' identical to the ones thrown in BuscarCrias.
@@ -116,8 +116,8 @@ Public Class Garsanor
                         ' Without a log, the count is 0 and the date comes from field 2. The
                         ' 13 pipes equal the separator plus four empty "|||" slots from
                         ' BuscarCrias.
-                        ultimaPosicion = ultimaPosicion & "0|" & registro(2).Replace("/", "") & "|||||||||||||"
-                        paridera.Add(ultimaPosicion)
+                        lineaSalida = lineaSalida & "0|" & registro(2).Replace("/", "") & "|||||||||||||"
+                        paridera.Add(lineaSalida)
                     ElseIf ex.Message = "No puede haber 4 crías" Then
                         errorCrias = errorCrias & ";" & registro(0)
                     Else
@@ -136,19 +136,19 @@ Public Class Garsanor
             '-------------------------------------------------------------------------------------------
             If registro(24) = "S" Then
                 Try
-                    ultimaPosicion = ""
+                    lineaSalida = ""
                     ' Ewe deaths use the ear tag (field 1), not the bolo. Field 10 is sex,
                     ' field 11 species in upper case, field 17 the date.
-                    ultimaPosicion = registro(1) & "|"
-                    ultimaPosicion = ultimaPosicion & registro(10) & "|"
-                    ultimaPosicion = ultimaPosicion & registro(11).ToUpper & "|"
-                    ultimaPosicion = ultimaPosicion & registro(17).Replace("/", "") & "|"
+                    lineaSalida = registro(1) & "|"
+                    lineaSalida = lineaSalida & registro(10) & "|"
+                    lineaSalida = lineaSalida & registro(11).ToUpper & "|"
+                    lineaSalida = lineaSalida & registro(17).Replace("/", "") & "|"
                     ' An unknown cause throws. The catch below rethrows with the line number,
                     ' and because files are written only after the whole input is read, no
                     ' output file is produced.
-                    ultimaPosicion = ultimaPosicion & CausaMuerte(registro(18))
+                    lineaSalida = lineaSalida & CausaMuerte(registro(18))
 
-                    bajasOvejas.Add(ultimaPosicion)
+                    bajasOvejas.Add(lineaSalida)
                 Catch ex As Exception
                     Throw New Exception("Error en la causa de la baja." & vbCrLf & "Línea: " & contador)
                 End Try
@@ -156,62 +156,62 @@ Public Class Garsanor
             '-------------------------------------------------------------------------------------------
             'INICIO DE ALTAS
             If registro(25) = "S" Then
-                ultimaPosicion = ""
-                ultimaPosicion = ultimaPosicion & Bolo(registro(0)) & "|"
-                ultimaPosicion = ultimaPosicion & registro(19) & "|"
+                lineaSalida = ""
+                lineaSalida = lineaSalida & Bolo(registro(0)) & "|"
+                lineaSalida = lineaSalida & registro(19) & "|"
                 ' A "0" is appended to field 20, so "5" becomes "50". An empty field 20 leaves
                 ' the column empty.
                 If registro(20) <> "" Then
-                    ultimaPosicion = ultimaPosicion & registro(20) & "0|"
+                    lineaSalida = lineaSalida & registro(20) & "0|"
                 Else
-                    ultimaPosicion = ultimaPosicion & "|"
+                    lineaSalida = lineaSalida & "|"
                 End If
-                ultimaPosicion = ultimaPosicion & registro(21)
+                lineaSalida = lineaSalida & registro(21)
                 ' Additions are written to Reposición.txt under the header
                 ' BOLO|CROTAL|PUNTOS|OBSERVACIONES.
-                alta.Add(ultimaPosicion)
+                alta.Add(lineaSalida)
             End If
             'FIN DE ALTAS
             '-------------------------------------------------------------------------------------------
             'INICIO DE REPOSICIÓN
             If registro(27) = "S" Then
-                ultimaPosicion = ""
-                ultimaPosicion = ultimaPosicion & Bolo(registro(0)) & "|"
-                ultimaPosicion = ultimaPosicion & registro(1) & "|"
-                ultimaPosicion = ultimaPosicion & registro(2)
+                lineaSalida = ""
+                lineaSalida = lineaSalida & Bolo(registro(0)) & "|"
+                lineaSalida = lineaSalida & registro(1) & "|"
+                lineaSalida = lineaSalida & registro(2)
                 ' Replacements are written to Lista.txt.
-                reposicion.Add(ultimaPosicion)
+                reposicion.Add(lineaSalida)
             End If
             'FIN DE REPOSICIÓN
             '-------------------------------------------------------------------------------------------
             'INICIO DE BAJA DE CORDERO
             If registro(23) = "S" Then
-                ultimaPosicion = ""
-                ultimaPosicion = ultimaPosicion & Bolo(registro(0)) & "|"
-                ultimaPosicion = ultimaPosicion & registro(1) & "|"
+                lineaSalida = ""
+                lineaSalida = lineaSalida & Bolo(registro(0)) & "|"
+                lineaSalida = lineaSalida & registro(1) & "|"
                 Try
                     ' Only the first letter of field 10 is kept. An empty field throws and
                     ' leaves sex empty.
-                    ultimaPosicion = ultimaPosicion & registro(10).Chars(0) & "|"
+                    lineaSalida = lineaSalida & registro(10).Chars(0) & "|"
                 Catch ex As Exception
-                    ultimaPosicion = ultimaPosicion & "|"
+                    lineaSalida = lineaSalida & "|"
                 End Try
-                ultimaPosicion = ultimaPosicion & registro(11).ToUpper & "|"
-                ultimaPosicion = ultimaPosicion & registro(14) & "|"
-                ultimaPosicion = ultimaPosicion & registro(15).Replace("/", "")
+                lineaSalida = lineaSalida & registro(11).ToUpper & "|"
+                lineaSalida = lineaSalida & registro(14) & "|"
+                lineaSalida = lineaSalida & registro(15).Replace("/", "")
                 ' Lamb deaths from the records are written to Altas.txt under the header
                 ' ending in FECHAALTA.
-                bajasCorderos.Add(ultimaPosicion)
+                bajasCorderos.Add(lineaSalida)
             End If
             'FIN DE BAJA DE CORDERO
             '-------------------------------------------------------------------------------------------
 
             'LECTURA CONTINUA
             If registro(29) = "S" Then
-                ultimaPosicion = ""
+                lineaSalida = ""
                 ' Only the converted bolo is written for continuous readings.
-                ultimaPosicion = ultimaPosicion & Bolo(registro(0))
-                lecturaContinua.Add(ultimaPosicion)
+                lineaSalida = lineaSalida & Bolo(registro(0))
+                lecturaContinua.Add(lineaSalida)
             End If
             'FIN DE LECTURA CONTINUA
 
@@ -508,8 +508,7 @@ Public Class Garsanor
     Private Function CausaMuerte(ByVal aux As String) As String
         ' Case-insensitive. An unknown cause throws, and Convertir turns that into an error
         ' with the line number.
-        Dim aumx As String = aux.ToUpper
-        Select Case aumx
+        Select Case aux.ToUpper
             Case "MUERTE"
                 Return "A1 MUERTE"
             Case "ENFERMEDAD"
@@ -528,8 +527,7 @@ Public Class Garsanor
     Private Function BajaCordero(ByVal aux As String) As String
         ' Case-insensitive, and "DESCONOC." maps to "028 MUERTO". An unknown cause throws out
         ' of the export.
-        Dim aumx As String = aux.ToUpper
-        Select Case aumx
+        Select Case aux.ToUpper
             Case "DESCONOC."
                 Return "028 MUERTO"
             Case "ENFERMEDAD"
