@@ -14,9 +14,9 @@ Public Class ISAGAN
     Public Function Generar(ByVal origen As String) As Boolean
 
         Dim idioma As Integer
-        Dim debug As Integer
+        Dim contadorLineas As Integer
         idioma = 0
-        debug = 0
+        contadorLineas = 0
         Dim sr As System.IO.StreamReader = Nothing
         Try
             Dim wb As Object
@@ -27,10 +27,10 @@ Public Class ISAGAN
             Dim fila As Integer
             xl = CreateObject("Excel.Application")
             Dim wbs = xl.Workbooks()
-            Dim InvarianculturaInfo As System.Globalization.CultureInfo = New System.Globalization.CultureInfo("en-US")
+            Dim culturaEnUS As System.Globalization.CultureInfo = New System.Globalization.CultureInfo("en-US")
             ' Add is invoked with an en-US culture so Excel does not run it under the thread's
             ' regional settings.
-            wbs.GetType.InvokeMember("Add", System.Reflection.BindingFlags.InvokeMethod, Nothing, wbs, Nothing, InvarianculturaInfo)
+            wbs.GetType.InvokeMember("Add", System.Reflection.BindingFlags.InvokeMethod, Nothing, wbs, Nothing, culturaEnUS)
             sh = wbs(1).Worksheets(1)
             fila = 1
             ' Headers A to Z match field positions 0 to 25, since field n goes to column n + 1.
@@ -64,12 +64,12 @@ Public Class ISAGAN
 
 
             While Not sr.EndOfStream()
-                debug = debug + 1
+                contadorLineas = contadorLineas + 1
                 ' Every 10 lines the label is updated and messages are pumped so the form keeps
                 ' repainting during long files.
-                If debug Mod 10 = 0 Then
+                If contadorLineas Mod 10 = 0 Then
                     Application.DoEvents()
-                    padre.label1.Text = "Procesando línea : " & debug
+                    padre.label1.Text = "Procesando línea : " & contadorLineas
                 End If
                 lin = sr.ReadLine()
                 Dim caracteres As Char()
@@ -128,7 +128,7 @@ Public Class ISAGAN
             wb = Nothing
             xl = Nothing
             sr.Close()
-            padre.label1.Text = "Proceso finalizado con éxito." & "Líneas procesadas: " & debug
+            padre.label1.Text = "Proceso finalizado con éxito." & "Líneas procesadas: " & contadorLineas
             Return True
         Catch er As Exception
             If sr IsNot Nothing Then sr.Close()
