@@ -325,16 +325,13 @@ Public Class IsagriMelnoZo
     Private Function BuscarDatosMadre(ByVal fich As String, ByVal madre As String) As String
         Dim b As New IO.StreamReader(fich)
         Dim linea() As String
-        Dim respuesta As String
 
         Do While Not b.EndOfStream
 
             linea = b.ReadLine.Split(";")
             If linea(0) = madre Then
                 b.Close()
-                respuesta = (linea(3) & ";" & Especie(linea(4)) & ";" & linea(2))
-
-                Return respuesta
+                Return linea(3) & ";" & Especie(linea(4)) & ";" & linea(2)
             End If
         Loop
         b.Close()
