@@ -138,8 +138,7 @@ Public Class JALDEVIO3
                 If linea(5) = "" Then
                     'nada
                 Else
-                    Dim nuevalinea As String = "[" & linea(1) & "|" & cambiofecha(linea(5)) & "|" & Bajas(linea(3)) & "|" & linea(4) & "]"
-                    aSalida(cont) = nuevalinea
+                    aSalida(cont) = "[" & linea(1) & "|" & cambiofecha(linea(5)) & "|" & Bajas(linea(3)) & "|" & linea(4) & "]"
                     cont += 1
                 End If
             Next
@@ -222,57 +221,57 @@ Public Class JALDEVIO3
         aSalPartos(i) = "[CSWORK]"
         Dim baja As String() = BajasCorderos()
         'Guardamos los archivos
-        Dim aPartos As String() = New String(2) {}
-        Dim DestinoANTIGUO As String = iniaccess.INIRead(My.Application.Info.DirectoryPath & "\settings.ini", "GENERAL", "Destino", My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\Unitransfer\")
+        Dim aArchivos As String() = New String(2) {}
+        Dim carpetaDestino As String = iniaccess.INIRead(My.Application.Info.DirectoryPath & "\settings.ini", "GENERAL", "Destino", My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\Unitransfer\")
 
         'Constuimos el destino Final.
 
-        If DestinoANTIGUO.EndsWith("\") Then
-            DestinoANTIGUO = DestinoANTIGUO & "JALDEVIO\" & Now.ToString("dd-MM-yyyy") & "\"
+        If carpetaDestino.EndsWith("\") Then
+            carpetaDestino = carpetaDestino & "JALDEVIO\" & Now.ToString("dd-MM-yyyy") & "\"
         Else
-            DestinoANTIGUO = DestinoANTIGUO & "\JALDEVIO\" & Now.ToString("dd-MM-yyyy") & "\"
+            carpetaDestino = carpetaDestino & "\JALDEVIO\" & Now.ToString("dd-MM-yyyy") & "\"
         End If
 
         'Creamos la carpeta de destino.
-        If Not Directory.Exists(DestinoANTIGUO) Then
-            Directory.CreateDirectory(DestinoANTIGUO)
+        If Not Directory.Exists(carpetaDestino) Then
+            Directory.CreateDirectory(carpetaDestino)
         End If
 
         'Construimos la ruta Final.
-        Dim archivoNuevo As String = DestinoANTIGUO & "Partos.txt"
+        Dim archivoNuevo As String = carpetaDestino & "Partos.txt"
         Dim cont2 As Integer = 0
 
         Do While File.Exists(archivoNuevo)
             cont2 += 1
-            archivoNuevo = DestinoANTIGUO & "Partos (" & cont2 & ").txt"
+            archivoNuevo = carpetaDestino & "Partos (" & cont2 & ").txt"
         Loop
         'Insertamos la ruta en el array de los archivos a abrir
-        aPartos(0) = archivoNuevo
+        aArchivos(0) = archivoNuevo
         ' Trims the unused entries so the file ends at the [CSWORK] line.
         Array.Resize(aSalPartos, i + 1)
         File.WriteAllLines(archivoNuevo, aSalPartos)
 
 
-        archivoNuevo = DestinoANTIGUO & "Bajas.txt"
+        archivoNuevo = carpetaDestino & "Bajas.txt"
         cont2 = 0
         Do While File.Exists(archivoNuevo)
             cont2 += 1
-            archivoNuevo = DestinoANTIGUO & "Bajas (" & cont2 & ").txt"
+            archivoNuevo = carpetaDestino & "Bajas (" & cont2 & ").txt"
         Loop
         'Insertamos la ruta en el array de los archivos a abrir
-        aPartos(1) = archivoNuevo
+        aArchivos(1) = archivoNuevo
         Array.Resize(aSalBajas, lineasfinales + 1)
         File.WriteAllLines(archivoNuevo, aSalBajas)
 
 
-        archivoNuevo = DestinoANTIGUO & "Bajas Corderos.txt"
+        archivoNuevo = carpetaDestino & "Bajas Corderos.txt"
         cont2 = 0
         Do While File.Exists(archivoNuevo)
             cont2 += 1
-            archivoNuevo = DestinoANTIGUO & "Bajas Corderos (" & cont2 & ").txt"
+            archivoNuevo = carpetaDestino & "Bajas Corderos (" & cont2 & ").txt"
         Loop
         'Insertamos la ruta en el array de los archivos a abrir
-        aPartos(2) = archivoNuevo
+        aArchivos(2) = archivoNuevo
         ' When BajasCorderos returns Nothing, no file is written, so its Process.Start fails and
         ' the file is not counted in cont3.
         If baja Is Nothing Then
@@ -283,7 +282,7 @@ Public Class JALDEVIO3
 
         'Abrimos los archivos
         Dim cont3 As Integer = 0
-        For Each archivo As String In aPartos
+        For Each archivo As String In aArchivos
             Try
                 Process.Start(archivo)
                 cont3 += 1
