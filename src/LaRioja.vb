@@ -201,14 +201,14 @@ Public Class LaRioja
                 If fechaInscripcion.Length <> 8 Then
                     Throw New Exception("Error en la fecha de identificación")
                 End If
-                Dim miAlta As String = "["
-                miAlta &= bolo & "|"
-                miAlta &= fechaInscripcion & "|"
-                miAlta &= ues & "]"
+                Dim lineaCenso As String = "["
+                lineaCenso &= bolo & "|"
+                lineaCenso &= fechaInscripcion & "|"
+                lineaCenso &= ues & "]"
                 ' The bolo is matched as the first field of a record in the text built so far. Duplicates
                 ' within the table itself are all kept, since Censos2 joins the text only after this loop.
                 If Not miCenso.Contains("[" & bolo & "|") Then
-                    Censos2.Add(miAlta)
+                    Censos2.Add(lineaCenso)
                 End If
             Next
             For Each str As String In Censos2
@@ -227,19 +227,19 @@ Public Class LaRioja
         If Not IO.Directory.Exists(ruta_carpeta_destino) Then
             IO.Directory.CreateDirectory(ruta_carpeta_destino)
         End If
-        Dim nombreAltas As String = ruta_carpeta_destino & Now.ToString("dd-MM-yyyy") & " Censo.txt"
+        Dim nombreCenso As String = ruta_carpeta_destino & Now.ToString("dd-MM-yyyy") & " Censo.txt"
 
         Dim i As Integer = 0
-        While IO.File.Exists(nombreAltas)
+        While IO.File.Exists(nombreCenso)
             i += 1
-            nombreAltas = ruta_carpeta_destino & Now.ToString("dd-MM-yyyy") & " Censo(" & i & ").txt"
+            nombreCenso = ruta_carpeta_destino & Now.ToString("dd-MM-yyyy") & " Censo(" & i & ").txt"
         End While
 
         ' Lines are joined with CR LF, so "[W99]" plus "[W20]" split on CR gives 2 parts; one
         ' record gives 3.
         If miCenso.Split(vbCr).Length > 2 Then
-            IO.File.WriteAllText(nombreAltas, miCenso)
-            Process.Start(nombreAltas)
+            IO.File.WriteAllText(nombreCenso, miCenso)
+            Process.Start(nombreCenso)
         End If
 
         ' Counts every line read, including blank lines and skipped duplicates.
