@@ -24,10 +24,10 @@ Public Class Meldedor3
         Dim destino As String
         Dim G_registro() As String
         Dim G_confirmada As Boolean
-        Dim morstats() As String
+        Dim campos() As String
         Dim pos As Integer
         Dim ultimoAnterior As String
-        Dim nombre As String
+        Dim carpeta As String
 
 
         For fila = 0 To datos.Length - 1
@@ -44,61 +44,61 @@ Public Class Meldedor3
 
             ' Each line needs at least 21 ';'-separated fields, or the indexing below throws.
             ' Fields 2 and 3 are stored in swapped order.
-            morstats = datos(fila).Split(";")
-            G_registro(0) = morstats(0)     'Código
+            campos = datos(fila).Split(";")
+            G_registro(0) = campos(0)     'Código
             Try
-                G_registro(1) = DateTime.Parse(morstats(1)).ToString("dd/MM/yyyy")      'Nacimiento
+                G_registro(1) = DateTime.Parse(campos(1)).ToString("dd/MM/yyyy")      'Nacimiento
             Catch ex As Exception
-                G_registro(1) = morstats(1)
+                G_registro(1) = campos(1)
             End Try
-            G_registro(2) = morstats(3)     'Padre
-            G_registro(3) = morstats(2)     'Madre
-            G_registro(4) = morstats(4)     'Sexo
-            G_registro(5) = colorCrotal(morstats(5))     'Crotal
-            G_registro(6) = morstats(11)  'Secundario
-            G_registro(7) = morstats(6)     'Propiedad
-            G_registro(8) = morstats(7)     'Adquirido
-            G_registro(9) = ColorPadre(morstats(8))     'Padre
-            G_registro(10) = morstats(9)     'Partido
-            G_registro(11) = morstats(10)     'Cruzamiento
+            G_registro(2) = campos(3)     'Padre
+            G_registro(3) = campos(2)     'Madre
+            G_registro(4) = campos(4)     'Sexo
+            G_registro(5) = colorCrotal(campos(5))     'Crotal
+            G_registro(6) = campos(11)  'Secundario
+            G_registro(7) = campos(6)     'Propiedad
+            G_registro(8) = campos(7)     'Adquirido
+            G_registro(9) = ColorPadre(campos(8))     'Padre
+            G_registro(10) = campos(9)     'Partido
+            G_registro(11) = campos(10)     'Cruzamiento
             ' A calving date in field 18 is what makes a record confirmed. Its parse has no
             ' fallback, so a bad date stops the whole conversion. The same holds for fields 16 and
             ' 17.
-            If morstats(18) <> "" Then
+            If campos(18) <> "" Then
                 G_confirmada = True
-                G_registro(12) = DateTime.Parse(morstats(18)).ToString("dd/MM/yyyy")     'Parto
-                G_registro(13) = morstats(19)     'A.Parto
+                G_registro(12) = DateTime.Parse(campos(18)).ToString("dd/MM/yyyy")     'Parto
+                G_registro(13) = campos(19)     'A.Parto
             End If
             Try
-                G_registro(14) = DateTime.Parse(morstats(20)).ToString("dd/MM/yyyy")     'Gestación
+                G_registro(14) = DateTime.Parse(campos(20)).ToString("dd/MM/yyyy")     'Gestación
             Catch ex As Exception
-                G_registro(14) = morstats(20)
+                G_registro(14) = campos(20)
             End Try
             Try
-                G_registro(15) = DateTime.Parse(morstats(12)).ToString("dd/MM/yyyy")   'T1
+                G_registro(15) = DateTime.Parse(campos(12)).ToString("dd/MM/yyyy")   'T1
             Catch ex As Exception
-                G_registro(15) = morstats(12)
+                G_registro(15) = campos(12)
             End Try
             ' T3 is read only when T2 is present.
-            If morstats(13) <> "" Then
+            If campos(13) <> "" Then
                 Try
-                    G_registro(16) = DateTime.Parse(morstats(13)).ToString("dd/MM/yyyy")   'T2
+                    G_registro(16) = DateTime.Parse(campos(13)).ToString("dd/MM/yyyy")   'T2
                 Catch ex As Exception
-                    G_registro(16) = morstats(13)
+                    G_registro(16) = campos(13)
                 End Try
                 Try
-                    G_registro(17) = DateTime.Parse(morstats(14)).ToString("dd/MM/yyyy")   'T3
+                    G_registro(17) = DateTime.Parse(campos(14)).ToString("dd/MM/yyyy")   'T3
                 Catch ex As Exception
-                    G_registro(17) = morstats(14)
+                    G_registro(17) = campos(14)
                 End Try
             End If
             Try
-                G_registro(18) = DateTime.Parse(morstats(15)).ToString("dd/MM/yyyy")    'Palpación
+                G_registro(18) = DateTime.Parse(campos(15)).ToString("dd/MM/yyyy")    'Palpación
             Catch ex As Exception
-                G_registro(18) = morstats(15)
+                G_registro(18) = campos(15)
             End Try
-            If morstats(16) <> "" Then G_registro(19) = DateTime.Parse(morstats(16)).ToString("dd/MM/yyyy")   'Aborto
-            If morstats(17) <> "" Then G_registro(20) = DateTime.Parse(morstats(17)).ToString("dd/MM/yyyy")   'Baja
+            If campos(16) <> "" Then G_registro(19) = DateTime.Parse(campos(16)).ToString("dd/MM/yyyy")   'Aborto
+            If campos(17) <> "" Then G_registro(20) = DateTime.Parse(campos(17)).ToString("dd/MM/yyyy")   'Baja
 
             If G_confirmada Then
                 pos = 0
@@ -223,15 +223,15 @@ Public Class Meldedor3
             End With
         End If
 
-        nombre = iniaccess.INIRead(My.Application.Info.DirectoryPath & "\settings.ini", "General", "Destino", My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\Unitransfer")
-        If nombre.EndsWith("\") Then
-            nombre &= "Meldedor\"
+        carpeta = iniaccess.INIRead(My.Application.Info.DirectoryPath & "\settings.ini", "General", "Destino", My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\Unitransfer")
+        If carpeta.EndsWith("\") Then
+            carpeta &= "Meldedor\"
         Else
-            nombre &= "\Meldedor\"
+            carpeta &= "\Meldedor\"
         End If
-        If Not Directory.Exists(nombre) Then
+        If Not Directory.Exists(carpeta) Then
             Try
-                Directory.CreateDirectory(nombre)
+                Directory.CreateDirectory(carpeta)
             Catch ex As Exception
                 ' Excel is left visible with the unsaved workbook so the user can save it by hand.
                 excel.visible = True
@@ -242,12 +242,12 @@ Public Class Meldedor3
             End Try
         End If
 
-        destino = nombre & Now.ToString("dd_MM_yyyy") & ".xls"
+        destino = carpeta & Now.ToString("dd_MM_yyyy") & ".xls"
         Dim conter As Integer = 0
         ' A counter avoids overwriting an earlier run from the same day, e.g. 05_03_2024(1).xls.
         While IO.File.Exists(destino)
             conter += 1
-            destino = nombre & Now.ToString("dd_MM_yyyy") & "(" & conter & ")" & ".xls"
+            destino = carpeta & Now.ToString("dd_MM_yyyy") & "(" & conter & ")" & ".xls"
         End While
 
         Try
