@@ -127,16 +127,16 @@ Public Class Meldedor_NUEVO
             .TintAndShade = 0
             .Weight = 2
         End With
-        Dim settingsFile As String = INIAccess.INIRead(My.Application.Info.DirectoryPath & "\settings.ini", "General", "Destino", My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\Unitransfer")
-        If settingsFile.EndsWith("\") Then
-            settingsFile = settingsFile & "Meldedor\"
+        Dim carpetaDestino As String = INIAccess.INIRead(My.Application.Info.DirectoryPath & "\settings.ini", "General", "Destino", My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\Unitransfer")
+        If carpetaDestino.EndsWith("\") Then
+            carpetaDestino = carpetaDestino & "Meldedor\"
         Else
-            settingsFile = settingsFile & "\Meldedor\"
+            carpetaDestino = carpetaDestino & "\Meldedor\"
         End If
 
-        If Not System.IO.Directory.Exists(settingsFile) Then
+        If Not System.IO.Directory.Exists(carpetaDestino) Then
             Try
-                System.IO.Directory.CreateDirectory(settingsFile)
+                System.IO.Directory.CreateDirectory(carpetaDestino)
             Catch ex As Exception
                 ' Excel is shown and left running so the user can save the workbook by hand.
                 oExcel.visible = True
@@ -146,12 +146,12 @@ Public Class Meldedor_NUEVO
                 Return "Error al crear la carpeta de destino." & vbNewLine & "Guardar archivo manualmente."
             End Try
         End If
-        Dim fich As String = settingsFile & Now.ToString("dd_MM_yyyy") & ".xls"
+        Dim fich As String = carpetaDestino & Now.ToString("dd_MM_yyyy") & ".xls"
         Dim index As Integer = 0
         ' A numbered suffix keeps earlier files from being overwritten, as in dd_MM_yyyy(1).xls.
         While System.IO.File.Exists(fich)
             index += 1
-            fich = settingsFile & Now.ToString("dd_MM_yyyy") & "(" & index & ").xls"
+            fich = carpetaDestino & Now.ToString("dd_MM_yyyy") & "(" & index & ").xls"
         End While
 
         Try
