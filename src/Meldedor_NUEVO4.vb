@@ -232,9 +232,7 @@ Public Class Meldedor_NUEVO4
     ''' Inserts a dot after the first character, e.g. 1234 becomes 1.234; an empty value throws.
     ''' </summary>
     Private Function Año(ByVal Año_Nac As String) As String
-        Dim añoCompleto As String = Año_Nac.Substring(0, 1) & "." & Año_Nac.Substring(1)
-
-        Return añoCompleto
+        Return Año_Nac.Substring(0, 1) & "." & Año_Nac.Substring(1)
     End Function
 
 End Class
