@@ -1,8 +1,8 @@
-' Converters' outputs on good input where a one-line slip once gave a wrong result, each run from
+' Converters' outputs on good input, each run from
 ' the conversions window on a data file in the layout Form1 offers its label for.
 Imports NPOI.HSSF.UserModel
 
-Public Class ConversoresMendsTests
+Public Class ConversoresSalidasTests
 
     Private Const Chip As String = "10000000724000012345678"
     Private Const Chip2 As String = "10000000724000012345679"
