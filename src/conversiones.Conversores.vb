@@ -293,15 +293,13 @@ Partial Public Class conversiones
 
     Private Sub ContinuaAragon()
         Dim convAragonContinua As New convAragonContinua(Me)
-        Dim alerta As String = convAragonContinua.CrearFicheroAragon(origen)
-        Me.escribe_mensaje(alerta, Color.Blue)
+        Me.escribe_mensaje(convAragonContinua.CrearFicheroAragon(origen), Color.Blue)
     End Sub
     Private Sub FomentoAgricola()
         ' A failure while building or running ZenleRel is reported in red rather than thrown.
         Try
             Dim ZenleRel As New ZenleRel(Me)
-            Dim mensj As String = ZenleRel.Convertir(origen)
-            escribe_mensaje(mensj, Color.Blue)
+            escribe_mensaje(ZenleRel.Convertir(origen), Color.Blue)
         Catch ex As Exception
             escribe_mensaje(ex.Message, Color.Red)
         End Try
