@@ -89,6 +89,6 @@ Friend Class Cordero
 
     Public Overrides Function ToString() As String
         ' The leading '|' makes each lamb append exactly three fields after the previous one.
-        Return "|" & TipoNac.Substring(0) & "|" & Crotal & "|" & Sexo
+        Return "|" & TipoNac & "|" & Crotal & "|" & Sexo
     End Function
 End Class
