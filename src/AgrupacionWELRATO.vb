@@ -32,7 +32,7 @@ Public Class AgrupacionWELRATO
         End While
 
         Dim lineas As String() = IO.File.ReadAllLines(ruta)
-        Dim lineaslog As String() = IO.File.ReadAllLines(Strings.Replace(ruta, ".txt", " log.txt", 1, -1, CompareMethod.Text))
+        Dim lineaslog As String() = IO.File.ReadAllLines(RutaDelLog(ruta))
 
         'saco todos los datos
         Dim matriz(lineas.Length * 4, 6) As String

@@ -50,7 +50,7 @@ Public Class AgrupacionWELRATO2
         ' The log file must sit beside the main file with " log" before the extension, e.g.
         ' partos.txt becomes "partos log.txt". Every ".txt" in the path is replaced, not only the
         ' last.
-        Dim lineas_log() As String = System.IO.File.ReadAllLines(Strings.Replace(ruta, ".txt", " log.txt", 1, -1, CompareMethod.Text))
+        Dim lineas_log() As String = System.IO.File.ReadAllLines(RutaDelLog(ruta))
         ' Upper bounds are inclusive, so this gives Length + 1 rows: row 0 holds headers and rows
         ' 1..Length hold data.
         Dim datos(lineas.Length, 12) As String

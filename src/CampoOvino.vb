@@ -29,7 +29,7 @@ Public Class CampoOvino
         Dim lineas() As String = System.IO.File.ReadAllLines(Origen)
         ' The log path is Origen with every ".txt" replaced by " log.txt". For example,
         ' "c:\datos\finca.txt" becomes "c:\datos\finca log.txt".
-        Dim lineas2() As String = System.IO.File.ReadAllLines(Strings.Replace(Origen, ".txt", " log.txt", 1, -1, CompareMethod.Text))
+        Dim lineas2() As String = System.IO.File.ReadAllLines(RutaDelLog(Origen))
         'variables para las listas
         Dim ListaParideras As New List(Of String)
         Dim ListaAltas As New List(Of String)
@@ -213,7 +213,7 @@ Public Class CampoOvino
         Dim Contador As Integer = 0
         ' Reads the log again from disk on every call, so each call sees the file as it is at that
         ' moment.
-        Dim lineas2() As String = System.IO.File.ReadAllLines(Strings.Replace(Origen, ".txt", " log.txt", 1, -1, CompareMethod.Text))
+        Dim lineas2() As String = System.IO.File.ReadAllLines(RutaDelLog(Origen))
 
         For Each Linea As String In lineas2
             Dim elementos() As String = Linea.Split(";")

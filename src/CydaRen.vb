@@ -140,7 +140,7 @@ Public Class CydaRen
         ' The array gets one row per log line, plus the header row. The log path is the input path
         ' with ".txt" replaced by " log.txt", so "partos.txt" reads "partos log.txt".
         ' Unlike BuscaCorderos, this read throws if the log is missing.
-        Dim SALIDA(IO.File.ReadAllLines(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text)).Length(), 7) As String
+        Dim SALIDA(IO.File.ReadAllLines(RutaDelLog(origen)).Length(), 7) As String
 
 
         Dim R As Integer = 0
@@ -227,7 +227,7 @@ Public Class CydaRen
     Public Function Partos(ByVal origen As String) As Boolean
         Dim lineas() As String
         lineas = IO.File.ReadAllLines(origen)
-        Dim SALIDA(IO.File.ReadAllLines(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text)).Length(), 6) As String
+        Dim SALIDA(IO.File.ReadAllLines(RutaDelLog(origen)).Length(), 6) As String
 
 
         Dim R As Integer = 0
@@ -307,10 +307,10 @@ Public Class CydaRen
     Private Function BuscaCorderos(ByVal archivo As String, ByVal madre As String) As String()
         Dim SALIDA(0) As String
         Dim enc As Boolean = False, C As Integer = 0
-        If IO.File.Exists(Strings.Replace(archivo, ".txt", " log.txt", 1, -1, CompareMethod.Text)) Then
+        If IO.File.Exists(RutaDelLog(archivo)) Then
 
 
-            For Each li As String In IO.File.ReadAllLines(Strings.Replace(archivo, ".txt", " log.txt", 1, -1, CompareMethod.Text))
+            For Each li As String In IO.File.ReadAllLines(RutaDelLog(archivo))
 
                 If li.Split(";")(0) = madre Then
                     enc = True

@@ -202,7 +202,7 @@ Public Class DorratorCarne
 
         ' "datos.txt" becomes "datos log.txt". Every ".txt" in the path is replaced, not just the
         ' extension.
-        Dim lineas() As String = File.ReadAllLines(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text))
+        Dim lineas() As String = File.ReadAllLines(RutaDelLog(origen))
         Dim lineasBajasCorderos(0) As String
         lineasBajasCorderos(0) = "CROTAL;SEXO;CAUSA;FECHA"
 
@@ -226,7 +226,7 @@ Public Class DorratorCarne
 
     Private Function BuscaManejoCorderos()
 
-        Dim lineas() As String = File.ReadAllLines(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text))
+        Dim lineas() As String = File.ReadAllLines(RutaDelLog(origen))
         Dim lineasManejo(0) As String
         lineasManejo(0) = "CROTAL;MOTIVO;OBSERVACIONES;FECHA"
 
@@ -251,7 +251,7 @@ Public Class DorratorCarne
 
         ' Rereads the log for every birth row. Matches on the raw EID in field 0, not on the
         ' prefixed code.
-        Dim lineas() As String = File.ReadAllLines(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text))
+        Dim lineas() As String = File.ReadAllLines(RutaDelLog(origen))
         Dim hijos As String = ""
         Dim contador As Integer = 0
 

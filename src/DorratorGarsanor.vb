@@ -216,7 +216,7 @@ Public Class DorratorGarsanor
             ' "flock.txt" becomes "flock log.txt", and every ".txt" in the path is replaced. Log
             ' lines with fewer than 8 fields are skipped. On any other failure the rows gathered
             ' so far are returned, which is at least the header.
-            Dim cotevelog() As String = IO.File.ReadAllLines(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text))
+            Dim cotevelog() As String = IO.File.ReadAllLines(RutaDelLog(origen))
 
             For Each l In cotevelog
                 Dim arrLinea() As String = l.Split(";")
@@ -239,7 +239,7 @@ Public Class DorratorGarsanor
 
             ' Same log file and failure rule as BuscaBajasCorderos; lines with fewer than 11
             ' fields are skipped.
-            Dim cotevelog() As String = IO.File.ReadAllLines(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text))
+            Dim cotevelog() As String = IO.File.ReadAllLines(RutaDelLog(origen))
 
             For Each l In cotevelog
                 Dim arrLinea() As String = l.Split(";")
@@ -257,7 +257,7 @@ Public Class DorratorGarsanor
     Private Function buscaPartos(ByVal madre As String) As String()
         ' The log is read again for every lambing row and there is no Try here, so a missing log
         ' file makes CrearArchivo throw.
-        Dim cotevelog() As String = IO.File.ReadAllLines(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text))
+        Dim cotevelog() As String = IO.File.ReadAllLines(RutaDelLog(origen))
         Dim arrRetorno(1) As String
         Dim cuenta As Integer = 0
         arrRetorno(0) = ""

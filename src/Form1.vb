@@ -71,10 +71,9 @@ Partial Public Class Form1
                     lista_conversores.Add("Guia Cebadero CYL")
                     contador += 1
                     ' The companion log has the same name with " log" inserted before the
-                    ' extension, e.g. "lote1.txt" becomes "lote1 log.txt". Replace is
-                    ' case-sensitive and rewrites every ".txt" in the name, so only the lowercase
-                    ' form is changed.
-                    Dim fichero_correspondiente As String = carpetaDatos & "\" & Strings.Replace(LDatos.SelectedItems(0).Text, ".txt", " log.txt", 1, -1, CompareMethod.Text)
+                    ' extension, e.g. "lote1.txt" becomes "lote1 log.txt" (RutaDelLog, which
+                    ' ignores the case of ".txt").
+                    Dim fichero_correspondiente As String = carpetaDatos & "\" & RutaDelLog(LDatos.SelectedItems(0).Text)
                     ' The log-based entries are offered only when that file exists. A missing log
                     ' is not an error; it only narrows the list.
                     If System.IO.File.Exists(fichero_correspondiente) Then
@@ -194,7 +193,7 @@ Partial Public Class Form1
                 ' The log lookup sits outside the field-count check. The two log-based Aragón
                 ' entries are added whenever the regex matches and the log exists, even if the
                 ' line has a different number of fields.
-                Dim fichero_correspondiente As String = carpetaDatos & "\" & Microsoft.VisualBasic.Strings.Replace(LDatos.SelectedItems(0).Text, ".txt", " log.txt", 1, -1, Microsoft.VisualBasic.CompareMethod.Text)
+                Dim fichero_correspondiente As String = carpetaDatos & "\" & RutaDelLog(LDatos.SelectedItems(0).Text)
                 If System.IO.File.Exists(fichero_correspondiente) Then
                     lista_conversores.Add("Aragón (Animales presentes)")
                     contador += 1
@@ -336,7 +335,7 @@ Partial Public Class Form1
                     lista_conversores.Add("Recenso CLM (+ Identificación) ")
                     contador += 1
 
-                    Dim fichero_correspondiente As String = carpetaDatos & "\" & Strings.Replace(LDatos.SelectedItems(0).Text, ".txt", " log.txt", 1, -1, CompareMethod.Text)
+                    Dim fichero_correspondiente As String = carpetaDatos & "\" & RutaDelLog(LDatos.SelectedItems(0).Text)
                     If System.IO.File.Exists(fichero_correspondiente) Then
                         ' This log pattern is anchored with ^ and ends in "$". Splitting it on ";"
                         ' gives 19 pieces, the last being "$", so a log line must have exactly 18
@@ -429,7 +428,7 @@ Partial Public Class Form1
                     lista_conversores.Add("Guia Cebadero CLM")
                     contador += 1
 
-                    Dim fichero_correspondiente As String = carpetaDatos & "\" & Strings.Replace(LDatos.SelectedItems(0).Text, ".txt", " log.txt", 1, -1, CompareMethod.Text)
+                    Dim fichero_correspondiente As String = carpetaDatos & "\" & RutaDelLog(LDatos.SelectedItems(0).Text)
                     If System.IO.File.Exists(fichero_correspondiente) Then
                         cabecera = "^\w{0,15};\d{0,1};\d{1,4};\d{1,4};\w{2};\w{2,6};\w{0,1};\d{12};\w{0,1};\w{0,10};\w{0,10};(\w\W){0,3};([0-9]{2}/[0-9]{2}/[0-9]{4}){0,1};([0-9]{2}:[0-9]{2}:[0-9]{2}){0,1};\d|\.{0,3};\d|\.{0,3};\w{0,10};([0-9]{2}:[0-9]{2}:[0-9]{2}){0,1};$"
                         Dim cabeceralog As String
@@ -567,7 +566,7 @@ Partial Public Class Form1
 
                     ' The quick-read entry is offered only when a companion log exists next to the
                     ' file.
-                    Dim fichero_correspondiente As String = carpetaDatos & "\" & Strings.Replace(LDatos.SelectedItems(0).Text, ".txt", " log.txt", 1, -1, CompareMethod.Text)
+                    Dim fichero_correspondiente As String = carpetaDatos & "\" & RutaDelLog(LDatos.SelectedItems(0).Text)
                     If System.IO.File.Exists(fichero_correspondiente) Then
                         lista_conversores.Add("Extremadura (Lectura rápida)")
                         contador += 1
@@ -587,7 +586,7 @@ Partial Public Class Form1
                     lista_conversores.Add("Identificación Extremadura ")
                     contador += 1
 
-                    Dim fichero_correspondiente As String = carpetaDatos & "\" & Strings.Replace(LDatos.SelectedItems(0).Text, ".txt", " log.txt", 1, -1, CompareMethod.Text)
+                    Dim fichero_correspondiente As String = carpetaDatos & "\" & RutaDelLog(LDatos.SelectedItems(0).Text)
                     If System.IO.File.Exists(fichero_correspondiente) Then
                         lista_conversores.Add("Extremadura (Lectura rápida)")
                         contador += 1
@@ -839,7 +838,7 @@ Partial Public Class Form1
 
                     ' Here the log entries sit inside the field-count check, so they need both a
                     ' matching layout and an existing log.
-                    Dim fichero_correspondiente As String = carpetaDatos & "\" & Strings.Replace(LDatos.SelectedItems(0).Text, ".txt", " log.txt", 1, -1, CompareMethod.Text)
+                    Dim fichero_correspondiente As String = carpetaDatos & "\" & RutaDelLog(LDatos.SelectedItems(0).Text)
                     If System.IO.File.Exists(fichero_correspondiente) Then
                         lista_conversores.Add("Aragón (LOG)")
                         contador += 1
@@ -1231,7 +1230,7 @@ Partial Public Class Form1
                 ' As in the Aragón block, the log checks run whenever the regex matches, outside
                 ' the field-count check. The two log layouts, with 18 and 20 semicolons, are
                 ' tested independently of each other.
-                Dim fichero_correspondiente As String = carpetaDatos & "\" & Strings.Replace(LDatos.SelectedItems(0).Text, ".txt", " log.txt", 1, -1, CompareMethod.Text)
+                Dim fichero_correspondiente As String = carpetaDatos & "\" & RutaDelLog(LDatos.SelectedItems(0).Text)
                 If System.IO.File.Exists(fichero_correspondiente) Then
                     Dim lineas_log() As String
                     ' Only element 0 is used. An empty log is read as a single empty line.
@@ -1275,7 +1274,7 @@ Partial Public Class Form1
                     lista_conversores.Add("RIIAOC (C. Valenciana)")
                     contador += 1
                 End If
-                Dim fichero_correspondiente As String = carpetaDatos & "\" & Strings.Replace(LDatos.SelectedItems(0).Text, ".txt", " log.txt", 1, -1, CompareMethod.Text)
+                Dim fichero_correspondiente As String = carpetaDatos & "\" & RutaDelLog(LDatos.SelectedItems(0).Text)
                 If System.IO.File.Exists(fichero_correspondiente) Then
                     Dim lineas_log() As String
                     lineas_log = System.IO.File.ReadAllLines(fichero_correspondiente)
@@ -1417,7 +1416,7 @@ Partial Public Class Form1
                     contador += 1
 
                     ' The Partos entries need both the count match and an existing log.
-                    Dim fichero_correspondiente As String = carpetaDatos & "\" & Strings.Replace(LDatos.SelectedItems(0).Text, ".txt", " log.txt", 1, -1, CompareMethod.Text)
+                    Dim fichero_correspondiente As String = carpetaDatos & "\" & RutaDelLog(LDatos.SelectedItems(0).Text)
                     If System.IO.File.Exists(fichero_correspondiente) Then
                         lista_conversores.Add("CydaRen (Partos)")
                         contador += 1
@@ -1558,7 +1557,7 @@ Partial Public Class Form1
                 If cabecera.Split(";").Length = primeralinea.Split(";").Length Then
                     lista_conversores.Add("La Rioja (Altas)")
 
-                    Dim fichero_correspondiente As String = carpetaDatos & "\" & Strings.Replace(LDatos.SelectedItems(0).Text, ".txt", " log.txt", 1, -1, CompareMethod.Text)
+                    Dim fichero_correspondiente As String = carpetaDatos & "\" & RutaDelLog(LDatos.SelectedItems(0).Text)
 
                     ' This single-line If covers only the Censo entry. "La Rioja (Censo + Altas)"
                     ' on the next line is added whether or not the log exists.

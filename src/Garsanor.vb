@@ -348,12 +348,12 @@ Public Class Garsanor
         End If
 
         ' BAJAS DE CORDEROS DEL LOG
-        If File.Exists(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text)) Then
+        If File.Exists(RutaDelLog(origen)) Then
             tareas = tareas + 1
             ' This writes to the same folder chosen above.
             destinoBajasCorderos = destino
             Try
-                FicheroBajasCorderos(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text))
+                FicheroBajasCorderos(RutaDelLog(origen))
             Finally
                 destinoBajasCorderos = ""
             End Try
@@ -588,7 +588,7 @@ Public Class Garsanor
     Private Function BuscarCrias(ByVal madre As String, ByVal origen As String) As String()
         Dim aux As String = ""
         Dim contador As Integer = 0
-        Dim nombreFichero As String = Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text)
+        Dim nombreFichero As String = RutaDelLog(origen)
         If Not IO.File.Exists(nombreFichero) Then
             Throw New Exception("No hay log")
         End If

@@ -93,7 +93,7 @@ Public Class IsagriMelnoZo
 
         ' The log path is the export path with ".txt" replaced by " log.txt". For example,
         ' export.txt becomes export log.txt.
-        fichero_log = Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text)
+        fichero_log = RutaDelLog(origen)
         If IO.File.Exists(fichero_log) Then
 
             Dim ListaNovillosOvino As New ArrayList

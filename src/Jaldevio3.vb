@@ -93,7 +93,7 @@ Public Class JALDEVIO3
         Dim datos(4) As String
         Dim cont As Integer = 0
         Try
-            Dim Todo = File.ReadAllLines(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text))
+            Dim Todo = File.ReadAllLines(RutaDelLog(origen))
             For Each linea In Todo
                 Dim aux = linea.Split(";")
                 If aux(0) = madre Then
@@ -126,7 +126,7 @@ Public Class JALDEVIO3
     End Function
     Private Function BajasCorderos() As String()
         Try
-            Dim aEntrada As String() = File.ReadAllLines(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text))
+            Dim aEntrada As String() = File.ReadAllLines(RutaDelLog(origen))
             Dim aSalida As String()
             ReDim aSalida(aEntrada.Length + 2)
             Dim cont As Integer = 1

@@ -282,7 +282,7 @@ Public Class OvinoGardenix
     ''' e.g. "C:\DATOS\P.txt" becomes "C:\DATOS\P log.txt".
     ''' </summary>
     Public Function Partos(ByVal origen As String) As Boolean
-        If Not File.Exists(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text)) Then
+        If Not File.Exists(RutaDelLog(origen)) Then
             Throw New Exception("Falta el archivo de corderos")
         End If
         Dim lineasOri() As String = File.ReadAllLines(origen)
@@ -301,7 +301,7 @@ Public Class OvinoGardenix
             ' least eleven ';' fields.
             If Not fechaParto.Trim() = "" Then
                 contador += 1
-                Dim corderos() As String = BuscarCorderos(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text), bolo)
+                Dim corderos() As String = BuscarCorderos(RutaDelLog(origen), bolo)
                 ' Up to three lambs with four fields each. Missing lambs leave Nothing, which
                 ' concatenates as empty fields.
                 escritos &= "[" & bolo & "|" & fechaParto & "|" & estadoUbre & "|" & corderos(0) & "|" & corderos(1) & "|" & _

@@ -227,7 +227,7 @@ Partial Public Class conversiones
         Dim archivo As String
         'Corregimos en el fichero origen
         If tipoError.EndsWith("3") Then
-            archivo = Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text)
+            archivo = RutaDelLog(origen)
         Else
             archivo = origen
         End If
@@ -304,7 +304,7 @@ Partial Public Class conversiones
         Dim archivo As String
         'Corregimos en el fichero origen
         If tipoError.EndsWith("3") Then
-            archivo = Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text)
+            archivo = RutaDelLog(origen)
         Else
             archivo = origen
         End If

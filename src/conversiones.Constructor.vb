@@ -119,7 +119,7 @@ Partial Public Class conversiones
     ''' the table, 3 Censo from the selected log itself.
     ''' </summary>
     Private Sub LaRioja(ByVal tipo As Integer)
-        Dim log As String = Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text)
+        Dim log As String = RutaDelLog(origen)
         Dim miRioja As LaRioja
         Dim bRes As Boolean
         Try
@@ -207,7 +207,7 @@ Partial Public Class conversiones
 #Region "CLM"
     ' The selected file, or with esLog the " log.txt" file beside it.
     Private Function OrigenCLM(ByVal esLog As Boolean) As String
-        Return If(esLog, Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text), origen)
+        Return If(esLog, RutaDelLog(origen), origen)
     End Function
 
     ''' <summary>

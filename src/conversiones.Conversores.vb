@@ -258,7 +258,7 @@ Partial Public Class conversiones
                 ' When the list holds the "Aragón (Id. Oficial)" entry, the log beside the source
                 ' is read instead. For example "C:\datos\censo.txt" becomes "C:\datos\censo
                 ' log.txt". Replace acts on every ".txt" in the path.
-                logTxt = Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text)
+                logTxt = RutaDelLog(origen)
                 Exit For
             End If
         Next
@@ -275,7 +275,7 @@ Partial Public Class conversiones
         Dim logTxt As String = origen
         For Each item As ListViewItem In Me.L_conversores.Items
             If item.Text = "Aragón (Id. Oficial)" Then
-                logTxt = Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text)
+                logTxt = RutaDelLog(origen)
                 Exit For
             End If
         Next
@@ -681,7 +681,7 @@ Partial Public Class conversiones
         ' With esLog the " log.txt" file beside the source is converted. For example "lote.txt"
         ' becomes "lote log.txt".
         If esLog Then
-            fichero = Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text)
+            fichero = RutaDelLog(origen)
         End If
         alerta = crearCyL.GenerarXML_Cebadero(fichero)
         If alerta.StartsWith("El proceso") Then

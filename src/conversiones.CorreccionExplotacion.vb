@@ -269,8 +269,8 @@ Partial Public Class conversiones
                 Dim NumExplo As String = numExplotacin
                 ' This branch edits the sibling log file, so "data.txt" becomes "data log.txt".
                 ' Replace changes every ".txt" in the path, not only the extension.
-                Dim sr As New StreamReader(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text))
-                Dim sw As New StreamWriter(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text) & "_")
+                Dim sr As New StreamReader(RutaDelLog(origen))
+                Dim sw As New StreamWriter(RutaDelLog(origen) & "_")
                 Dim linea As String
                 Dim ItemListado As Integer = Nothing
                 Dim ItemLetra As Integer = Nothing
@@ -315,8 +315,8 @@ Partial Public Class conversiones
                 End While
                 sr.Close()
                 sw.Close()
-                Kill(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text))
-                Rename(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text) & "_", Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text))
+                Kill(RutaDelLog(origen))
+                Rename(RutaDelLog(origen) & "_", RutaDelLog(origen))
                 tipoError = ""
                 escribe_mensaje("Se ha corregido el número de explotación. Se iniciará de nuevo el proceso...", Color.Blue)
                 tipoError = ""

@@ -21,7 +21,7 @@ Partial Public Class conversiones
         ' A tipoError ending in "3" selects the log variant of the export, so
         ' "C:\datos\muestras.txt" is read as "C:\datos\muestras log.txt".
         If tipoError.EndsWith("3") Then
-            ficheroOrigen = Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text)
+            ficheroOrigen = RutaDelLog(origen)
         Else
             ficheroOrigen = origen
         End If

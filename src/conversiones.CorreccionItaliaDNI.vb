@@ -426,7 +426,7 @@ Partial Public Class conversiones
         If tipoError = "Explo_CLMS" Then
             origenAux = origen
         ElseIf tipoError = "Explo_CLMSL" Then
-            origenAux = Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text)
+            origenAux = RutaDelLog(origen)
         End If
         ' The whole file is held in memory and written back after the original is deleted.
         Dim ArchivoCorregido() As String = IO.File.ReadAllLines(origenAux)

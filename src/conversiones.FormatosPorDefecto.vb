@@ -649,7 +649,7 @@ Partial Public Class conversiones
         Dim Aragon As New convAragon(Me)
         ' Reads the " log.txt" sibling, e.g. "datos.txt" becomes "datos log.txt". The error codes
         ' end in 3 to keep them apart from the plain conversion's codes.
-        Dim Informacion As String = Aragon.CrearFicheroAragon(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text), SoloNUevos)
+        Dim Informacion As String = Aragon.CrearFicheroAragon(RutaDelLog(origen), SoloNUevos)
         If Informacion.StartsWith("El proceso") Then
             escribe_mensaje(Informacion, Color.Blue)
         Else

@@ -22,9 +22,8 @@ Partial Public Class conversiones
     Dim origenCLM As String = origen
 
         If esLog Then
-            ' String.Replace is case-sensitive: only a lowercase ".txt" is rewritten, e.g. "a.txt"
-            ' becomes "a log.txt".
-            origenCLM = Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text)
+            ' "a.txt" (or "a.TXT") becomes "a log.txt".
+            origenCLM = RutaDelLog(origen)
         End If
 
         miCLM = New CLM_Saneamiento4(Me, origenCLM)
@@ -60,7 +59,7 @@ Partial Public Class conversiones
     Dim Ruta As String = origen
 
         If log Then
-            Ruta = Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text)
+            Ruta = RutaDelLog(origen)
         End If
 
         miExtremadura = New Extremadura(Me)
@@ -181,7 +180,7 @@ Partial Public Class conversiones
         If origen.ToUpper.EndsWith(" LOG.TXT") Then
             archivoLog = origen
         Else
-            archivoLog = Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text)
+            archivoLog = RutaDelLog(origen)
         End If
 
         Try
@@ -562,7 +561,7 @@ Partial Public Class conversiones
     Private Sub ExplotacionCValencianaLOG()
     Dim miIiaoc As New RIIAOC(Me)
 
-        If miIiaoc.LibroExplotacion(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text)) Then
+        If miIiaoc.LibroExplotacion(RutaDelLog(origen)) Then
             escribe_mensaje(miIiaoc.getResultado, Color.Blue)
         Else
             escribe_mensaje(miIiaoc.getResultado, Color.Red)
@@ -582,7 +581,7 @@ Partial Public Class conversiones
     Private Sub SaneamientoCValencianaLOG()
     Dim miIiaoc As New RIIAOC(Me)
 
-        If miIiaoc.Saneamiento(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text)) Then
+        If miIiaoc.Saneamiento(RutaDelLog(origen)) Then
             escribe_mensaje(miIiaoc.getResultado, Color.Blue)
         Else
             escribe_mensaje(miIiaoc.getResultado, Color.Red)
@@ -629,13 +628,13 @@ Partial Public Class conversiones
     Dim miIiaoc As New RIIAOC(Me)
 
         If Not nuevo Then
-            If miIiaoc.Lectura(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text)) Then
+            If miIiaoc.Lectura(RutaDelLog(origen)) Then
                 escribe_mensaje(miIiaoc.getResultado, Color.Blue)
             Else
                 escribe_mensaje(miIiaoc.getResultado, Color.Red)
             End If
         Else
-            If miIiaoc.LecturaNuevo(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text)) Then
+            If miIiaoc.LecturaNuevo(RutaDelLog(origen)) Then
                 escribe_mensaje(miIiaoc.getResultado, Color.Blue)
             Else
                 escribe_mensaje(miIiaoc.getResultado, Color.Red)
@@ -657,7 +656,7 @@ Partial Public Class conversiones
     Private Sub EcografiasDramerix(ByVal esLog As Boolean)
     Dim miIiaoc As New RIIAOC(Me)
         If Not esLog Then
-            If miIiaoc.EcografiasDramerix(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text)) Then
+            If miIiaoc.EcografiasDramerix(RutaDelLog(origen)) Then
                 escribe_mensaje(miIiaoc.getResultado, Color.Blue)
             Else
                 escribe_mensaje(miIiaoc.getResultado, Color.Red)
@@ -696,8 +695,8 @@ Partial Public Class conversiones
         Next
 
         ' The log is the same path with ".txt" replaced by " log.txt", as detection names it.
-        If IO.File.Exists(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text)) Then
-            Dim contenidoLog() As String = File.ReadAllLines(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text))
+        If IO.File.Exists(RutaDelLog(origen)) Then
+            Dim contenidoLog() As String = File.ReadAllLines(RutaDelLog(origen))
             ' Length + 1 slots exactly: header at 0, records at 1 to Length.
             Array.Resize(log, contenidoLog.Length + 1)
             log(0) = "LEID;TIPO_NACIMIENTO;CROTAL;SEXO;FECHA_PARTO;HORA_PARTO;"

@@ -179,7 +179,7 @@ Partial Public Class conversiones
         ' matching line sends the converter to the sibling log file, e.g. "partos.txt" becomes
         ' "partos log.txt". Every ".txt" in the path is replaced, not only the extension.
         If MiRegExp.MatchRegex(LineaRef, formato) Then
-            ficheroEscogido = Microsoft.VisualBasic.Strings.Replace(origen, ".txt", " log.txt", 1, -1, Microsoft.VisualBasic.CompareMethod.Text)
+            ficheroEscogido = RutaDelLog(origen)
         Else
             ficheroEscogido = origen
         End If

@@ -64,7 +64,7 @@ Public Class Gallebex
         log = Nothing
 
         ' Example: "C:\in\data.txt" becomes "C:\in\data log.txt".
-        Dim logsanea As String = Strings.Replace(ruta, ".txt", " log.txt", 1, -1, CompareMethod.Text)
+        Dim logsanea As String = RutaDelLog(ruta)
         If System.IO.File.Exists(logsanea) Then
             log = System.IO.File.ReadAllLines(logsanea)
             Dim logsaneatabla(log.Length, 5) As String
@@ -178,7 +178,7 @@ Public Class Gallebex
 
         log = Nothing
 
-        Dim logsanea As String = Strings.Replace(ruta, ".txt", " log.txt", 1, -1, CompareMethod.Text)
+        Dim logsanea As String = RutaDelLog(ruta)
         If System.IO.File.Exists(logsanea) Then
             log = System.IO.File.ReadAllLines(logsanea)
             Dim logsaneatabla(log.Length, 5) As String

@@ -94,7 +94,7 @@ Public Class JALDEVIO
         Dim abortos(4) As String
         Dim x = 0
         Try
-            Dim lineas() = System.IO.File.ReadAllLines(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text))
+            Dim lineas() = System.IO.File.ReadAllLines(RutaDelLog(origen))
 
             For Each linea In lineas
                 Dim trozos = linea.Split(";")
@@ -125,7 +125,7 @@ Public Class JALDEVIO
     ''' with a removal date in field 5 are kept.
     ''' </summary>
     Private Function BajasCorderos() As String()
-        Dim lineas() = System.IO.File.ReadAllLines(Strings.Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text))
+        Dim lineas() = System.IO.File.ReadAllLines(RutaDelLog(origen))
         ' Leaves room for the header, one entry per log line and the "[CSWORK]" footer. The resize
         ' below trims the unused slots.
         Dim listaBajas(lineas.Length + 2) As String

@@ -52,7 +52,7 @@ Public Class VALVILIA
         Dim lineas() As String = System.IO.File.ReadAllLines(origen)
         ' The lamb log sits beside the source with " log" before ".txt", for example "partos.txt"
         ' and "partos log.txt". It must exist.
-        Dim lineasLog() As String = System.IO.File.ReadAllLines(Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text))
+        Dim lineasLog() As String = System.IO.File.ReadAllLines(RutaDelLog(origen))
 
         Dim RegistrosPartos As New ArrayList
         Dim RegistrosBajas As New ArrayList
@@ -238,7 +238,7 @@ Public Class VALVILIA
         End Try
 
         Dim lineas() As String = System.IO.File.ReadAllLines(origen)
-        Dim lineasLog() As String = System.IO.File.ReadAllLines(Replace(origen, ".txt", " log.txt", 1, -1, CompareMethod.Text))
+        Dim lineasLog() As String = System.IO.File.ReadAllLines(RutaDelLog(origen))
 
         Dim RegistrosPartos As New ArrayList
         Dim RegistrosBajas As New ArrayList

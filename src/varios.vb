@@ -449,4 +449,12 @@ Module varios
         Return fichero
     End Function
 
+    ''' <summary>
+    ''' The companion log of a data file: every ".txt" in the path, in any case, becomes " log.txt",
+    ''' so "lote1.txt" and "lote1.TXT" both give "lote1 log.txt".
+    ''' </summary>
+    Public Function RutaDelLog(ByVal fichero As String) As String
+        Return Strings.Replace(fichero, ".txt", " log.txt", 1, -1, CompareMethod.Text)
+    End Function
+
 End Module
