@@ -28,13 +28,8 @@ Public Class CLM
         If Not IO.Directory.Exists(Carpeta) Then
             IO.Directory.CreateDirectory(Carpeta)
         End If
-        Dim iArchivo As Integer = 0
-        Dim Destino As String = Carpeta & origen.Substring(origen.LastIndexOf("\"))
-        While File.Exists(Destino)
-            iArchivo += 1
-            ' For example, "x.txt" becomes "x(1).txt", then "x(2).txt", and so on.
-            Destino = Carpeta & "\" & Path.GetFileNameWithoutExtension(origen) & "(" & iArchivo & ")" & Path.GetExtension(origen)
-        End While
+        ' For example, "x.txt" becomes "x(1).txt", then "x(2).txt", and so on.
+        Dim Destino As String = NombreLibre(Carpeta & "\" & Path.GetFileNameWithoutExtension(origen), Path.GetExtension(origen))
         Dim lector As StreamReader = New StreamReader(origen)
         Dim escritor As StreamWriter = Nothing
         While (Not lector.EndOfStream)

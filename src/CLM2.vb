@@ -21,16 +21,9 @@ Public Class CLM2
         If Not Directory.Exists(destino) Then Directory.CreateDirectory(destino)
 
         'Obtenemos el nombre del fichero de destino
-        Dim contador As Integer = 0
-        ' Substring from the last backslash keeps the backslash, so C:\in\a.txt becomes destino &
-        ' "\a.txt" with no separator added.
-        Dim nombreDestino As String = destino & origen.Substring(origen.LastIndexOf("\"))
-        While File.Exists(nombreDestino)
-            contador += 1
-            ' The "(n)" is inserted between the file name and its extension. For C:\in\a.txt the
-            ' first retry gives destino\a(1).txt.
-            nombreDestino = destino & "\" & Path.GetFileNameWithoutExtension(origen) & "(" & contador & ")" & Path.GetExtension(origen)
-        End While
+        ' The "(n)" is inserted between the file name and its extension. For C:\in\a.txt the
+        ' name is destino\a.txt, then destino\a(1).txt.
+        Dim nombreDestino As String = NombreLibre(destino & "\" & Path.GetFileNameWithoutExtension(origen), Path.GetExtension(origen))
 
         Dim sr As New StreamReader(origen)
         Dim sw As StreamWriter = Nothing
@@ -126,12 +119,7 @@ Public Class CLM2
         If Not Directory.Exists(destino) Then Directory.CreateDirectory(destino)
 
         'Obtenemos el nombre del fichero de destino
-        Dim contador As Integer = 0
-        Dim nombreDestino As String = destino & origen.Substring(origen.LastIndexOf("\"))
-        While File.Exists(nombreDestino)
-            contador += 1
-            nombreDestino = destino & "\" & Path.GetFileNameWithoutExtension(origen) & "(" & contador & ")" & Path.GetExtension(origen)
-        End While
+        Dim nombreDestino As String = NombreLibre(destino & "\" & Path.GetFileNameWithoutExtension(origen), Path.GetExtension(origen))
 
         Dim sr As New StreamReader(origen)
         Dim sw As StreamWriter = Nothing

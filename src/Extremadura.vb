@@ -140,14 +140,8 @@ Public Class Extremadura
             GoTo salida
         End Try
 
-        ' The substring keeps the leading backslash, so it joins directly to the folder. On a
-        ' clash, "x.txt" becomes "x(1).txt", then "x(2).txt", and so on.
-        _Destino = _Carpeta & _origen.Substring(_origen.LastIndexOf("\"))
-        Dim _contar As Integer = 0
-        While (File.Exists(_Destino))
-            _contar += 1
-            _Destino = _Carpeta & "\" & Path.GetFileNameWithoutExtension(_origen) & "(" & _contar & ")" & Path.GetExtension(_origen)
-        End While
+        ' On a clash, "x.txt" becomes "x(1).txt", then "x(2).txt", and so on.
+        _Destino = NombreLibre(_Carpeta & "\" & Path.GetFileNameWithoutExtension(_origen), Path.GetExtension(_origen))
         Dim escritor As New StreamWriter(_Destino)
         Dim lector As New StreamReader(_origen)
         Dim NumeroLinea As Integer = 0

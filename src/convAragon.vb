@@ -40,15 +40,9 @@ Public Class convAragon
         destino &= "\Aragón\Cebadero"
         If Not IO.Directory.Exists(destino) Then IO.Directory.CreateDirectory(destino)
 
-        Dim ndestino As Integer = 0
-        ' The name keeps the leading backslash from origen, so it joins straight onto destino.
-        Dim fdestino As String = destino & origen.Substring(origen.LastIndexOf("\"))
         ' A name that already exists gets a counter: "lote.txt" becomes "lote(1).txt", then
-        ' "lote(2).txt". Each try is rebuilt from origen, so suffixes never stack.
-        Do Until Not IO.File.Exists(fdestino)
-            ndestino += 1
-            fdestino = destino & "\" & IO.Path.GetFileNameWithoutExtension(origen) & "(" & ndestino & ")" & IO.Path.GetExtension(origen)
-        Loop
+        ' "lote(2).txt".
+        Dim fdestino As String = NombreLibre(destino & "\" & IO.Path.GetFileNameWithoutExtension(origen), IO.Path.GetExtension(origen))
 
         Dim lector As New IO.StreamReader(origen)
         Dim writer As New IO.StreamWriter(fdestino)

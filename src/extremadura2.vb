@@ -149,16 +149,9 @@ Public Class Extremadura2
         End Try
 
         'Creamos el nombre del archivo
-        nombrefichero = ruta & _origen.Substring(_origen.LastIndexOf("\"))
-        Dim cont As Integer = 0
-
-        'Creamos el nombre del archivo
-        Do While System.IO.File.Exists(nombrefichero)
-            cont += 1
-            ' On a name clash ".txt" becomes "(n).txt", so "altas.txt" is followed by
-            ' "altas(1).txt", "altas(2).txt" and so on until a free name is found.
-            nombrefichero = ruta & "\" & IO.Path.GetFileNameWithoutExtension(_origen) & "(" & cont & ")" & IO.Path.GetExtension(_origen)
-        Loop
+        ' On a name clash ".txt" becomes "(n).txt", so "altas.txt" is followed by
+        ' "altas(1).txt", "altas(2).txt" and so on until a free name is found.
+        nombrefichero = NombreLibre(ruta & "\" & IO.Path.GetFileNameWithoutExtension(_origen), IO.Path.GetExtension(_origen))
 
         'Abrimos la corriente al nuevo archivo
         Dim oSw As New System.IO.StreamWriter(nombrefichero)
@@ -258,14 +251,7 @@ Public Class Extremadura2
         End Try
 
         'Creamos el nombre del archivo
-        nombrefichero = ruta & _origen.Substring(_origen.LastIndexOf("\"))
-        Dim cont As Integer = 0
-
-        'Creamos el nombre del archivo
-        Do While System.IO.File.Exists(nombrefichero)
-            cont += 1
-            nombrefichero = ruta & "\" & IO.Path.GetFileNameWithoutExtension(_origen) & "(" & cont & ")" & IO.Path.GetExtension(_origen)
-        Loop
+        nombrefichero = NombreLibre(ruta & "\" & IO.Path.GetFileNameWithoutExtension(_origen), IO.Path.GetExtension(_origen))
 
         'Abrimos la corriente al nuevo archivo
         Dim oSw As New System.IO.StreamWriter(nombrefichero)
