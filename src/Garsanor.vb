@@ -7,7 +7,6 @@ Imports universal.varios
 ''' <remarks></remarks>
 Public Class Garsanor
     Private padre As conversiones
-    Private destinoBajasCorderos As String = ""
     ''' <summary>
     ''' La clase necesita un conversor padre para poder mostrar mensajes en el label inferior
     ''' </summary>
@@ -351,12 +350,7 @@ Public Class Garsanor
         If File.Exists(RutaDelLog(origen)) Then
             tareas = tareas + 1
             ' This writes to the same folder chosen above.
-            destinoBajasCorderos = destino
-            Try
-                FicheroBajasCorderos(RutaDelLog(origen))
-            Finally
-                destinoBajasCorderos = ""
-            End Try
+            FicheroBajasCorderos(RutaDelLog(origen), destino)
         End If
 
         '-------------------------------------------------------------------------------------------
@@ -388,14 +382,10 @@ Public Class Garsanor
 
     ''' <summary>
     ''' Reads log fields 3 to 6, so every log line needs at least 7 fields. BajasCorderos.txt is
-    ''' overwritten, not numbered.
+    ''' written into destino, the folder the conversion chose, and is overwritten, not numbered.
     ''' </summary>
-    Public Sub FicheroBajasCorderos(ByVal fichero As String)
+    Public Sub FicheroBajasCorderos(ByVal fichero As String, ByVal destino As String)
 
-        Dim carpetaDestinoNueva As String = "\GARSANOR\" & Now.ToString("dd_MM_yyyy") & "\"
-        Dim destino As String = INIRead(My.Application.Info.DirectoryPath & "\settings.ini", _
-                                            "GENERAL", "destino", My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\Unitransfer") & carpetaDestinoNueva
-        If destinoBajasCorderos <> "" Then destino = destinoBajasCorderos
         'comprobar la carpeta
         Try
 
