@@ -105,7 +105,8 @@ Public Class MadridGENOTIPADO
 
     Public Function GenerarFichero(ByVal origen As String) As String
         Dim destino As String = INIRead(AppDomain.CurrentDomain.BaseDirectory & "\settings.ini", "GENERAL", "destino", My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\Unitransfer") & "\Comunidad de Madrid\Genotipado"
-        Dim Fdestino As String = destino & "\" & origen.Substring(origen.LastIndexOf("\") + 1)
+        ' Existing names get a counter before the extension, e.g. "datos(1).txt", then "datos(2).txt".
+        Dim Fdestino As String = NombreLibre(destino & "\" & Path.GetFileNameWithoutExtension(origen), Path.GetExtension(origen))
         If Not Directory.Exists(destino) Then
             Try
                 Directory.CreateDirectory(destino)
@@ -113,12 +114,6 @@ Public Class MadridGENOTIPADO
                 Return "La carpeta de destino no existe y no se puede crear"
             End Try
         End If
-        Dim i As Integer = 0
-        ' Existing names get a counter before the extension, e.g. "datos(1).txt", then "datos(2).txt".
-        While File.Exists(Fdestino)
-            i += 1
-            Fdestino = destino & "\" & Path.GetFileNameWithoutExtension(origen) & "(" & i & ")" & Path.GetExtension(origen)
-        End While
         Dim contador As Integer = 0
         Dim lector As New StreamReader(origen)
         Dim result As New StreamWriter(Fdestino)

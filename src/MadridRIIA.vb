@@ -132,7 +132,8 @@ Public Class MadridRIIA
 
     Public Function GenerarFichero(ByVal origen As String) As String
         Dim dest As String = INIRead(AppDomain.CurrentDomain.BaseDirectory + "\settings.ini", "GENERAL", "destino", My.Computer.FileSystem.SpecialDirectories.MyDocuments + "\Miveto\Unitransfer") + "\Comunidad de Madrid\RIIA"
-        Dim fich As String = dest + "\" + origen.Substring(origen.LastIndexOf("\") + 1)
+        ' Existing output is never overwritten: datos.txt becomes datos(1).txt, then datos(2).txt.
+        Dim fich As String = NombreLibre(dest + "\" + IO.Path.GetFileNameWithoutExtension(origen), IO.Path.GetExtension(origen))
         Dim i As Integer
         If Not (IO.Directory.Exists(dest)) Then
             Try
@@ -141,12 +142,6 @@ Public Class MadridRIIA
                 Return "La carpeta de destino no existe y no se puede crear"
             End Try
         End If
-        Dim num As Integer = 0
-        ' Existing output is never overwritten: datos.txt becomes datos(1).txt, then datos(2).txt.
-        While IO.File.Exists(fich)
-            num += 1
-            fich = dest + "\" + IO.Path.GetFileNameWithoutExtension(origen.Substring(origen.LastIndexOf("\") + 1)) + "(" + CStr(num) + ")" + IO.Path.GetExtension(origen.Substring(origen.LastIndexOf("\") + 1))
-        End While
 
         i = 0
         Dim sr As New IO.StreamReader(origen)
