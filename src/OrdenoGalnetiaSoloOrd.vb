@@ -28,17 +28,10 @@ Class OrdenoGalnetiaSoloOrd
         End If
 
         Dim rutaDestinoCompleta As String = rutaDestino + "\" + rutaOrigen.Substring(rutaOrigen.LastIndexOf("\")).Replace(".txt.tmp", "_Ordeño.txt")
-        Dim contador As Integer = 0
 
         ' Existing outputs are never overwritten. The suffix (1), (2)… rises until a free name is
         ' found.
-        While IO.File.Exists(rutaDestinoCompleta)
-            contador = contador + 1
-            rutaDestinoCompleta = rutaDestino + "\" + rutaOrigen.Substring(rutaOrigen.LastIndexOf("\")).Replace(".txt.tmp", "_Ordeño(" & contador & ").txt")
-            If rutaDestinoCompleta = rutaDestino + "\" + rutaOrigen.Substring(rutaOrigen.LastIndexOf("\")) Then
-                rutaDestinoCompleta = rutaDestinoCompleta.Substring(0, rutaDestinoCompleta.Length - 4) + "(" & contador & ").tmp"
-            End If
-        End While
+        rutaDestinoCompleta = NombreLibre(IO.Path.ChangeExtension(rutaDestinoCompleta, Nothing), IO.Path.GetExtension(rutaDestinoCompleta))
 
         escritura = New StreamWriter(rutaDestinoCompleta)
 
