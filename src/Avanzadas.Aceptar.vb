@@ -77,11 +77,9 @@ Partial Public Class Avanzadas
                     Next
                     archivoescribe.WriteLine(resultado)
                 End While
-                ' Both streams must be closed before the working file can be deleted and replaced
-                ' by the rewritten one.
-                archivoalee.Close()
-                archivoescribe.Close()
                 Finally
+                    ' Both streams must be closed before the working file can be deleted and
+                    ' replaced by the rewritten one.
                     If archivoalee IsNot Nothing Then archivoalee.Close()
                     If archivoescribe IsNot Nothing Then archivoescribe.Close()
                 End Try

@@ -42,8 +42,6 @@ Public Class convAragonContinua
 
         Dim contador As Integer = 0
 
-        file.Close()
-
         Dim MiValores As New ValoresContAragon(FechaLec)
 
         If MiValores.ShowDialog = Windows.Forms.DialogResult.OK Then
