@@ -250,9 +250,10 @@ My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\Unitransfer") &
         Try
             SepararExplotaciones(origen, True, conBusquedas)
         Catch ex As Exception
-            ' Only an invalid-farm error stops generar. Any other failure while splitting is
-            ' swallowed, and the groups already in Archivos are still processed.
-            If ex.Message = "Explotación no válida" Then Throw New Exception(ex.Message)
+            ' Any failure while splitting, an invalid farm included, stops generar after Excel is
+            ' quit.
+            aExcel.Quit()
+            Throw New Exception(ex.Message)
         End Try
         Dim Archivos2 As New ArrayList
 
@@ -265,6 +266,7 @@ My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\Unitransfer") &
                 ' prefix. The sort works in place, so ArrayEntrada ends up in the same order.
                 ArrayOrdenado = OrdenarShell(ArrayEntrada, conBusquedas)
             Catch ex As Exception
+                aExcel.Quit()
                 Throw New Exception("TUBO: " & ex.Message)
             End Try
             Console.WriteLine(Now.ToString)
@@ -554,17 +556,17 @@ My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\Unitransfer") &
                 aHoja.SaveAs(sDestinoGlobal, 56)
                 Archivos2.Add(sDestinoGlobal)
                 aLibro.close(False)
-                aExcel.Quit()
             Catch ex As Exception
                 aHoja.SaveAs(sDestinoGlobal)
                 Archivos2.Add(sDestinoGlobal)
                 aLibro.close(False)
-                aExcel.Quit()
             End Try
             aHoja = Nothing
             aLibro = Nothing
 
         Next
+        ' Excel is quit once, after the last farm's workbook.
+        aExcel.Quit()
 
         Dim cronofin As DateTime
         cronofin = Now

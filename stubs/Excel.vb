@@ -19,8 +19,12 @@ Namespace SustitutoExcel
         Public Property WindowState As Object
         Public Property DisplayAlerts As Object
 
+        Private _cerrada As Boolean
+
+        ' As with Excel, an application that has quit serves no more workbooks.
         Public ReadOnly Property Workbooks(Optional ByVal indice As Object = Nothing) As Object
             Get
+                If _cerrada Then Throw New COMException("Excel ya se ha cerrado.")
                 If indice Is Nothing Then Return Libros
                 Return Libros(indice)
             End Get
@@ -58,6 +62,7 @@ Namespace SustitutoExcel
         End Property
 
         Public Sub Quit(Optional ByVal guardar As Object = Nothing)
+            _cerrada = True
             Libros.Lista.Clear()
         End Sub
     End Class

@@ -250,6 +250,21 @@ Public Class ConversionesTests
         Assert.Equal({"[1|A0040000724000012345678|ES123456789012|2019]"}, File.ReadAllLines(Path.Combine(destino, "Recenso CLM", "ES123456789012.txt")))
     End Sub
 
+    ' Each holding gets its own listing from the one Excel; a short line stops the run with its error.
+    <Fact>
+    Public Sub ClmSaneamientoHaceUnListadoPorExplotacion()
+        Dim destino As String = Nothing
+        Dim c = AbrirClm("724000012345678;1;;;;123456789012;O;;;;;;;;;2019;", destino)
+        File.AppendAllLines(Path.Combine(destino, "sig log.txt"), {"724000012345679;2;;;;210987654321;C;;;;;;;;;2019;"})
+        Ejecutar(c, "CLM Saneamiento ")
+        Assert.Equal(Color.Blue, c.label1.ForeColor)
+        Assert.Equal({"ES123456789012.xls", "ES210987654321.xls"}, Directory.GetFiles(Path.Combine(destino, "Saneamiento CLM")).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f))
+        File.AppendAllLines(Path.Combine(destino, "sig log.txt"), {"724000012345680;3;"})
+        Ejecutar(c, "CLM Saneamiento ")
+        Assert.Equal(Color.Red, c.label1.ForeColor)
+        Assert.Equal(2, Directory.GetFiles(Path.Combine(destino, "Saneamiento CLM")).Length)
+    End Sub
+
     <Fact>
     Public Sub ClmSaneamientoConExplotacionMalaAbreSuCorreccion()
         Dim destino As String = Nothing
