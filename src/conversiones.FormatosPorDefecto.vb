@@ -156,7 +156,8 @@ Partial Public Class conversiones
                     ' exported again.
                     Do While conta < FicherosSeparados.Count
                         Dim S2 As String = FicherosSeparados.Item(conta)
-                        ExportarXLS(S2)
+                        ' A failed export keeps the text file and stops the run with its message.
+                        If Not ExportarXLS(S2) Then Throw New Exception(m.GetString("ExcelNoCompletada"))
                         Try
                             Kill(S2)
                         Catch ex As Exception
@@ -198,9 +199,10 @@ Partial Public Class conversiones
             escribe_mensaje("El proceso ha finalizado con éxito. Se han creado " & FicherosSeparados.Count & " ficheros.", Color.Blue)
         Catch ex As Exception
             ' Messages beginning "Se produjo" come from the column check in CorteVertical and are
-            ' shown as they are. Every other failure is reported as an incompatible format,
-            ' including a structure line with too few fields or an invalid chip in ExpR1 or ExpR2.
-            If ex.Message.StartsWith("Se produjo") Then
+            ' shown as they are, as is a failed spreadsheet export. Every other failure is reported
+            ' as an incompatible format, including a structure line with too few fields or an
+            ' invalid chip in ExpR1 or ExpR2.
+            If ex.Message.StartsWith("Se produjo") Or ex.Message = m.GetString("ExcelNoCompletada") Then
                 escribe_mensaje(ex.Message, Color.Red)
             Else
                 escribe_mensaje("El formato elegido no es compatible", Color.Red)
@@ -449,7 +451,7 @@ Partial Public Class conversiones
 
     End Sub
 
-    Private Sub ExportarXLS(ByVal RutaOrigen As String)
+    Private Function ExportarXLS(ByVal RutaOrigen As String) As Boolean
         Dim Linea As Integer = 0
         Dim conta As Integer = 0
         Try
@@ -544,6 +546,7 @@ Partial Public Class conversiones
             objexcel.Quit()
             objexcel = Nothing
             lector.Close()
+            Return True
         Catch ex As Exception
 
             ' The exception text overwrites XLSerror.tmp in the application folder, while the user
@@ -552,9 +555,10 @@ Partial Public Class conversiones
             escritura.WriteLine(ex.Message)
             escritura.Close()
             escribe_mensaje(m.GetString("ExcelNoCompletada"), Color.Red)
+            Return False
         End Try
 
-    End Sub
+    End Function
     ''' <summary>
     ''' Writes a pipe-separated copy of Ruta next to it with "_r1" added to the name.
     ''' </summary>

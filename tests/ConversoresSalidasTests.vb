@@ -109,4 +109,22 @@ Public Class ConversoresSalidasTests
         End Try
     End Sub
 
+    ' A spreadsheet that can't be saved (a folder holds its name) keeps the cut text file.
+    <Fact>
+    Public Sub ProgramaQueNoPuedeGuardarElLibroDejaElTexto()
+        Dim programa As String = Path.Combine(Carpeta, "programas", "libro.une")
+        File.WriteAllLines(programa, {"cols;1,4;;xls;;;"})
+        Try
+            Dim destino As String = NuevaCarpeta()
+            Directory.CreateDirectory(Path.Combine(destino, "carnicas_cols.xls"))
+            File.WriteAllLines(Path.Combine(destino, "carnicas.txt"), {"724000012345678;01/03/2024;Juan;ES1;"})
+            Dim c = AbrirConversiones(AbrirPrincipal(destino), "carnicas.txt")
+            Ejecutar(c, "libro.une")
+            Assert.Equal("No se ha podido completar la exportación a Excel.", c.label1.Text)
+            Assert.Equal({"724000012345678;ES1;"}, File.ReadAllLines(Path.Combine(destino, "carnicas_cols.txt")))
+        Finally
+            File.Delete(programa)
+        End Try
+    End Sub
+
 End Class
