@@ -108,9 +108,16 @@ Public Class AriesAND
 
                 ' Keeps only the month and two-digit year, e.g. March of 2021 gives "0321".
                 linea(9) = FechaDeNacimiento(linea(9))
-                ' H gives "02" and M gives "01", ignoring case. Any other value throws out of this
-                ' function.
-                linea(10) = Sexo(linea(10))
+                ' H gives "02" and M gives "01", ignoring case. Any other value ends the run like the
+                ' other rejected rows.
+                Try
+                    linea(10) = Sexo(linea(10))
+                Catch ex As Exception
+                    miwriter.Close()
+                    mireader.Close()
+                    IO.File.Delete(ficheroSalida)
+                    Return "Error en el sexo (" + linea(10) + ")" + vbCr + "(Línea: " + cont.ToString + ")"
+                End Try
 
                 ' Record layout: "[|" f0|f1|f2|f3|f4|f5|breed|f11f12|MMyy|sex "]".
                 Dim escribir As String = "[|"

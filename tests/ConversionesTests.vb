@@ -60,6 +60,10 @@ Public Class ConversionesTests
         Dim c = Convertir("and.txt", {linea, linea.Replace(";0;", ";1;")}, "Aries    ", destino)
         Assert.Equal({"[|A0000000724000012345678|ES0000012345678|02032020|158|ES123456789012|02|" & raza(1) & "|AB2019|0119|02]"},
                      File.ReadAllLines(Path.Combine(destino, "Aries", "and_Aries.txt")))
+        ' A sex other than H or M ends the run with its message and leaves no output.
+        c = Convertir("sexo.txt", {linea.Replace(";H;", ";X;")}, "Aries    ", destino)
+        Assert.StartsWith("Error en el sexo (X)", c.label1.Text)
+        Assert.False(File.Exists(Path.Combine(destino, "Aries", "sexo_Aries.txt")))
     End Sub
 
     <Fact>
