@@ -1012,13 +1012,13 @@ Public Class Garbetix
         ' preparation.
         If Not System.IO.Directory.Exists(ruta) Then System.IO.Directory.CreateDirectory(ruta)
 
-        ' The whole file is read at once and every line is treated as a record; no line is
-        ' skipped.
+        ' The whole file is read at once and every line is treated as a record.
         Dim vtr() As String = System.IO.File.ReadAllLines(origen)
         For Each s As String In vtr
-            ' Every line needs at least 42 fields, since field 41 is read below. A shorter line, a
-            ' blank one included, throws here and stops the run before any workbook is written.
+            ' Every record needs at least 42 fields, since field 41 is read below. A shorter line,
+            ' a blank one included, is skipped.
             Dim x() As String = s.Split(";")
+            If x.Length < 42 Then Continue For
             '' extraer proceso
             If x(6) <> "" Then arAltas.Add(s)
             ' A line is not sorted into one event only. It goes into every list whose trigger

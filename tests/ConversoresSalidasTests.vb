@@ -48,6 +48,17 @@ Public Class ConversoresSalidasTests
         Assert.StartsWith("El proceso ha finalizado.", c.label1.Text)
     End Sub
 
+    ' SAT Garbetix: the export's closing blank line is no record, and the book of entries is made.
+    <Fact>
+    Public Sub GarbetixHaceElLibroDeAltas()
+        Dim destino As String = Nothing
+        Dim campos(42) As String
+        campos(0) = "724000012345678"
+        campos(6) = "02/03/2020"
+        Convertir("garbetix.txt", {String.Join(";", campos), ""}, "SAT Garbetix", destino)
+        Assert.Single(Directory.GetFiles(Path.Combine(destino, "SAT Garbetix", Now.ToString("dd_MM_yyyy")), "*.xls"))
+    End Sub
+
     <Fact>
     Public Sub LosLibrosLlevanSuUltimaColumna()
         ' Meldedor NUEVO4: the 16th field, a date, in column Q.
