@@ -22,9 +22,9 @@ Public Class CydaRen
 
         For Each lin As String In lineas
             CAMPOS = lin.Split(";")
-            ' Lines with an empty fourth field are skipped. Kept lines need at least five fields,
-            ' since CAMPOS(4) is read.
-            If CAMPOS(3) <> "" Then
+            ' Lines with an empty fourth field, or with fewer than five fields (CAMPOS(4) is read),
+            ' a blank line included, are skipped.
+            If CAMPOS.Length > 4 AndAlso CAMPOS(3) <> "" Then
                 R += 1
                 ' The label updates every 50 kept lines. DoEvents lets the form repaint, but it
                 ' also runs other queued UI events mid-conversion.
@@ -81,7 +81,7 @@ Public Class CydaRen
 
         For Each lin As String In lineas
             CAMPOS = lin.Split(";")
-            If CAMPOS(3) <> "" Then
+            If CAMPOS.Length > 4 AndAlso CAMPOS(3) <> "" Then
                 R += 1
                 If R Mod 50 = 0 Then
                     padre.label1.Text = "Procesando línea " & CStr(R)
@@ -153,7 +153,7 @@ Public Class CydaRen
                 padre.label1.Text = "Procesando línea " & CStr(R)
                 System.Windows.Forms.Application.DoEvents()
             End If
-            If CAMPOS(2) <> "" Then
+            If CAMPOS.Length > 2 AndAlso CAMPOS(2) <> "" Then
                 ' Matching lambs are looked up again for every birth line, so a mother listed
                 ' twice with a date fills more rows than the log has lines.
                 aux = BuscaCorderos(origen, CAMPOS(0))
@@ -240,7 +240,7 @@ Public Class CydaRen
                 padre.label1.Text = "Procesando línea " & CStr(R)
                 System.Windows.Forms.Application.DoEvents()
             End If
-            If CAMPOS(2) <> "" Then
+            If CAMPOS.Length > 2 AndAlso CAMPOS(2) <> "" Then
                 aux = BuscaCorderos(origen, CAMPOS(0))
                 If aux IsNot Nothing Then
                     For Each li As String In aux

@@ -22,12 +22,12 @@ Public Class ExcelTests
         CerrarLibros()
     End Sub
 
-    ' CydaRen (Lotes) writes the destination codes and one row per kept line into a new workbook and
-    ' hands it over with Visible = True: the workbook's window shows them.
+    ' CydaRen (Lotes) writes the destination codes and one row per kept line (a closing blank line is
+    ' none) into a new workbook and hands it over with Visible = True: the workbook's window shows them.
     <Fact>
     Public Sub CydaRenLotes_muestra_el_libro_nuevo()
         CerrarLibros()
-        Dim c = Convertir("lotes.txt", {"1;ES100;01/01/2020;02/01/2020;7;", "2;ES200;01/01/2020;;8;", "3;ES300;01/01/2020;03/01/2020;9;"}, "CydaRen (Lotes)")
+        Dim c = Convertir("lotes.txt", {"1;ES100;01/01/2020;02/01/2020;7;", "2;ES200;01/01/2020;;8;", "3;ES300;01/01/2020;03/01/2020;9;", ""}, "CydaRen (Lotes)")
         Assert.Equal(Drawing.Color.Blue, c.label1.ForeColor)
         Dim ventana = Application.OpenForms.OfType(Of SustitutoExcel.VentanaLibro)().Single()
         Dim rejilla = ventana.Pestanas.TabPages(0).Controls.OfType(Of DataGridView)().Single()
