@@ -61,12 +61,15 @@ Public Class Meldedor3
             G_registro(9) = ColorPadre(campos(8))     'Padre
             G_registro(10) = campos(9)     'Partido
             G_registro(11) = campos(10)     'Cruzamiento
-            ' A calving date in field 18 is what makes a record confirmed. Its parse has no
-            ' fallback, so a bad date stops the whole conversion. The same holds for fields 16 and
-            ' 17.
+            ' A calving date in field 18 is what makes a record confirmed. As in fields 16 and 17,
+            ' a date that does not parse is kept as written.
             If campos(18) <> "" Then
                 G_confirmada = True
-                G_registro(12) = DateTime.Parse(campos(18)).ToString("dd/MM/yyyy")     'Parto
+                Try
+                    G_registro(12) = DateTime.Parse(campos(18)).ToString("dd/MM/yyyy")     'Parto
+                Catch ex As Exception
+                    G_registro(12) = campos(18)
+                End Try
                 G_registro(13) = campos(19)     'A.Parto
             End If
             Try
@@ -97,8 +100,20 @@ Public Class Meldedor3
             Catch ex As Exception
                 G_registro(18) = campos(15)
             End Try
-            If campos(16) <> "" Then G_registro(19) = DateTime.Parse(campos(16)).ToString("dd/MM/yyyy")   'Aborto
-            If campos(17) <> "" Then G_registro(20) = DateTime.Parse(campos(17)).ToString("dd/MM/yyyy")   'Baja
+            If campos(16) <> "" Then
+                Try
+                    G_registro(19) = DateTime.Parse(campos(16)).ToString("dd/MM/yyyy")   'Aborto
+                Catch ex As Exception
+                    G_registro(19) = campos(16)
+                End Try
+            End If
+            If campos(17) <> "" Then
+                Try
+                    G_registro(20) = DateTime.Parse(campos(17)).ToString("dd/MM/yyyy")   'Baja
+                Catch ex As Exception
+                    G_registro(20) = campos(17)
+                End Try
+            End If
 
             If G_confirmada Then
                 pos = 0

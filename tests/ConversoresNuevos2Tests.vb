@@ -110,6 +110,19 @@ Public Class ConversoresNuevos2Tests
         libro.Close(False)
     End Sub
 
+    ' Meldedor 3: an abortion date that doesn't parse is written as it stands, as the other dates are.
+    <Fact>
+    Public Sub Meldedor3EscribeComoVieneLaFechaQueNoSeLee()
+        Dim campos(20) As String
+        campos(0) = "724000012345678" : campos(16) = "31/02/20"
+        Dim destino As String = Nothing
+        Dim c As universal.conversiones = Convertir("meldedor3.txt", {String.Join(";", campos) & ";"}, "Meldedor 3", destino)
+        Assert.True(c.label1.ForeColor = Drawing.Color.Blue, c.label1.Text)
+        Dim libro As Object = CreateObject("Excel.Application").Workbooks.Open(Directory.GetFiles(Path.Combine(destino, "Meldedor"), "*.xls").Single)
+        Assert.Equal("31/02/20", CStr(libro.Worksheets(1).Cells(4, 21).Value))
+        libro.Close(False)
+    End Sub
+
     <Fact>
     Public Sub OrdenoGalnetiaEscribeTambienLasLineasSinOrdeno()
         Dim destino As String = Nothing
