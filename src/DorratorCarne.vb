@@ -159,6 +159,8 @@ Public Class DorratorCarne
             ficheros(ficheros.Length - 1) = fich_manejoCorderos
 
         End If
+        ' A free slot that no file took is dropped.
+        If ficheros(ficheros.Length - 1) Is Nothing Then Array.Resize(ficheros, ficheros.Length - 1)
 
         For Each fichero As String In ficheros
 
@@ -303,7 +305,7 @@ Public Class DorratorCarne
         '       tarea (Bajas, Listas, Parideras, Bajas Corderos, Manejo Corderos)
         'SALIDA Fichero spread preparado
 
-        If lineas.Length <= 1 Then
+        If lineas.GetLength(0) <= 1 Then
 
             Return Nothing
 

@@ -59,6 +59,18 @@ Public Class ConversoresSalidasTests
         Assert.Single(Directory.GetFiles(Path.Combine(destino, "SAT Garbetix", Now.ToString("dd_MM_yyyy")), "*.xls"))
     End Sub
 
+    ' DORRATOR CARNE: only the lists that have lines make a workbook.
+    <Fact>
+    Public Sub DorratorCarneSoloHaceLosLibrosConDatos()
+        Dim destino As String = NuevaCarpeta()
+        File.WriteAllLines(Path.Combine(destino, "carne.txt"), {"724000012345678;ES1;;;;H;MUERTE;01/02/2020;;;S;;;;"})
+        File.WriteAllLines(Path.Combine(destino, "carne log.txt"), {})
+        Dim c = AbrirConversiones(AbrirPrincipal(destino), "carne.txt")
+        Ejecutar(c, "DORRATOR CARNE")
+        Assert.EndsWith("Total archivos: 1", c.label1.Text)
+        Assert.Equal({"Bajas.xls"}, Directory.GetFiles(Path.Combine(destino, "Carne", Now.ToString("dd-MM-yyyy"))).Select(Function(f) Path.GetFileName(f)))
+    End Sub
+
     <Fact>
     Public Sub LosLibrosLlevanSuUltimaColumna()
         ' Meldedor NUEVO4: the 16th field, a date, in column Q.
