@@ -662,6 +662,11 @@ Public Class RIIAOC
             If Not Directory.Exists(directorio) Then
                 Directory.CreateDirectory(directorio)
             End If
+            Do While File.Exists(pathArchivo)
+                archivo = "CENS_C_" & explotacion & "_" & Now.Year & Now.Month.ToString("00") & Now.Day.ToString("00") & "(" & cont & ").txt"
+                pathArchivo = directorio & "\" & archivo
+                cont += 1
+            Loop
             If c.Item(indice).Length > 0 Then
                 File.WriteAllText(pathArchivo, c.Item(indice))
                 caprinos.Add(pathArchivo)
@@ -715,7 +720,7 @@ Public Class RIIAOC
             End If
         Next
 
-        If _lineas.GetUpperBound(0) > 0 Then
+        If lineasValidas > 0 Then
             Dim app As Object = CreateObject("Excel.Application")
             Dim libro As Object = app.WorkBooks.Open(My.Application.Info.DirectoryPath & "\data\SnmtRiiaoc.xls")
             Dim ws As Object = libro.Worksheets(1)

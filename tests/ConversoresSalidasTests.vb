@@ -28,6 +28,18 @@ Public Class ConversoresSalidasTests
         Assert.Equal("AB 123", Celda(destino, "Assaf", 0, 1, 1))
     End Sub
 
+    ' C. Valenciana: a second caprine census of the day keeps the first; a book with no rows is not made.
+    <Fact>
+    Public Sub ValencianaCensoNoPisaYLibroSinFilasNoSeHace()
+        Dim destino As String = Nothing
+        Dim c = Convertir("val.txt", {"724000012345678;A;1;OV;1;01/02/2020;H;RZ;123456789012;02/03/2020;obs;R;03/03/2020;1;N;04/03/2020;123456789012;Cordero;1;A;"}, "Censo(C. Valenciana) ", destino)
+        Ejecutar(c, "Censo(C. Valenciana) ")
+        Assert.Equal(2, Directory.GetFiles(Path.Combine(destino, "Censo Valencia"), "CENS_C_ES123456789012_*.txt").Length)
+        c = Convertir("val.txt", {"724000012345678;A;X;OV;1;01/02/2020;H;RZ;123456789012;7;02/03/2020;R;;1;N;04/03/2020;123456789012;Cordero;"}, "Libro explotación (C. Valenciana)", destino)
+        Assert.EndsWith("Líneas en el libro: 0", c.label1.Text)
+        Assert.False(Directory.Exists(Path.Combine(destino, "RIIAOC")))
+    End Sub
+
     <Fact>
     Public Sub ExtremaduraEscribeLaRazaDeLasEspecies0Y1()
         Dim destino As String = Nothing
