@@ -99,15 +99,15 @@ Partial Public Class conversiones
                 ElseIf tipoError.ToLower.EndsWith("mg") Then
                     Fichero = AppDomain.CurrentDomain.BaseDirectory & "data\rzmadgen.und"
                 ElseIf tipoError.ToLower.EndsWith("cyl") Then
-                    ' TIPOID_CYL offers five identification types. ID_CLM2 below offers the same
-                    ' list without "Bolo + 2 Crotales".
+                    ' TIPOID_CYL offers five identification types. ID_CLM2 and ID_CLM_CEBADERO below
+                    ' offer the same list without "Bolo + 2 Crotales".
                     i.Items.Add("Crotal")
                     i.Items.Add("Bolo + Crotal")
                     i.Items.Add("Subcutáneo")
                     i.Items.Add("Crotal Electrónico")
                     i.Items.Add("Bolo + 2 Crotales")
                     c = "Seleccione un tipo de identificación"
-                ElseIf tipoError.ToLower.EndsWith("id_clm2") Then
+                ElseIf tipoError.ToLower.EndsWith("id_clm2") Or tipoError.ToUpper = "ID_CLM_CEBADERO" Then
                     i.Items.Add("Crotal")
                     i.Items.Add("Bolo + Crotal")
                     i.Items.Add("Subcutáneo")
@@ -123,7 +123,7 @@ Partial Public Class conversiones
                 End If
                 ' This must exclude exactly the codes that filled the list by hand above. Any
                 ' other code reads Fichero, and its prompt replaces whatever c was set to.
-                If Not tipoError.ToLower.EndsWith("cyl") And tipoError.ToLower <> "garsanorcausamuerte" And tipoError.ToUpper <> "ID_CLM2" Then
+                If Not tipoError.ToLower.EndsWith("cyl") And tipoError.ToLower <> "garsanorcausamuerte" And tipoError.ToUpper <> "ID_CLM2" And tipoError.ToUpper <> "ID_CLM_CEBADERO" Then
                     ' Each line of the file contributes only the text before its first ';', for
                     ' example "A;B" adds "A". A line with no ';' is added whole, so an empty line
                     ' adds an empty entry.
@@ -354,10 +354,13 @@ Partial Public Class conversiones
                     dtpIde.Format = DateTimePickerFormat.Short
                     dtpIde.Width = 90
                     dtpIde.Height = 20
-                    ' Unlike the birth date, this parse is not wrapped. A _FechaIde that does not
-                    ' parse throws out of this method. The same holds in Fechas_MR,
-                    ' Fechas_Aries_AND and Fechas_CyL.
-                    dtpIde.Value = Date.Parse(_FechaIde)
+                    ' As with the birth date, an identification date that does not parse falls
+                    ' back to today. The same holds in Fechas_MR, Fechas_Aries_AND and Fechas_CyL.
+                    Try
+                        dtpIde.Value = Date.Parse(_FechaIde)
+                    Catch ex As Exception
+                        dtpIde.Value = Today
+                    End Try
                     Me.Controls.Add(dtpIde)
                     GradientPanelXP1.Controls.Add(dtpIde)
                     ' Moved below the second picker, which spans 155 to 175. The shift left by 2
@@ -412,7 +415,11 @@ Partial Public Class conversiones
                     dtpIde.Format = DateTimePickerFormat.Short
                     dtpIde.Width = 90
                     dtpIde.Height = 20
-                    dtpIde.Value = Date.Parse(_FechaIde)
+                    Try
+                        dtpIde.Value = Date.Parse(_FechaIde)
+                    Catch ex As Exception
+                        dtpIde.Value = Today
+                    End Try
                     Me.Controls.Add(dtpIde)
                     GradientPanelXP1.Controls.Add(dtpIde)
                     aceptar.Top = 215
@@ -630,7 +637,11 @@ Partial Public Class conversiones
                     dtpIde.Format = DateTimePickerFormat.Short
                     dtpIde.Width = 90
                     dtpIde.Height = 20
-                    dtpIde.Value = Date.Parse(_FechaIde)
+                    Try
+                        dtpIde.Value = Date.Parse(_FechaIde)
+                    Catch ex As Exception
+                        dtpIde.Value = Today
+                    End Try
                     Me.Controls.Add(dtpIde)
                     GradientPanelXP1.Controls.Add(dtpIde)
                     aceptar.Top = 215
@@ -681,7 +692,11 @@ Partial Public Class conversiones
                     dtpIde.Format = DateTimePickerFormat.Short
                     dtpIde.Width = 90
                     dtpIde.Height = 20
-                    dtpIde.Value = Date.Parse(_FechaIde)
+                    Try
+                        dtpIde.Value = Date.Parse(_FechaIde)
+                    Catch ex As Exception
+                        dtpIde.Value = Today
+                    End Try
                     Me.Controls.Add(dtpIde)
                     GradientPanelXP1.Controls.Add(dtpIde)
                     aceptar.Top = 215
@@ -825,8 +840,9 @@ Partial Public Class conversiones
                     GradientPanelXP1.Controls.Add(lblFIde)
                 Case "Tubo_Argn"
                     c = "Introduce el identificador de tubo"
-                    ' This replaces the txtDNI field with a new box. It does not get the
-                    ' RecogeTxtDNI or txtDNIKeypress handlers, only RecogeKeyTxtDNI.
+                    ' This replaces the txtDNI field with a new box. It gets RecogeTxtDNI, so a later
+                    ' text prompt that reuses the box still collects its value, and RecogeKeyTxtDNI,
+                    ' whose Enter accepts as txtDNIKeypress does.
                     txtDNI = New TextBox
                     txtDNI.Text = ""
                     txtDNI.Location = New Point(270, 120)
@@ -835,6 +851,7 @@ Partial Public Class conversiones
                     txtDNI.TextAlign = HorizontalAlignment.Center
                     Me.Controls.Add(txtDNI)
                     GradientPanelXP1.Controls.Add(txtDNI)
+                    AddHandler txtDNI.TextChanged, AddressOf RecogeTxtDNI
                     AddHandler txtDNI.KeyPress, AddressOf RecogeKeyTxtDNI
                     txtNumTubo = New TextBox
                     With txtNumTubo
@@ -979,6 +996,7 @@ Partial Public Class conversiones
                     txtDNI.TextAlign = HorizontalAlignment.Center
                     Me.Controls.Add(txtDNI)
                     GradientPanelXP1.Controls.Add(txtDNI)
+                    AddHandler txtDNI.TextChanged, AddressOf RecogeTxtDNI
                     AddHandler txtDNI.KeyPress, AddressOf RecogeKeyTxtDNI
                     txtNumTubo = New TextBox
                     With txtNumTubo

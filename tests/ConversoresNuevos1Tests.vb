@@ -43,6 +43,14 @@ Public Class ConversoresNuevos1Tests
         Assert.False(Directory.Exists(Path.Combine(destino, "Castilla y Leon")) AndAlso Directory.GetFiles(Path.Combine(destino, "Castilla y Leon")).Any())
     End Sub
 
+    ' An identification date that doesn't parse opens the date correction with today in its picker.
+    <Fact>
+    Public Sub CastillaYLeonConFechaQueNoSeLeePideLasFechas()
+        Dim c As universal.conversiones = Convertir("cyl.txt", {"O;" & Chip & ";0001;H;2019;123456789012;31/02/2020;Cr;12345678Z;1;"}, "Identificación Castilla y León")
+        Assert.Contains("Fecha de identificación", Pantalla(c))
+        Assert.Contains(c.GradientPanelXP1.Controls.OfType(Of DateTimePicker)(), Function(d) d.Value.Date = Today)
+    End Sub
+
     <Fact>
     Public Sub ScrapieCLMEscribeUnaLineaPorAnimal()
         Dim destino As String = Nothing
