@@ -406,11 +406,12 @@ Partial Public Class conversiones
             Dim numCampos As Integer = Nothing
             Dim campoExplo As Integer = Nothing
             ' "Explo_CLM" files hold the holding number in field 7 and are edited only when field
-            ' 9 is not empty. "Explo_CLM2" uses field 6 and field 8.
+            ' 9 is not empty. "Explo_CLM2" uses field 6 and field 8, and so does the Cebadero
+            ' layout, as its date correction does.
             If tipoError.ToUpper.EndsWith("CLM") Then
                 numCampos = 9
                 campoExplo = 7
-            ElseIf tipoError.ToUpper.EndsWith("CLM2") Then
+            ElseIf tipoError.ToUpper.EndsWith("CLM2") Or tipoError.ToUpper.EndsWith("CEBADERO") Then
                 numCampos = 8
                 campoExplo = 6
             End If
@@ -449,6 +450,9 @@ Partial Public Class conversiones
             ElseIf tipoError = "Explo_CLM2" Then
                 tipoError = ""
                 CastillaLaMancha2()
+            ElseIf tipoError = "Explo_CLM_Cebadero" Then
+                tipoError = ""
+                Cebadero_CLM()
             End If
         End If
     End Sub
