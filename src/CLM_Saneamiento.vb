@@ -791,6 +791,7 @@ My.Computer.FileSystem.SpecialDirectories.MyDocuments & "\Miveto\Unitransfer") &
                     aux = a(i)
                     a(i) = a(j)
                     a(j) = aux
+                    act = sig
                     bandera = 1
                 End If
             Next
