@@ -50,8 +50,7 @@ Partial Public Class Form1
                             versionOS = "Windows Me"
                     End Select
                 Case System.PlatformID.Win32NT
-                    ' Major version 6 and above matches no case, so versionOS stays unset and the
-                    ' function returns Nothing; callers must allow for that.
+                    ' Major version 6 and above is named by its version number, e.g. "Windows NT 10.0".
                     Select Case .Version.Major
                         Case 3
                             versionOS = "Windows NT 3.51"
@@ -65,6 +64,8 @@ Partial Public Class Form1
                             Else
                                 versionOS = "Windows XP"
                             End If
+                        Case Else
+                            versionOS = "Windows NT " & .Version.Major & "." & .Version.Minor
                     End Select
                 Case Else
                     versionOS = "S.O no conocido"
