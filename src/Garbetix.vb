@@ -1012,7 +1012,7 @@ Public Class Garbetix
         ' preparation.
         If Not System.IO.Directory.Exists(ruta) Then System.IO.Directory.CreateDirectory(ruta)
 
-        ' The whole file is read at once and every line is treated as a record.
+        ' The whole file is read at once.
         Dim vtr() As String = System.IO.File.ReadAllLines(origen)
         For Each s As String In vtr
             ' Every record needs at least 42 fields, since field 41 is read below. A shorter line,
